@@ -1,0 +1,172 @@
+Imports System.CodeDom.Compiler
+Imports System.IO
+Imports System.Windows
+Imports bdFactu
+Imports renveVik
+Imports zalveVik
+
+Partial Public Class ucProcesos
+    Inherits zalveVik.quataLio
+
+    Dim bd As tscFactu
+
+    Sub New()
+        MyBase.New()
+        ' Llamada necesaria para el diseñador.
+        InitializeComponent()
+    End Sub
+
+    Public Overrides Sub Cargado()
+
+    End Sub
+
+    Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
+        gcProcesos.ItemsSource = bd.procesos.ToList
+        Return EstadosAplicacion.Normal
+    End Function
+    Public Overrides Sub EstableceDataContextSecundarios(Optional Background As Boolean = False)
+
+    End Sub
+
+
+    Public Overrides Sub EstableceTitulo()
+        docpanel.Caption = "Procesos"
+    End Sub
+
+
+    Public Overrides ReadOnly Property idRegistroAplicacionActual As String
+        Get
+            Return "Procesos"
+        End Get
+    End Property
+    Public Overrides ReadOnly Property NombreTablaBase As String
+        Get
+            Return "procesos"
+        End Get
+    End Property
+    Public Overrides ReadOnly Property DescripcionRegistro As String
+        Get
+            Return "Procesos"
+        End Get
+    End Property
+    Public Overrides Function ObtieneBD() As ItsContexto
+        bd = tscFactu.NuevoContexto("", True, False, False, "")
+        Return bd
+    End Function
+
+    Public Overrides Function ObtienePermisos() As Permisos
+        Return Comun.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", db.Utilidades.idUsuario)
+    End Function
+
+    ''' <summary>
+    ''' Runs the focused row's process. An Accion with tags runs a named method; an empty Accion
+    ''' compiles and runs the source file stored with the process.
+    ''' </summary>
+    Private Sub btEjecutar_Click(sender As Object, e As RoutedEventArgs)
+        Try
+
+            Dim inv As dxwInicio
+            Dim d As bdFactu.db.procesos
+
+            inv = Window.GetWindow(Me)
+            d = gcProcesos.CurrentItem
+
+            If d.Accion <> "" Then
+
+                Dim NombreRutina As String = Utilidades.Ttagi(d.Accion, "CLASE")
+                ' A non-empty Accion without a CLASE tag does nothing.
+                If NombreRutina <> "" Then
+                    Dim fNameEns As String = Utilidades.Ttagi(d.Accion, "ENS")
+
+                    Dim prc As Type
+
+                    If fNameEns <> "" Then
+                        Dim t = AppDomain.CurrentDomain.Load(File.ReadAllBytes(fNameEns))
+                        prc = t.GetType(NombreRutina, False, True)
+                        ' Calls SUB with no arguments straight away. On success prc is cleared so
+                        ' the call below is skipped; if it throws, the error is ignored and the
+                        ' call below is made again with the usual arguments.
+                        Try
+                            prc.GetMethod(Utilidades.Ttagi(d.Accion, "SUB")).Invoke(Nothing, Nothing)
+                            prc = Nothing
+                        Catch ex As Exception
+
+                        End Try
+                    Else
+                        ' Without ENS, the class is looked up among the application's own types.
+                        prc = Utilidades.FindType(NombreRutina)
+                    End If
+
+                    Dim Funcion As String = Utilidades.Ttagi(d.Accion, "SUB")
+                    Dim Parametro As String = Utilidades.Ttagi(d.Accion, "PAR")
+                    If prc IsNot Nothing Then
+                        ' Argument order depends on the method's signature: none, (window,
+                        ' Accion), or (PAR, window, Accion) when PAR is set.
+                        If prc.GetMethod(Funcion).GetParameters.Count = 0 Then
+                            prc.GetMethod(Funcion).Invoke(Nothing, Nothing)
+                        Else
+                            If Parametro = "" Then
+                                prc.GetMethod(Funcion).Invoke(Nothing, {inv, d.Accion})
+                            Else
+                                prc.GetMethod(Funcion).Invoke(Nothing, {Parametro, inv, d.Accion})
+                            End If
+                        End If
+                    End If
+
+                End If
+            Else
+                Dim provider As New VBCodeProvider
+                Dim cc As CodeDomProvider = provider
+                Dim pars As New CompilerParameters
+                pars.GenerateInMemory = True
+
+                ' References every loaded assembly with a file location, so the stored source can
+                ' use what the application has loaded.
+                pars.ReferencedAssemblies.AddRange(AppDomain.CurrentDomain.GetAssemblies.Where(Function(x) Not x.IsDynamic).Select(Function(x) x.Location).ToArray)
+                Dim fuente As String = System.Text.Encoding.UTF8.GetString(d.idFicheroNavigation.Fichero)
+                Dim result As CompilerResults = cc.CompileAssemblyFromSource(pars, {fuente})
+                Dim SalidaError As String = ""
+                ' All compiler errors are joined with " --- " into one exception, which the
+                ' handler below shows.
+                If result.Errors.Count > 0 Then
+                    For Each salida As CodeDom.Compiler.CompilerError In result.Errors
+                        SalidaError &= salida.ErrorText.ToString() & " --- "
+                    Next
+                    Throw New Exception(SalidaError)
+                End If
+                Dim generatedAssembly = result.CompiledAssembly
+                ' The stored source must define a class RutinasJalberen with a Shared,
+                ' parameterless Ejecutar.
+                Dim programType As Type = generatedAssembly.GetType("RutinasJalberen")
+                programType.GetMethod("Ejecutar").Invoke(Nothing, Nothing)
+
+            End If
+
+
+        Catch ex As Exception
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
+        End Try
+
+    End Sub
+
+    Private Sub Nuevo(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
+        FuncionesDinamicas.AbrirAP(New ucProceso(Nothing), OtrosParametros)
+    End Sub
+
+    ''' <summary>
+    ''' Users who can view AP.ADMINISTRADOR open the editor; everyone else runs the process
+    ''' directly.
+    ''' </summary>
+    Private Sub ap_Enlazar(Celda As DevExpress.Xpf.Grid.EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
+        Dim p As Permisos
+        p = Comun.ObtienePermisos(bd, "AP.ADMINISTRADOR", db.Utilidades.idUsuario)
+        If p.Consultar Then
+            Dim id As Integer = CType(gcProcesos.CurrentItem, db.procesos).idProceso
+            FuncionesDinamicas.AbrirAP(New ucProceso(id), OtrosParametros)
+        Else
+            btEjecutar_Click(Nothing, Nothing)
+        End If
+    End Sub
+
+
+End Class

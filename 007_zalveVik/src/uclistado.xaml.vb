@@ -1,0 +1,24 @@
+Imports DevExpress.Xpf.Docking
+Imports DevExpress.Xpf.Grid
+Imports System.Windows
+
+Public Class ucListado
+    Public Shared Sub MuestraListado(ByVal Datos As Object, ByVal Titulo As String, ByVal dg As DocumentGroup)
+
+    End Sub
+
+    Private _Titulo As String
+    Private _Datos As Object
+
+    ''' <summary>
+    ''' Locks only the columns present when the grid loads. Columns added afterwards remain
+    ''' editable.
+    ''' </summary>
+    Private Sub gc_Loaded(sender As Object, e As RoutedEventArgs) Handles gc.Loaded
+        For Each col As GridColumn In gc.Columns
+            col.ReadOnly = True
+            col.AllowEditing = DevExpress.Utils.DefaultBoolean.False
+        Next
+
+    End Sub
+End Class
