@@ -24,3 +24,8 @@ done
 export LANVEDEX_CONEXION="Server=127.0.0.1;Port=3306;Database=$DB;User=lanvedex;Password=lanvedex;"
 
 dotnet test lanveDex.slnx
+
+# 003 draws with System.Drawing (GDI+): net48, run under Mono with libgdiplus.
+dotnet build tests/telsaNo.Tests/telsaNo.Tests.csproj
+nuget_dir=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
+mono "$nuget_dir/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/telsaNo.Tests/bin/Debug/net48/telsaNo.Tests.dll
