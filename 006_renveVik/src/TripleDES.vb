@@ -56,7 +56,7 @@ Public Class TripleDES
     encStream.FlushFinalBlock()
 
     ' Convert the encrypted stream to a printable string.
-    Return Utilidades.ByteArrayToHex(ms.ToArray)
+    Return crypt.ArrayToHex(ms.ToArray)
   End Function
   Function DecryptData(ByVal encryptedtext As String) As String
 

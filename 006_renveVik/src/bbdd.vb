@@ -6,7 +6,8 @@ Public Class bbdd
         Try
             Dim resto As Object = sqlh.HexToString().ConvierteDeRoman8AWindows()
             BD.Open()
-            Dim comm = New SqlCommand(CStr(resto), BD)
+            Dim comm = BD.CreateCommand()
+            comm.CommandText = CStr(resto)
             Dim count As Integer = comm.ExecuteNonQuery
             EjeMySqlHex = "Nº Registros afectados: " & count.ToString
         Catch ex As Exception

@@ -3,6 +3,7 @@ Public Module TimeSpanExtensions
     ''' <summary>
     ''' Hours are not wrapped at 24, so 26h05m gives "26:05"; seconds are dropped.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function TimeSpanAHoraString(ts As TimeSpan?) As String
         If ts.HasValue AndAlso ts.Value.Ticks <> 0 Then
             If ts.Value.TotalMinutes < 0 Then

@@ -1,0 +1,13 @@
+Imports System.Runtime.CompilerServices
+
+Namespace Extensiones
+Public Module DateOnlyExtensions
+    ''' <summary>
+    ''' La fecha a las 00:00.
+    ''' </summary>
+    <Extension()>
+    Public Function ToDateTime(Fecha As DateOnly) As DateTime
+        Return Fecha.ToDateTime(TimeOnly.MinValue)
+    End Function
+End Module
+End Namespace

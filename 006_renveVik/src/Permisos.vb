@@ -1,0 +1,12 @@
+''' <summary>
+''' Permisos de un usuario sobre una aplicación (lanveDex.Comun.ObtienePermisos).
+''' </summary>
+Public Class Permisos
+    Public Property Consultar As Boolean
+    Public Property Nuevos As Boolean
+    Public Property Modificar As Boolean
+    Public Property Eliminar As Boolean
+    Public Property Impresion As Boolean
+    Public Property Exportar As Boolean
+    Public Property Otros As Boolean
+End Class
