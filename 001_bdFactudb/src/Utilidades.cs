@@ -10,17 +10,19 @@ namespace bdFactu.db
     {
         public static String VersionPrograma { get; set; }
         //Propiedad con la empresa que actualmente está activa en la aplicación
-        public static bdFactu.db.v1_0.empresas EmpresaActual;
+        public static bdFactu.db.empresas EmpresaActual;
         //Usuario de la aplicación
         public static String Usuario;
         //Id del usuario actual
         public static int idUsuario;
         //Usuario actual con su información asociada
-        public static bdFactu.db.v1_0.usuarios UsuarioActual;
+        public static bdFactu.db.usuarios UsuarioActual;
 
         static object oBloqueoLog = new object();
         public static EventLog el;
         public static string DirectorioLogs;
+        // Server of the error mail as "servidor:puerto[:ssl]"; LANVEDEX_SMTP points it elsewhere, such as this machine.
+        static String[] ServidorErrores => (Environment.GetEnvironmentVariable("LANVEDEX_SMTP") ?? "smtp.gmail.com:587:ssl").Split(':');
 
 
 
@@ -73,9 +75,9 @@ namespace bdFactu.db
                                 Mensaje = "Advertencia lanveDex. " + System.DateTime.Now.ToString("yyyy-MM-dd hh:mm:ss") + " Enviado desde " + System.Environment.MachineName + ". Version:" + VersionPrograma + ". " + Mensaje;
                             }
                             String correoDestinoErrores = "soporte@errores.example";
-                            String servidorCorreoErrores = "smtp.gmail.com";
+                            String servidorCorreoErrores = ServidorErrores[0];
                             String usuarioCorreoErrores = "alertas@avisos.example";
-                            Funciones.EnviaCorreo(servidorCorreoErrores, usuarioCorreoErrores, correoDestinoErrores, Asunto, Mensaje, null, "", "", usuarioCorreoErrores, "<SMTP_PASSWORD>", 587, true);
+                            Funciones.EnviaCorreo(servidorCorreoErrores, usuarioCorreoErrores, correoDestinoErrores, Asunto, Mensaje, null, "", "", usuarioCorreoErrores, "<SMTP_PASSWORD>", int.Parse(ServidorErrores[1]), ServidorErrores.Length > 2);
                             break;
 
                         default:
@@ -136,9 +138,9 @@ namespace bdFactu.db
                 try
                 {
                     String correoDestinoErrores = "soporte@errores.example";
-                    String servidorCorreoErrores = "smtp.gmail.com";
+                    String servidorCorreoErrores = ServidorErrores[0];
                     String usuarioCorreoErrores = "alertas@avisos.example";
-                    Funciones.EnviaCorreo(servidorCorreoErrores, usuarioCorreoErrores, correoDestinoErrores, "Error Anadelogtxt. " + Mensaje, Environment.MachineName + ".- " + ex.Message + "\r\n" + ex.StackTrace + "\r\n" + ex.Source, null, "", "", usuarioCorreoErrores, "<SMTP_PASSWORD>", 587, true);
+                    Funciones.EnviaCorreo(servidorCorreoErrores, usuarioCorreoErrores, correoDestinoErrores, "Error Anadelogtxt. " + Mensaje, Environment.MachineName + ".- " + ex.Message + "\r\n" + ex.StackTrace + "\r\n" + ex.Source, null, "", "", usuarioCorreoErrores, "<SMTP_PASSWORD>", int.Parse(ServidorErrores[1]), ServidorErrores.Length > 2);
                 }
                 catch (Exception ecorreo) { }
             }

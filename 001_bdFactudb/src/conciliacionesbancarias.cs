@@ -49,7 +49,7 @@ public partial class conciliacionesbancarias
 	public double ImporteApuntesConciliados => movimientoscaja.Sum(x => x.Importe);
 
 	[NotMapped]
-	[PropertyChangedIgnore()]
+	[DoNotNotify]
 	public int? Anno
 	{
 		get
@@ -92,7 +92,7 @@ public partial class conciliacionesbancarias
 
 
 	[NotMapped]
-	[PropertyChangedIgnore()]
+	[DoNotNotify]
 	public int? Mes
 	{
 		get

@@ -19,7 +19,6 @@ using rennoNo8.Extensiones;
 using renveVik;
 using renveVik.Extensiones;
 
-[NotMapped]
 public class correos : INotifyPropertyChanged {
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
   int _idcorreo;

@@ -1,9 +1,10 @@
 using System.Linq.Expressions;
 using Microsoft.EntityFrameworkCore;
+using bdFactu.db;
 
-namespace bdFactu.db;
+namespace bdFactu;
 
-public partial class dBfactuContext : DbContext
+public partial class tscFactu : DbContext
 {
     /// <summary>
     /// Each DbSet is a query root; virtual lets a derived context or test double override it. EF
@@ -12,7 +13,7 @@ public partial class dBfactuContext : DbContext
     /// </summary>
     public virtual DbSet<albaranes> albaranes { get; set; }
 
-    public virtual DbSet<albaranesdetalle> albaranesdetalle { get; set; }
+    public virtual DbSet<detallesalbaranes> albaranesdetalle { get; set; }
 
     public virtual DbSet<autorizacionesusuarios> autorizacionesusuarios { get; set; }
 
@@ -44,7 +45,7 @@ public partial class dBfactuContext : DbContext
 
     public virtual DbSet<facturasrecibidas> facturasrecibidas { get; set; }
 
-    public virtual DbSet<facturasrecibidasdetalle> facturasrecibidasdetalle { get; set; }
+    public virtual DbSet<detallesfacturasrecibidas> facturasrecibidasdetalle { get; set; }
 
     public virtual DbSet<facturasrectificativasfacturas> facturasrectificativasfacturas { get; set; }
 
@@ -62,7 +63,7 @@ public partial class dBfactuContext : DbContext
 
     public virtual DbSet<presupuestos> presupuestos { get; set; }
 
-    public virtual DbSet<presupuestosdetalle> presupuestosdetalle { get; set; }
+    public virtual DbSet<detallepresupuesto> presupuestosdetalle { get; set; }
 
     public virtual DbSet<presupuestosnumeroserie> presupuestosnumeroserie { get; set; }
 
@@ -86,7 +87,7 @@ public partial class dBfactuContext : DbContext
 
     public virtual DbSet<vf_ficherosreducidos> vf_ficherosreducidos { get; set; }
 
-    public virtual DbSet<vf_peticionesverifacture> vf_peticionesverifacture { get; set; }
+    public virtual DbSet<peticionesverifactu> vf_peticionesverifacture { get; set; }
 
     public virtual DbSet<vf_peticionesverifactureducidas> vf_peticionesverifactureducidas { get; set; }
 

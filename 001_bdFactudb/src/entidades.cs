@@ -647,7 +647,7 @@ namespace bdFactu.db
         /// Devuelve la lista de clientes que en la actualidad no tienen fecha de baja
         /// </summary>
         /// <param name="bd">objeto de base de datos en el que zapatear</param>
-        public static List<entidades> ObtieneClientesActuales(dalreDex bd) => bd.entidades.Where(x => x.EsCliente && x.FechaBaja == null).ToList();
+        public static List<entidades> ObtieneClientesActuales(tscFactu bd) => bd.entidades.Where(x => x.EsCliente && x.FechaBaja == null).ToList();
 
         /// <summary>
         /// A client is current when it is marked EsCliente and has no FechaBaja. The filter is

@@ -70,6 +70,12 @@ namespace bdFactu.db
         }
 
         /// <summary>
+        /// idEnumeracion under the name 005 reads.
+        /// </summary>
+        [NotMapped]
+        public int ID => idEnumeracion;
+
+        /// <summary>
         /// Campo idGrupoEnumeracion, obligatori(a)o
         /// </summary>
         public int idGrupoEnumeracion

@@ -994,6 +994,7 @@ public class facturas : INotifyPropertyChanged
                 return idSerieFactura;
             }
         }
+        set => idSerieFactura = value ?? 0;
     }
 
     [NotMapped]
@@ -1010,6 +1011,7 @@ public class facturas : INotifyPropertyChanged
                 return idCliente;
             }
         }
+        set => idCliente = value ?? 0;
     }
     [NotMapped]
     public virtual double ImportePendiente
@@ -1242,6 +1244,8 @@ public class facturas : INotifyPropertyChanged
         INCORRECTO = 3,
         COMPLETADO = 10,
         SIN_REGISTROS = 100,
+        Pendiente = PENDIENTE_RESPUESTA,
+        EnviarError = INCORRECTO,
     }//Fin de EstadoVerifactuEnum
 
     public enum TipoDocumentoEnum
@@ -1361,7 +1365,7 @@ public class facturas : INotifyPropertyChanged
     public const string Prod = "https://www2.agenciatributaria.gob.es/wlpl/TIKE-CONT/ValidarQR";
     public const string TestValidate = "https://prewww2.aeat.es/wlpl/TIKE-CONT/ValidarQR";
 
-    public static void GuardandoCambios(lanveDexContext bd, string Aplicacion, bool SuperUsuario = false)
+    public static void GuardandoCambios(tscFactu bd, string Aplicacion, bool SuperUsuario = false)
     {
         return ;
     }

@@ -6,11 +6,6 @@ using System.Runtime.CompilerServices;
 using System.Diagnostics;
 
 namespace bdFactu.db {
-	/// <summary>
-	/// NotMapped on the type tells EF Core to leave the class out of the model it builds by
-	/// convention.
-	/// </summary>
-	[NotMapped]
 	public class facturasrecibidas : INotifyPropertyChanged {
 		/// <summary>
 		/// Hides the backing field in the debugger so only the property is listed.
@@ -89,8 +84,7 @@ namespace bdFactu.db {
 			set {
 				if(_idProveedor!=value) {
 					_idProveedor = value;
-					// Raises the derived idProveedor_Nulable as well, because that property has no
-					// setter of its own to notify.
+					// Raises the derived idProveedor_Nulable as well, which reads this value.
 					OnPropertyChanged(nameof(idProveedor_Nulable));
 					OnPropertyChanged();
 				}
@@ -270,8 +264,8 @@ namespace bdFactu.db {
 
 		/// <summary>
 		/// Reads idProveedor with 0 taken as no supplier: 0 gives null, and any other value,
-		/// negative included, is returned unchanged. It has no setter, so only idProveedor raises
-		/// its change.
+		/// negative included, is returned unchanged. Setting it sets idProveedor (null gives 0),
+		/// which raises its change.
 		/// </summary>
 		[NotMapped]
 		public virtual int? idProveedor_Nulable {
@@ -282,6 +276,7 @@ namespace bdFactu.db {
 					return idProveedor;
 				}
 			}
+			set => idProveedor = value ?? 0;
 		}
 		[DebuggerBrowsable(DebuggerBrowsableState.Never)]
 		private double _TotalFactura;

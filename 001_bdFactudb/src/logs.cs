@@ -71,9 +71,9 @@ namespace bdFactu.db
                 ip = bd.ip,
                 FechaHora =bd.AhoraMySql(),
                 Tipo = Tipo,
-                Usuario = bdFactu.Utilidades.Usuario,
+                Usuario = Utilidades.Usuario,
                 idTimeStamp = DateTime.Now.Ticks,
-                VersionPrograma = bdFactu.Utilidades.VersionPrograma,
+                VersionPrograma = Utilidades.VersionPrograma,
                 SuperUsuario= SuperUsuario,
             };
             // SaveChanges writes every pending change tracked by bd, not only this entry. It must

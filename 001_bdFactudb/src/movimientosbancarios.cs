@@ -1,3 +1,4 @@
+using System;
 using Microsoft.EntityFrameworkCore;
 using System.ComponentModel;
 using System.ComponentModel.DataAnnotations.Schema;
@@ -236,6 +237,7 @@ namespace bdFactu.db
 
                 return (idConciliacion != null ? true : false);
             }
+            set { _Conciliado = value; OnPropertyChanged(bdfactu.ao.Conciliado); }
         }
         [NotMapped]
         public virtual conciliacionesbancarias? ConciliacionActual_TMP

@@ -678,6 +678,7 @@ public class movimientoscaja : INotifyPropertyChanged
             // En caso contrario actúa de manera informativa y lee el estado identificado en Movimientosdecaja
             return idConciliacion != null;
         }
+        set { _Conciliado = value; OnPropertyChanged(nameof(Conciliado)); }
     }
 
     private conciliacionesbancarias _ConciliacionActual_TMP;

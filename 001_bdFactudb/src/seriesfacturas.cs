@@ -99,7 +99,8 @@ namespace bdFactu.db
         {
             AUTOMÁTICA_CON_AÑO=0,
             AUTOMÁTICA_SIN_AÑO=1,
-            EMITIDA_POR_CLIENTE=2
+            EMITIDA_POR_CLIENTE=2,
+            FacturaSimplificada=EMITIDA_POR_CLIENTE
         }
 
         /// <summary>

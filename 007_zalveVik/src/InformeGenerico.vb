@@ -154,7 +154,13 @@ Public Class InformesGenerico
                         xr.ExportToCsv(FicheroDestino)
                 End Select
             Else
-
+                ' Without a destination file the report opens in a preview tab of the group.
+                Dim Visor As New ucVisualizadorInformes
+                Visor.Visualizador.DocumentSource = xr
+                xr.CreateDocument()
+                Dim Panel As New DevExpress.Xpf.Docking.DocumentPanel With {.Caption = Titulo, .Content = Visor, .ClosingBehavior = DevExpress.Xpf.Docking.ClosingBehavior.ImmediatelyRemove}
+                GrupoDocumentos.Items.Add(Panel)
+                dc.Activate(Panel)
             End If
         Catch ex As Exception
             ' Any failure while setting parameters, assigning the data source or exporting ends

@@ -238,7 +238,7 @@ Partial Public MustInherit Class quataLio
                     If ForzarCambioEstado OrElse Not Me.BloqueoActivo Is Nothing Then
                         CambiarEstado(renveVik.EstadosAplicacion.EN_MODIFICACION, renveVik.EstadosAplicacion.EN_MODIFICACION, True)
 
-                        Me.BloqueoActivo = _DelegadoBloqueo.Invoke(Me, False)
+                        If _DelegadoBloqueo IsNot Nothing Then Me.BloqueoActivo = _DelegadoBloqueo.Invoke(Me, False)
                         CompruebaBloqueo()
                         If ForzarCambioEstado Then
                             RaiseEvent EstadoCambiado(renveVik.EstadosAplicacion.EN_MODIFICACION, renveVik.EstadosAplicacion.EN_MODIFICACION)
@@ -280,7 +280,7 @@ Partial Public MustInherit Class quataLio
 
     End Function
 
-    Public ReadOnly Property ContenedorAplicacion() As f
+    Public ReadOnly Property ContenedorAplicacion() As Frm
         Get
             Return _ContenedorAplicacion
         End Get

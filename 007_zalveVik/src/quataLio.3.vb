@@ -137,7 +137,7 @@ Partial Public MustInherit Class quataLio
                             While contenedor IsNot Nothing
                                 If contenedor.GetType Is GetType(DevExpress.Xpf.Core.DXTabItem) Then
                                     Dim pestaña As DXTabItem = contenedor
-                                    If Not pestaña.IsSelected And pestaña.Visibility = Windows.Visibility.Visible Then
+                                    If Not pestaña.IsSelected And pestaña.Visibility = Visibility.Visible Then
                                         pestaña.IsSelected = True
                                     End If
                                     contenedor = contenedor.Parent
@@ -229,7 +229,7 @@ Partial Public MustInherit Class quataLio
     Public Shared Function ActivaPestaña(Dg As DevExpress.Xpf.Docking.DocumentGroup, idPestaña As String) As Boolean
         ' The docking manager is taken from the first group seen and reused afterwards.
         If Comun.dm Is Nothing Then Comun.dm = LayoutItemsHelper.GetDockLayoutManager(Dg)
-        Dim items = CType(Dg, DevExpress.Xpf.Docking.LayoutGroup).Items.Where(Function(p) CType(p, FrameworkElement).Tag Is idPestaña)
+        Dim items = CType(Dg, DevExpress.Xpf.Docking.LayoutGroup).Items.Where(Function(p) Equals(CType(p, FrameworkElement).Tag, idPestaña))
         If items.Count > 0 Then
             Comun.dm.Activate(items(0))
         End If
@@ -284,7 +284,7 @@ Partial Public MustInherit Class quataLio
 
         Catch ex As Exception
             ' Errors are reported and shown here and are not rethrown to the caller.
-            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado(Me, ex)
+            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
             DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
@@ -313,7 +313,7 @@ Partial Public MustInherit Class quataLio
             ' Its handlers see OtrosParametros but not the new container.
             ' ContenedorAplicacionEstablecido comes after it.
             RaiseEvent OtrosParametrosEstablecido()
-            _ContenedorAplicacion = New f(Me)
+            _ContenedorAplicacion = New Frm(Me)
             RaiseEvent ContenedorAplicacionEstablecido()
 
             'Establece la funcion de ayuda
@@ -381,14 +381,14 @@ Partial Public MustInherit Class quataLio
                                         g.RestoreLayoutFromStream(New MemoryStream(ldr.Diseño))
                                     End If
                                 Catch ex As Exception
-                                    If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado(Me, ex)
+                                    If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
                                 End Try
                             Next
 
                         End If
 
                     Catch ex As Exception
-                        If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado(Me, ex)
+                        If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
                     End Try
                 Else
                     ' The layout menu is hidden when there is no layout function or no grid to
@@ -448,7 +448,7 @@ Partial Public MustInherit Class quataLio
                 If ttv IsNot Nothing Then
                     ' For a grid, only its search box gets focus, and only when visible;
                     ' otherwise nothing is focused.
-                    If ttv.SearchControl IsNot Nothing AndAlso ttv.SearchControl.Visibility = Windows.Visibility.Visible Then
+                    If ttv.SearchControl IsNot Nothing AndAlso ttv.SearchControl.Visibility = Visibility.Visible Then
                         ttv.SearchControl.Focus()
                     End If
                 End If

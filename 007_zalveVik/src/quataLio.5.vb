@@ -189,7 +189,7 @@ Partial Public MustInherit Class quataLio
         Catch ex As Exception
             ' Errors go to DelegadoErrorNoControlado when it is set and are always shown in a
             ' message box.
-            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado(Me, ex)
+            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
             DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
 
@@ -411,7 +411,7 @@ Partial Public MustInherit Class quataLio
                         Contexto.EliminaObjeto(tsgc.CurrentItem)
                         tv.CancelRowEdit()
                     Catch ex As Exception
-                        Diagnostics.Debug.WriteLine(ex.Message)
+                        Debug.WriteLine(ex.Message)
                     End Try
                     tv.DeleteRow(tv.FocusedRowHandle)
                     If ErroresValidacion.Count > 0 Then ErroresValidacion.RellenaErrores()

@@ -176,6 +176,21 @@ Partial Public MustInherit Class quataLio
 
             Dim tv = CType(tsgc.View, TableView)
             Try
+                Dim sfd As New Microsoft.Win32.SaveFileDialog With {.Filter = "PDF (*.pdf)|*.pdf|Página web (*.html)|*.html|Texto (*.txt)|*.txt|CSV (*.csv)|*.csv",
+                    .FileName = (tsgc.NombreTablaBase & " Exportacion").Trim}
+                If sfd.ShowDialog Then
+                    Select Case System.IO.Path.GetExtension(sfd.FileName).ToLower
+                        Case ".pdf"
+                            CObj(tv).ExportToPdf(sfd.FileName)
+                        Case ".html"
+                            CObj(tv).ExportToHtml(sfd.FileName)
+                        Case ".txt"
+                            CObj(tv).ExportToText(sfd.FileName)
+                        Case ".csv"
+                            tv.ExportToCsv(sfd.FileName)
+                    End Select
+                    Process.Start(New ProcessStartInfo(sfd.FileName) With {.UseShellExecute = True})
+                End If
             Catch ex As Exception
                 Console.WriteLine(ex.Message)
             End Try

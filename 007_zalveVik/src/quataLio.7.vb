@@ -395,7 +395,7 @@ Partial Public MustInherit Class quataLio
                             Contexto.GuardarCambios()
                         End If
                         RaiseEvent DespuesEliminar(sender)
-                        If GrupoDocumentos IsNot Nothing Then RefrescaAplicaciones(GrupoDocumentos.Parent, Nothing, docpanel.Tag, Tipo_ucControlBusqueda)
+                        If GrupoDocumentos IsNot Nothing Then Comun.RefrescaAplicaciones(GrupoDocumentos.Parent, Nothing, docpanel.Tag, Tipo_ucControlBusqueda)
                         ' This stays False until the line that sets it back to True. An exception
                         ' in between jumps to the outer handler and leaves it False.
                         ValidarControles = False
@@ -421,10 +421,10 @@ Partial Public MustInherit Class quataLio
                             EstableceFocoPrimerControl()
                         Else
                             'Si existe el panel lo cerramos
-                            If docpanel IsNot Nothing AndAlso dm IsNot Nothing Then
+                            If docpanel IsNot Nothing AndAlso Comun.dm IsNot Nothing Then
                                 ' Without permission to create new records, the deleted record's
                                 ' panel is closed instead of resetting the screen.
-                                dm.DockController.RemovePanel(docpanel)
+                                Comun.dm.DockController.RemovePanel(docpanel)
                             End If
                         End If
                         ValidarControles = True

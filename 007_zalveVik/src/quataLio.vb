@@ -13,7 +13,7 @@ Imports zalveVik.Lista
 Partial Public MustInherit Class quataLio
 	Inherits UserControl
 #Region "Miembros Privados"
-	Private _ContenedorAplicacion As f
+	Private _ContenedorAplicacion As Frm
 	Friend DiseñoOriginal() As Byte
 	''' <summary>
 	''' These lists start empty rather than Nothing, so callers can add to them without a null check
@@ -57,7 +57,21 @@ Partial Public MustInherit Class quataLio
 	End Sub
 	Public Property ObjetosSeleccionables As List(Of ObjetoSeleccionable) = New List(Of ObjetoSeleccionable)
 	Public Property ObjetoActual As Object
+	Private _Contexto As ItsContexto
+	''' <summary>
+	''' Al cambiar de contexto se escucha su GuardandoCambios, para refrescar las demás aplicaciones
+	''' tras cualquier guardado.
+	''' </summary>
 	Public Property Contexto As ItsContexto
+		Get
+			Return _Contexto
+		End Get
+		Set(value As ItsContexto)
+			If _Contexto IsNot Nothing Then RemoveHandler _Contexto.GuardandoCambios, AddressOf Contexto_GuardandoCambios
+			_Contexto = value
+			If _Contexto IsNot Nothing Then AddHandler _Contexto.GuardandoCambios, AddressOf Contexto_GuardandoCambios
+		End Set
+	End Property
 	''' <summary>
 	''' This is a public field rather than a property, so assigning it directly never raises
 	''' EstadoCambiado.

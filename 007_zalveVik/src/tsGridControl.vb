@@ -562,6 +562,68 @@ Public Class tsGridControl
 
 #End Region
 
+#Region "Propiedades de XAML"
+    ''' <summary>
+    ''' Texto del panel de búsqueda, enlazable.
+    ''' </summary>
+    Public Shared ReadOnly BusquedaTextoProperty As DependencyProperty = DependencyProperty.Register("BusquedaTexto", GetType(String), GetType(tsGridControl),
+        New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, Sub(d, e) If CType(d, tsGridControl).View IsNot Nothing Then CType(d, tsGridControl).View.SearchString = e.NewValue))
+    Public Property BusquedaTexto As String
+        Get
+            Return GetValue(BusquedaTextoProperty)
+        End Get
+        Set(value As String)
+            SetValue(BusquedaTextoProperty, value)
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Muestra el panel de agrupación de la vista.
+    ''' </summary>
+    Public Property TienePanelAgrupacion As Boolean
+        Get
+            Return TypeOf View Is TableView AndAlso CType(View, TableView).ShowGroupPanel
+        End Get
+        Set(value As Boolean)
+            If TypeOf View Is TableView Then CType(View, TableView).ShowGroupPanel = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Muestra la fila de totales de la vista.
+    ''' </summary>
+    Public Property TieneTotales As Boolean
+        Get
+            Return TypeOf View Is TableView AndAlso CType(View, TableView).ShowTotalSummary
+        End Get
+        Set(value As Boolean)
+            If TypeOf View Is TableView Then CType(View, TableView).ShowTotalSummary = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Marca adjunta de una vista paginada.
+    ''' </summary>
+    Public Shared ReadOnly TienePaginadorProperty As DependencyProperty = DependencyProperty.RegisterAttached("TienePaginador", GetType(Boolean), GetType(tsGridControl))
+    Public Shared Function GetTienePaginador(d As DependencyObject) As Boolean
+        Return d.GetValue(TienePaginadorProperty)
+    End Function
+    Public Shared Sub SetTienePaginador(d As DependencyObject, value As Boolean)
+        d.SetValue(TienePaginadorProperty, value)
+    End Sub
+
+    ''' <summary>
+    ''' Marca adjunta de la columna con la fecha de vencimiento.
+    ''' </summary>
+    Public Shared ReadOnly esFechaVencimientoProperty As DependencyProperty = DependencyProperty.RegisterAttached("esFechaVencimiento", GetType(Boolean), GetType(tsGridControl))
+    Public Shared Function GetesFechaVencimiento(d As DependencyObject) As Boolean
+        Return d.GetValue(esFechaVencimientoProperty)
+    End Function
+    Public Shared Sub SetesFechaVencimiento(d As DependencyObject, value As Boolean)
+        d.SetValue(esFechaVencimientoProperty, value)
+    End Sub
+#End Region
+
 #Region "Implementaciones Sobrescribibles"
 
 #End Region

@@ -19,6 +19,7 @@ Public Class ucVisualizadorInformes
 End Class
 
 Public Class ucVisualizadorInformesa
+    Inherits ucVisualizadorInformes
 
     Public Sub New()
         InitializeComponent()

@@ -3,8 +3,16 @@ Imports DevExpress.Xpf.Grid
 Imports System.Windows
 
 Public Class ucListado
+    ''' <summary>
+    ''' Muestra los datos, de sólo lectura, en una pestaña nueva del grupo.
+    ''' </summary>
     Public Shared Sub MuestraListado(ByVal Datos As Object, ByVal Titulo As String, ByVal dg As DocumentGroup)
-
+        Dim Listado As New ucListado With {._Titulo = Titulo, ._Datos = Datos}
+        Listado.gc.AutoGenerateColumns = AutoGenerateColumnsMode.AddNew
+        Listado.gc.ItemsSource = Datos
+        Dim Panel As New DocumentPanel With {.Caption = Titulo, .Content = Listado, .ClosingBehavior = ClosingBehavior.ImmediatelyRemove}
+        dg.Items.Add(Panel)
+        LayoutItemsHelper.GetDockLayoutManager(dg).Activate(Panel)
     End Sub
 
     Private _Titulo As String

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System;
  
-namespace bdlanveDex.dbcontext
+namespace bdFactu.dbcontext
 {
     public class Conexion
     {

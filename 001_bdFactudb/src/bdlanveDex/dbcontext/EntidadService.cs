@@ -1,7 +1,7 @@
 using bdFactu.db;
 using Microsoft.EntityFrameworkCore;
 
-namespace bdlanveDex.dbcontext
+namespace bdFactu.dbcontext
 {
     public class EntidadService
     {

@@ -1,0 +1,69 @@
+Imports bdFactu
+Imports bdFactu.db
+Imports rennoNo8.Extensiones
+
+''' <summary>
+''' The DbContext extensions of rennoNo8 on the program's context (tscFactu on the database that
+''' LANVEDEX_CONEXION names, with the reference rows of 001's SQL).
+''' </summary>
+Public Class TscFactuTests
+
+    Private Class CodigoDescripcion
+        Public Property Codigo As String
+        Public Property Descripcion As String
+    End Class
+
+    <Fact>
+    Public Sub AhoraMySql_e_IP_del_servidor()
+        Using bd = tscFactu.NuevoContexto()
+            Assert.InRange(bd.AhoraMySql(), Now.AddMinutes(-1), Now.AddMinutes(1))
+            Dim ip = rennoNo8.DatabaseHelper.ObtieneIPMysql(bd)
+            Assert.NotEqual("** desconocida **", ip)
+            Assert.DoesNotContain(":", ip)
+            Assert.Equal(ip, bd.ip)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Query_Longitud_y_Unicidad_por_nombre_de_tabla()
+        Using bd = tscFactu.NuevoContexto()
+            Dim paises = bd.Query("bdFactu.db.enumeraciones").Cast(Of enumeraciones).Where(Function(x) x.Codigo = "PAIS.ES").ToList
+            Assert.Equal("ESPAÑA", Assert.Single(paises).Descripcion)
+            Assert.Equal(20, bd.ObtieneMaximaLongitudCampo("bdFactu.db", "empresas", "CIF"))
+            Assert.Equal(-1, bd.ObtieneMaximaLongitudCampo("bdFactu.db", "empresas", "idLogo1Navigation.Fichero"))
+            Assert.Throws(Of Exception)(Function() bd.ObtieneMaximaLongitudCampo("bdFactu.db", "noexiste", "CIF"))
+            Assert.False(bd.CompruebaRegistroUnico(False, "bdFactu.db", "enumeraciones", "Codigo", "PAIS.ES", Nothing))
+            Assert.True(bd.CompruebaRegistroUnico(False, "bdFactu.db", "enumeraciones", "Codigo", "PAIS.XX", Nothing))
+            Assert.True(bd.CompruebaRegistroUnico(True, "bdFactu.db", "enumeraciones", "Codigo", "PAIS.ES", paises(0)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExecSQL_rellena_las_propiedades_por_columna()
+        Using bd = tscFactu.NuevoContexto()
+            Dim filas = bd.ExecSQL(Of CodigoDescripcion)("select Codigo, Descripcion from enumeraciones where Codigo like 'PAIS.%' order by Codigo")
+            Assert.Contains(filas, Function(x) x.Codigo = "PAIS.ES" AndAlso x.Descripcion = "ESPAÑA")
+            Assert.Empty(bd.ExecSQL(Of CodigoDescripcion)("select Codigo, Descripcion from enumeraciones where 1 = 0"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GetDbContext_Clonar_y_CopiarPropiedadesDe()
+        Using bd = tscFactu.NuevoContexto()
+            Assert.Same(bd, bd.fiestas.GetDbContext())
+            Dim f As New fiestas With {.Descripcion = "FIESTA LOCAL", .Fecha = New DateOnly(2025, 8, 15)}
+            bd.fiestas.Add(f)
+            bd.GuardarCambios()
+            Using otro = tscFactu.NuevoContexto()
+                Dim leida = otro.fiestas.Single(Function(x) x.idFiesta = f.idFiesta)
+                Dim copia = leida.Clonar()
+                Assert.NotSame(leida, copia)
+                Assert.Equal((f.idFiesta, "FIESTA LOCAL", f.Fecha), (copia.idFiesta, copia.Descripcion, copia.Fecha))
+                Dim destino As New fiestas
+                destino.CopiarPropiedadesDe(leida)
+                Assert.Equal((f.idFiesta, "FIESTA LOCAL", f.Fecha), (destino.idFiesta, destino.Descripcion, destino.Fecha))
+            End Using
+        End Using
+    End Sub
+
+End Class
