@@ -48,15 +48,15 @@ Public Class Comando
                 If t IsNot Nothing Then
                     Dim s As String = renveVik.Utilidades.Ttagi(cm, "SUB").Replace("AbrirTsAplicacion", "AbrirAplicacion")
                     Dim par As String = renveVik.Utilidades.Ttagi(cm, "PAR")
-                    ' Methods with parameters get the command text twice, preceded by the PAR
-                    ' value when one is given.
+                    ' Methods with parameters get the start window and the command text,
+                    ' preceded by the PAR value when one is given (as ucProcesos calls them).
                     If t.GetMethod(s).GetParameters().Count = 0 Then
                         t.GetMethod(s).Invoke(Nothing, Nothing)
                     Else
                         If par = "" Then
-                            t.GetMethod(s).Invoke(Nothing, New Object() {pc.ComandoAEjecutar, cm})
+                            t.GetMethod(s).Invoke(Nothing, New Object() {pc.VentanaInicio, cm})
                         Else
-                            t.GetMethod(s).Invoke(Nothing, New Object() {par, pc.ComandoAEjecutar, cm})
+                            t.GetMethod(s).Invoke(Nothing, New Object() {par, pc.VentanaInicio, cm})
                         End If
                     End If
                 End If

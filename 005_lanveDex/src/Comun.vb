@@ -9,6 +9,8 @@ Imports System.Windows
 Imports System.Windows.Media
 Imports DevExpress.Xpf.Docking.VisualElements
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
+Imports Permisos = renveVik.Permisos
 
 Public Class Comun
     ''' <summary>
@@ -97,7 +99,7 @@ Public Class Comun
                     Per.Otros = auo.First.OtrosPermisos
                     Per.Modificar = auo.First.PermitirModificaciones
                     Per.Impresion = auo.First.PermitirImpresiones
-                    Per.Exportar = auo.First.PermitirImpresiones
+                    Per.Exportar = auo.First.PermitirExportar
                 End If
             Else
                 Per.Consultar = auu.First.PermitirConsultas
@@ -162,7 +164,7 @@ Public Class Comun
                         Per.Otros = auo.First.OtrosPermisos
                         Per.Modificar = auo.First.PermitirModificaciones
                         Per.Impresion = auo.First.PermitirImpresiones
-                        Per.Exportar = auo.First.PermitirImpresiones
+                        Per.Exportar = auo.First.PermitirExportar
                     End If
                 Else
                     Per.Consultar = auu.First.PermitirConsultas
@@ -306,9 +308,9 @@ Public Class Comun
             Dim cc As cuentascorreo = (From c In bd.cuentascorreo Where c.Codigo = "M3SOFT").First
 
             If FicheroImagen Is Nothing Then
-                correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, cc, "soporte@soporte.example", "", "", Nothing, "", Nothing, "ERRORES", Nothing)
+                db.correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, cc, "soporte@soporte.example", "", "", Nothing, "", Nothing, "ERRORES", Nothing)
             Else
-                correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, cc, "soporte@soporte.example", "", "", FicheroImagen, "captura.jpg", Nothing, "ERRORES", Nothing)
+                db.correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, cc, "soporte@soporte.example", "", "", FicheroImagen, "captura.jpg", Nothing, "ERRORES", Nothing)
 
             End If
         Catch ex3 As Exception

@@ -40,7 +40,7 @@ Public Class Informes
             xrReport.DataSource = Datasource
             Dim Pdf() As Byte = GuardaInformeEnPdf(xrReport)
             Dim pdfview As New zalveVik.ucPDFViewer(New System.IO.MemoryStream(Pdf), dg, Titulo)
-
+            Return Pdf
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
         End Try
@@ -61,6 +61,7 @@ Public Class Informes
             Using Writer = New System.IO.StreamWriter(New System.IO.MemoryStream())
                 Writer.Write(Str)
                 Writer.Flush()
+                Writer.BaseStream.Position = 0
 
                 xrReport = DevExpress.XtraReports.UI.XtraReport.FromStream(Writer.BaseStream, True)
             End Using

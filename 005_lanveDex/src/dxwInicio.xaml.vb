@@ -61,7 +61,7 @@ Public Class dxwInicio
 
     End Sub ' GeneraGruposNavegavcion
 
-    Public Sub GeneraElementosNavegacion(ByRef nbg As AccordionItem, mi As menus)
+    Public Sub GeneraElementosNavegacion(ByRef nbg As AccordionItem, mi As db.menus)
         ' Opciones
         With PanelNavegacion
             Dim lr = (From m In bd.menus Where m.idMenuPadre = mi.idMenus And m.MostrarEnPanel = True Order By m.Orden Select m).ToList

@@ -1,6 +1,8 @@
 Imports System.Linq.Dynamic.Core
 Imports bdFactu
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
+Imports Permisos = renveVik.Permisos
 Imports DevExpress.Xpf.Bars
 Imports DevExpress.Xpf.Editors
 Imports DevExpress.Xpf.Editors.Validation

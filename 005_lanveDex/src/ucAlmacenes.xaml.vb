@@ -1,5 +1,6 @@
 Imports bdFactu
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
 Imports renveVik
 Imports zalveVik
 

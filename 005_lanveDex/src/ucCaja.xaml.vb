@@ -1,6 +1,7 @@
 Imports System.Windows
 Imports bdFactu
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports DevExpress.Xpf.Bars
 Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Docking
@@ -187,6 +188,7 @@ Public Class ucCaja
                 Case "referenciadocumento"
                     Select Case md.Tipo
                         Case TipoMovimientoEnum.Venta
+                            FuncionesDinamicas.AbrirAP(New ucFacturaEmitida(md.idFactura), Me.OtrosParametros)
                         Case TipoMovimientoEnum.CompraGasto
                             FuncionesDinamicas.AbrirAP(New ucFacturaRecibida(md.idFacturaRecibida), Me.OtrosParametros)
                     End Select

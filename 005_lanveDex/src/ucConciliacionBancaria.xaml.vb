@@ -7,6 +7,7 @@ Imports DevExpress.Xpf.Editors
 Imports renveVik
 Imports DevExpress.Xpf.Core
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports zalveVik
 Imports DevExpress.Spreadsheet
 Imports Microsoft.EntityFrameworkCore
@@ -179,7 +180,7 @@ Public Class ucConciliacionBancaria
             Select Case prop.NombreCampo.ToLower
                 ' The reload reads FechaInicio, FechaFin and idCaja from the record, so it only
                 ' reflects these fields once they have been written there.
-                Case "año", "mes", "idcaja"
+                Case "anno", "mes", "idcaja"
                     ObtieneExtractosYApuntes(ap)
             End Select
         End If
@@ -395,7 +396,7 @@ Public Class ucConciliacionBancaria
                 Me.ErroresValidacion.EliminaError($"validando-{prop.NombreCampo}")
                 Dim ap As bdFactu.db.conciliacionesbancarias = Me.DataContext
                 Select Case prop.NombreCampo.ToLower
-                    Case "año"
+                    Case "anno"
                         If Not e.Value Is Nothing Then
                             Dim año As Integer = CInt(e.Value)
                             ' Years from 2019 to 2100 inclusive are accepted, and an empty value
@@ -453,7 +454,7 @@ Public Class ucConciliacionBancaria
         Dim err As New Hashtable
         'Comprobamos si coincide la suma de movimientos bancarios y apuntes
         If Math.Round(aw.TotalMovimientosCaja, 2, MidpointRounding.AwayFromZero) <> Math.Round(aw.TotalMovimientosBancarios, 2, MidpointRounding.AwayFromZero) Then
-            If DXMessageBox.Show("La suma de los movimientos de caja no coincide con la de los extractos bancarios. ¿Desea continuar?", "Atención", Windows.MessageBoxButton.YesNo) = Windows.MessageBoxResult.No Then
+            If DXMessageBox.Show("La suma de los movimientos de caja no coincide con la de los extractos bancarios. ¿Desea continuar?", "Atención", System.Windows.MessageBoxButton.YesNo) = System.Windows.MessageBoxResult.No Then
                 err.Add("Almacenar-SUMA", "La suma de los movimientos de caja debe coincidir con la de los extractos bancarios")
             End If
         End If

@@ -2,6 +2,7 @@ Imports DevExpress.Xpf.Bars
 Imports DevExpress.Xpf.Grid
 Imports renveVik
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports bdFactu
 Imports System.Windows
 Imports zalveVik
@@ -35,7 +36,7 @@ Public Class ucConciliacionBancariaant
 
 
         ' Only cajas of the current company without FechaBaja and with Tipo 1 are offered.
-        Dim ds = From x In bd.cajas Where x.idEmpresa = EmpresaActual.idEmpresa AndAlso x.FechaBaja.HasValue = False AndAlso x.Tipo = 1 Order By x.Descripcion
+        Dim ds = From x In bd.cajas Where x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa AndAlso x.FechaBaja.HasValue = False AndAlso x.Tipo = 1 Order By x.Descripcion
         cbCajas.ItemsSource = ds.ToList
 
 

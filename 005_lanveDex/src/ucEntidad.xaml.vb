@@ -8,6 +8,7 @@ Imports Microsoft.Win32
 Imports System.Windows
 Imports System.Data
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports DevExpress.Xpf.Grid
 Imports DevExpress.Xpf.Grid.TreeList
 Imports DevExpress.Xpf.Core
@@ -260,7 +261,7 @@ Partial Public Class ucEntidad
                                     'Comprobación
                                     If miv.Length = 24 Then
                                         'Se comprueba el dígito de control bancario y los dígitos del IBAN
-                                        Dim DigitoControlIban As String = Bancos.Genericas.CalcularDigitoControlBancario(miv.Substring(4, 4), miv.Substring(8, 4), miv.Substring(14, 10))
+                                        Dim DigitoControlIban As String = renveVik.Bancos.Genericas.CalcularDigitoControlBancario(miv.Substring(4, 4), miv.Substring(8, 4), miv.Substring(14, 10))
                                         ' The 24-character form is read as ES + 2 check digits
                                         ' (0-3), bank (4-7), branch (8-11), account control digits
                                         ' (12-13) and account (14-23). The control digits
@@ -269,7 +270,7 @@ Partial Public Class ucEntidad
                                         If DigitoControlIban <> miv.Substring(12, 2) Then
                                             Throw New Exception("El dígito de control bancario es erroneo.")
                                         End If
-                                        Dim IbanCalculado As String = Bancos.Genericas.CalcularIBAN(miv.Substring(0, 2), miv.Substring(4, 4), miv.Substring(8, 4), miv.Substring(12, 2), miv.Substring(14, 10))
+                                        Dim IbanCalculado As String = renveVik.Bancos.Genericas.CalcularIBAN(miv.Substring(0, 2), miv.Substring(4, 4), miv.Substring(8, 4), miv.Substring(12, 2), miv.Substring(14, 10))
                                         ' The IBAN is rebuilt from country, bank, branch, control
                                         ' digits and account, and only its check digits (positions
                                         ' 2-3) are compared with the ones typed.
@@ -279,7 +280,7 @@ Partial Public Class ucEntidad
                                     Else
                                         If miv.Length = 20 Then
                                             'Se sabe el digito bancario , se calcula el IBAN
-                                            Dim DigitoControl As String = Bancos.Genericas.CalcularDigitoControlBancario(miv.Substring(0, 4), miv.Substring(4, 4), miv.Substring(10, 10))
+                                            Dim DigitoControl As String = renveVik.Bancos.Genericas.CalcularDigitoControlBancario(miv.Substring(0, 4), miv.Substring(4, 4), miv.Substring(10, 10))
                                             'Tengo el digito de control me lo han suministrado?
                                             If DigitoControl <> miv.Substring(8, 2) Then
                                                 Throw New Exception("El dígito de control bancario es erroneo.")
@@ -288,7 +289,7 @@ Partial Public Class ucEntidad
                                                 ' IBAN with country "ES". The stored value then
                                                 ' becomes 24 characters long and passes the first
                                                 ' branch the next time it is validated.
-                                                Dim Iban As String = Bancos.Genericas.CalcularIBAN("ES", miv.Substring(0, 4), miv.Substring(4, 4), miv.Substring(8, 2), miv.Substring(10, 10))
+                                                Dim Iban As String = renveVik.Bancos.Genericas.CalcularIBAN("ES", miv.Substring(0, 4), miv.Substring(4, 4), miv.Substring(8, 2), miv.Substring(10, 10))
                                                 Registro.IBAN = Iban
                                                 ' Tells the caller that the bound value was
                                                 ' replaced, not just accepted.
@@ -352,7 +353,7 @@ Partial Public Class ucEntidad
             Case "numerofactura"
                 Dim RegistroFactura As facturas = DirectCast(gcFacturasEmitidas.CurrentItem, facturas)
                 Dim idFactura As Integer = RegistroFactura.idFactura
-                Exit Select
+                AbrirAP(New ucFacturaEmitida(idFactura), OtrosParametros)
             Case "idfactura"
                 Dim RegistroFactura As facturasrecibidas = DirectCast(gcFacturasRecibidas.CurrentItem, facturasrecibidas)
                 Dim idFactura As Integer = RegistroFactura.idFactura
@@ -528,10 +529,11 @@ Partial Public Class ucEntidad
                             ' error.
                             Dim uscfrom As cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
 
-                            Dim dicAdjuntos As Dictionary(Of String, Byte()) = Nothing
+                            Dim dicAdjuntos As New Dictionary(Of String, Byte())
 
                             For Each d As facturas In ListaFacturasSeleccionadas
                                 DXSplashScreen.SetState($"Generando archivos de la factura {d.NumeroFactura}, por favor espere ...")
+                                dicAdjuntos.Add($"Factura {d.NumeroFacturaSinSignos}.pdf", PdfFactura(d))
                             Next
                             DXSplashScreen.SetState("Comprimiendo Archivos, por favor espere ...")
                             Dim ficherozip As Byte() = zip.ComprimirArchivos(dicAdjuntos)
@@ -657,9 +659,10 @@ Partial Public Class ucEntidad
                         DXSplashScreen.Show(Of zalveVik.SplashScreenJalberen)()
                         DXSplashScreen.SetState("Generando PDF, por favor espere ...")
 
-                        Dim dicfac As Dictionary(Of String, Byte()) = Nothing
+                        Dim dicfac As New Dictionary(Of String, Byte())
                         For Each fac As facturas In ListaFacturasSeleccionadas
                             DXSplashScreen.SetState($"Generando archivos de la factura {fac.NumeroFactura}, por favor espere ...")
+                            dicfac.Add(fac.NumeroFacturaSinSignos, PdfFactura(fac))
                         Next
 
                         Dim lpdf As Byte()() = dicfac.Select(Function(x) x.Value).ToArray
@@ -680,6 +683,14 @@ Partial Public Class ucEntidad
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' PDF of one issued invoice with the template action 5 uses: FACEMI with VAT, NOTENT without.
+    ''' </summary>
+    Private Function PdfFactura(r As facturas) As Byte()
+        Dim Codigo As String = If(r.PorcentajeIVA1.GetValueOrDefault > 0, "FACEMI", "NOTENT")
+        Return Informes.GuardaInformeEnPdf(bd, bd.plantillas.First(Function(x) x.Codigo = Codigo).idPlantilla, New List(Of facturas) From {r})
+    End Function
 
     Private Function InsertaLogoEnXLSX(ms As MemoryStream, Formato As DevExpress.Spreadsheet.DocumentFormat) As Byte()
         ' The grid export leaves the stream positioned at its end, so it is rewound before

@@ -19,7 +19,7 @@ Public Class ucEntidades
     Private bd As bdFactu.tscFactu
 
     Private _CamposBusquedaNumericos As String() = {"idEntidad"}
-    Private _CamposBusquedaAlfabeticos As String() = {"RazonSocial", "NIF", "Telefono1", "Telefono2", "Email"}
+    Private _CamposBusquedaAlfabeticos As String() = {"RazonSocial", "DocumentoIdentidad", "Telefono1", "Telefono2", "Email"}
 
     Public Overrides Sub EstableceDataContextSecundarios(Optional Background As Boolean = False)
         Return
@@ -138,7 +138,7 @@ Public Class ucEntidades
         Return Resultado
     End Function
 
-    Private Sub BtBuscar_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub BtBuscar_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         ObtieneEntidadesAsync(bd, False)
     End Sub
 
@@ -176,13 +176,13 @@ Public Class ucEntidades
         End Try
     End Sub
 
-    Private Sub ucEntidades_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
+    Private Sub ucEntidades_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         teBusqueda.SelectAll()
     End Sub
 
-    Private Sub gc_KeyDown(sender As Object, e As Windows.Input.KeyEventArgs) Handles gc.KeyDown
+    Private Sub gc_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles gc.KeyDown
         Select Case e.Key
-            Case Windows.Input.Key.Enter, Windows.Input.Key.Space
+            Case System.Windows.Input.Key.Enter, System.Windows.Input.Key.Space
                 ' ap_Enlazar casts CurrentItem and reads its idEntidad, so it is only called while
                 ' a row is selected.
                 If gc.CurrentItem IsNot Nothing Then ap_Enlazar(Nothing, True)

@@ -7,10 +7,12 @@ Imports renveVik.Bancos
 Imports renveVik.Extensiones
 Imports zalveVik
 Imports zalveVik.Utilidades
+Imports zalveVik.Utilidades.Varias
 Imports bdFactu
 Imports System.IO
 Imports Microsoft.Win32
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports Microsoft.EntityFrameworkCore
 Imports System.Linq.Dynamic.Core
 
@@ -162,7 +164,7 @@ Public Class ucExtractosBancarios
 
     End Sub
 
-    Private Sub BtBuscar_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub BtBuscar_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         ObtieneExtractosAsync(bd, False)
     End Sub
 

@@ -1,6 +1,7 @@
 Imports AutoUpdaterDotNET
 Imports bdfactu
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
 Imports DevExpress.Xpf.Core.Native
 Imports DevExpress.XtraPrinting.Native
 Imports renveVik

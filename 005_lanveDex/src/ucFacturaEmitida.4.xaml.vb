@@ -149,8 +149,8 @@ Partial Public Class ucFacturaEmitida
             End If
 
             Dim ld As db.detallesfacturas = gcDetalle.CurrentItem
-            ' The dialog was given lProductos, so its Codigo is looked up in that same list.
-            Dim lp = lProductos.First(Function(X) X.idProducto = dp.Codigo)
+            ' The dialog was given lProductos, so its idProducto is looked up in that same list.
+            Dim lp = lProductos.First(Function(X) X.idProducto = dp.idProducto)
 
             ld.idProducto = lp.idProducto
 

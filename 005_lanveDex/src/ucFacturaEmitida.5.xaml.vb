@@ -1,5 +1,6 @@
 Imports bdFactu
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
 Imports bdFactu.dbcontext
 Imports DevExpress.Xpf.Bars
 Imports DevExpress.Xpf.Core
@@ -88,9 +89,9 @@ Partial Public Class ucFacturaEmitida
         Refrescar = False 'Utilizamos varios contextos en esta función.
         'Estamos editando una factura. SI el estado del registro verifactu es rechazado o aceptado con errores, ofrecemos generar uno nuevo
         If Me.Estado = EstadosAplicacion.Editado Then
-            Dim cxFac = dalreDex.NuevoContexto("", True, False, True, "FACTURAS")
+            Dim cxFac = tscFactu.NuevoContexto("", True, False, True, "FACTURAS")
             If Me.Estado = EstadosAplicacion.Editado Then 'Solo si estamos EDITANDO, NO SI ESTAMOS INSERTANDO datos o borrando datos
-                Dim facanterior As facturas = bd.facturas.First(Function(x) x.idFactura = ra.idFactura)
+                Dim facanterior As facturas = cxFac.facturas.First(Function(x) x.idFactura = ra.idFactura)
                 ' Once the last Verifactu record exists and its Estado is not 3, base, VAT
                 ' amounts, identity, name, date and number become read-only.
                 If facanterior.UltimoRegistroVerifactu IsNot Nothing AndAlso facanterior.UltimoRegistroVerifactu.Estado <> 3 Then

@@ -56,7 +56,6 @@ Partial Public Class ucFacturaEmitida
                 ra.CodigoPostal = e2.CodigoPostal
                 ra.CodigoMunicipio = e2.CodigoMunicipio
                 ra.Direccion = e2.Direccion
-                ra.Observaciones = "pruebas"
             End If
         End If
     End Sub

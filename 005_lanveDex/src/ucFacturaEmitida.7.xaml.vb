@@ -139,7 +139,7 @@ Partial Public Class ucFacturaEmitida
                     If recEditor.Document.GetText(recEditor.Document.Range).Trim = "" Then
                         det.DetalleRTF = Nothing
                     Else
-                        det.DetalleRTF = recEditor.SaveDocument(DocumentFormat.Rtf)
+                        det.DetalleRTF = recEditor.SaveDocument(DevExpress.XtraRichEdit.DocumentFormat.Rtf)
                     End If
                     ' This flag is set on every accepted edit, including when the text is cleared.
                     det.DetalleRTFModificado = True

@@ -4,11 +4,13 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports bdFactu.dbcontext
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Grid
 Imports renveVik
 Imports renveVik.Extensiones
 Imports zalveVik
+Imports Microsoft.EntityFrameworkCore
 
 ''' <summary>
 ''' Screen for one received invoice with three modes: new, an existing invoice loaded by _idFactura,
@@ -258,7 +260,7 @@ Public Class ucFacturaRecibida
     ''' </summary>
     Private Sub BiBuscarProducto_Click(sender As Object, e As RoutedEventArgs)
         If tvDetalle.ActiveEditor Is Nothing Then
-            Dispatcher.BeginInvoke(Sub() tvDetalle.ShowEditor(False), System.Windows.Threading.DispatcherPriority.Render)
+            Dispatcher.BeginInvoke(New Action(Sub() tvDetalle.ShowEditor(False)), System.Windows.Threading.DispatcherPriority.Render)
         End If
         Dim dx As New dxwProductos(lProductos, False)
         If dx.ShowDialog Then

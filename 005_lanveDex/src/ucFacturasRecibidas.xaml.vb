@@ -1,5 +1,6 @@
 Imports bdFactu
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports DevExpress.DataProcessing
 Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Grid
@@ -149,7 +150,7 @@ again:
             If TextoBusqueda <> "" Then
                 Dim ExprBusqueda As String
                 Dim CamposExactos() As String = {"idFactura"}
-                Dim CamposBusqueda() As String = {"idProveedorNavigation.RazonSocial", "idProveedorNavigation.NIF", "NumeroFactura"}
+                Dim CamposBusqueda() As String = {"idProveedorNavigation.RazonSocial", "idProveedorNavigation.DocumentoIdentidad", "NumeroFactura"}
                 ' The invoice number must match exactly. The other fields are combined with "and".
                 ' The result is a Dynamic LINQ string applied on the next line.
                 ExprBusqueda = zalveVik.Utilidades.Varias.GeneraExpresionBusqueda(TextoBusqueda, CamposExactos, CamposBusqueda, Nothing, Nothing, "and")

@@ -1,6 +1,7 @@
 Imports System.Windows.Controls
 Imports bdFactu
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports renveVik
 Imports zalveVik
 

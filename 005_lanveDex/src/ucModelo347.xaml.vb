@@ -6,11 +6,14 @@ Imports System.IO
 Imports System.Windows
 Imports bdFactu
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
+Imports Permisos = renveVik.Permisos
 Imports bdFactu.dbcontext
 Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Editors
 Imports renveVik
 Imports zalveVik.Utilidades
+Imports zalveVik.Utilidades.Varias
 Imports renveVik.Extensiones.StringExtensions
 Imports Microsoft.EntityFrameworkCore
 Imports System.Net.Mail
@@ -127,7 +130,7 @@ Public Class ucModelo347
 
     End Sub
 
-    Private Sub BtBuscar_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub BtBuscar_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         Obtiene347Async(bd, False)
     End Sub
 

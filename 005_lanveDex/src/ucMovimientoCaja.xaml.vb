@@ -1,6 +1,7 @@
 Imports Microsoft.EntityFrameworkCore
 Imports bdFactu
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports renveVik
 Imports renveVik.Extensiones
 Imports zalveVik
@@ -190,7 +191,7 @@ Public Class ucMovimientoCaja
 	End Sub
 
 	Private Sub HlFacturaEmitida_Click(sender As Object, e As RoutedEventArgs)
-
+		FuncionesDinamicas.AbrirAP(New ucFacturaEmitida(ra.idFactura), OtrosParametros)
 	End Sub
 
 	Private Sub ucMovimientoCaja_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
@@ -246,6 +247,20 @@ Public Class ucMovimientoCaja
 
 				FuncionesDinamicas.AbrirAP(ap, OtrosParametros)
 		End Select
+	End Sub
+
+	''' <summary>
+	''' Prints the two templates EstableceDCPrincipal offers: the closing report of a closing, the
+	''' RECIBO template of a receipt.
+	''' </summary>
+	Private Sub ap_ImprimirPlantilla(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idPlantilla As Integer, Previsualizar As Boolean) Handles Me.ImprimirPlantilla
+		Dim l As New List(Of movimientoscaja) From {ra}
+		If ra.Tipo = TipoMovimientoEnum.CierreCaja Then
+			Informes.ImprimeInforme(New xrCierreCaja, False, 1, bd.AhoraMySql, l)
+		Else
+			Dim p = bd.plantillas.AsNoTracking.Where(Function(x) x.Codigo = "RECIBO").Select(Function(x) x.idFicheroNavigation.Fichero).FirstOrDefault
+			If p IsNot Nothing Then Informes.ImprimirPlantilla(bd, p, l, False, 1)
+		End If
 	End Sub
 
 	Private Sub hlConciliacion_Click(sender As Object, e As RoutedEventArgs)

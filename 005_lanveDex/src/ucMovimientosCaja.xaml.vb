@@ -13,8 +13,8 @@ Imports rennoNo8.Extensiones
 Partial Public Class ucMovimientosCaja
 
     Dim bd As bdFactu.tscFactu
-    Private _CamposBusquedaNumericos() As String = {"idAlbaranEntrega", "idMovimiento", "Importe"}
-    Private _CamposBusquedaAlfabeticos() As String = {"movimientos.entidades.RazonSocial", "movimientos.entidades.NIF", "movimientos.NumeroFactura", "movimientosrecibidas.entidades.RazonSocial", "movimientosrecibidas.entidades.NIF", "movimientosrecibidas.NumeroFactura"}
+    Private _CamposBusquedaNumericos() As String = {"idMovimiento", "Importe"}
+    Private _CamposBusquedaAlfabeticos() As String = {"idFacturaNavigation.idClienteNavigation.RazonSocial", "idFacturaNavigation.idClienteNavigation.DocumentoIdentidad", "idFacturaNavigation.NumeroFactura", "idFacturaRecibidaNavigation.idProveedorNavigation.RazonSocial", "idFacturaRecibidaNavigation.idProveedorNavigation.DocumentoIdentidad", "idFacturaRecibidaNavigation.NumeroFactura"}
 
 #Region "Funciones Generales usercontrol"
     Public Overrides Sub Cargado()
@@ -112,6 +112,7 @@ Partial Public Class ucMovimientosCaja
                 Dim idFac As Integer
                 If r.idFactura IsNot Nothing Then
                     idFac = r.idFactura
+                    FuncionesDinamicas.AbrirAP(New ucFacturaEmitida(idFac), OtrosParametros)
                 Else
                     idFac = r.idFacturaRecibida
                     FuncionesDinamicas.AbrirAP(New ucFacturaRecibida(idFac), OtrosParametros)

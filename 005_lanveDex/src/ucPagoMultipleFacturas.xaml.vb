@@ -10,6 +10,7 @@ Imports renveVik
 Imports zalveVik
 Imports bdFactu
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports bdFactu.dbcontext
 Imports GalvoLia
 Imports lanveDex.Informes

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports bdFactu
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports bdFactu.dbcontext
 Imports DevExpress.Data.Filtering
 Imports DevExpress.Xpf.Core
@@ -8,6 +9,7 @@ Imports DevExpress.Xpf.Grid
 Imports Microsoft.Win32
 Imports renveVik
 Imports zalveVik
+Imports Microsoft.EntityFrameworkCore
 
 Partial Public Class ucPeticionesVerifactu
     Inherits quataLio
@@ -94,7 +96,7 @@ Partial Public Class ucPeticionesVerifactu
                             Sistema.EjecutaFichero(sfd.FileName)
                         End If
                     Else
-                        DXMessageBox.Show("No existe petición para este registro.", "Atención", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                        DXMessageBox.Show("No existe petición para este registro.", "Atención", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
                     End If
 
                 Case "verrespuesta"
@@ -111,13 +113,13 @@ Partial Public Class ucPeticionesVerifactu
                             Sistema.EjecutaFichero(sfd.FileName)
                         End If
                     Else
-                        DXMessageBox.Show("No existe respuesta para este registro.", "Atención", Windows.MessageBoxButton.OK, Windows.MessageBoxImage.Exclamation)
+                        DXMessageBox.Show("No existe respuesta para este registro.", "Atención", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
                     End If
 
             End Select
 
         Catch ex As Exception
-            DXMessageBox.Show(ex.Message, "Error", Windows.MessageBoxButton.OK)
+            DXMessageBox.Show(ex.Message, "Error", System.Windows.MessageBoxButton.OK)
         End Try
 
     End Sub
@@ -165,7 +167,7 @@ Reintento:
 
     End Function
 
-    Private Sub btBuscar_Click(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub btBuscar_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         ObtienePeticionesAsync(bd, False)
     End Sub
 
@@ -185,7 +187,7 @@ Reintento:
                                    l = ObtienePeticiones(bd, FechaInicio, FechaFin)
                                End Sub)
             Else
-                If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(Windows.WindowStartupLocation.CenterScreen, Nothing, SplashScreenClosingMode.Default)
+                If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(System.Windows.WindowStartupLocation.CenterScreen, Nothing, SplashScreenClosingMode.Default)
                 DXSplashScreen.SetState("Buscando comunicaciones con VERIFACTU ...")
                 l = ObtienePeticiones(bd, FechaInicio, FechaFin)
             End If

@@ -1,4 +1,5 @@
-Imports System.CodeDom.Compiler
+Imports Microsoft.CodeAnalysis
+Imports Microsoft.CodeAnalysis.VisualBasic
 Imports System.IO
 Imports System.Windows
 Imports bdFactu
@@ -73,10 +74,10 @@ Partial Public Class ucProcesos
 
             If d.Accion <> "" Then
 
-                Dim NombreRutina As String = Utilidades.Ttagi(d.Accion, "CLASE")
+                Dim NombreRutina As String = renveVik.Utilidades.Ttagi(d.Accion, "CLASE")
                 ' A non-empty Accion without a CLASE tag does nothing.
                 If NombreRutina <> "" Then
-                    Dim fNameEns As String = Utilidades.Ttagi(d.Accion, "ENS")
+                    Dim fNameEns As String = renveVik.Utilidades.Ttagi(d.Accion, "ENS")
 
                     Dim prc As Type
 
@@ -87,18 +88,18 @@ Partial Public Class ucProcesos
                         ' the call below is skipped; if it throws, the error is ignored and the
                         ' call below is made again with the usual arguments.
                         Try
-                            prc.GetMethod(Utilidades.Ttagi(d.Accion, "SUB")).Invoke(Nothing, Nothing)
+                            prc.GetMethod(renveVik.Utilidades.Ttagi(d.Accion, "SUB")).Invoke(Nothing, Nothing)
                             prc = Nothing
                         Catch ex As Exception
 
                         End Try
                     Else
                         ' Without ENS, the class is looked up among the application's own types.
-                        prc = Utilidades.FindType(NombreRutina)
+                        prc = renveVik.Utilidades.FindType(NombreRutina)
                     End If
 
-                    Dim Funcion As String = Utilidades.Ttagi(d.Accion, "SUB")
-                    Dim Parametro As String = Utilidades.Ttagi(d.Accion, "PAR")
+                    Dim Funcion As String = renveVik.Utilidades.Ttagi(d.Accion, "SUB")
+                    Dim Parametro As String = renveVik.Utilidades.Ttagi(d.Accion, "PAR")
                     If prc IsNot Nothing Then
                         ' Argument order depends on the method's signature: none, (window,
                         ' Accion), or (PAR, window, Accion) when PAR is set.
@@ -115,26 +116,23 @@ Partial Public Class ucProcesos
 
                 End If
             Else
-                Dim provider As New VBCodeProvider
-                Dim cc As CodeDomProvider = provider
-                Dim pars As New CompilerParameters
-                pars.GenerateInMemory = True
-
                 ' References every loaded assembly with a file location, so the stored source can
                 ' use what the application has loaded.
-                pars.ReferencedAssemblies.AddRange(AppDomain.CurrentDomain.GetAssemblies.Where(Function(x) Not x.IsDynamic).Select(Function(x) x.Location).ToArray)
+                Dim pars = AppDomain.CurrentDomain.GetAssemblies.Where(Function(x) Not x.IsDynamic AndAlso x.Location <> "").Select(Function(x) MetadataReference.CreateFromFile(x.Location))
                 Dim fuente As String = System.Text.Encoding.UTF8.GetString(d.idFicheroNavigation.Fichero)
-                Dim result As CompilerResults = cc.CompileAssemblyFromSource(pars, {fuente})
+                Dim cc = VisualBasicCompilation.Create("RUTINA" & d.idProceso.ToString & "_" & Guid.NewGuid.ToString("N"), {VisualBasicSyntaxTree.ParseText(fuente)}, pars, New VisualBasicCompilationOptions(OutputKind.DynamicallyLinkedLibrary))
+                Dim ms As New MemoryStream
+                Dim result = cc.Emit(ms)
                 Dim SalidaError As String = ""
                 ' All compiler errors are joined with " --- " into one exception, which the
                 ' handler below shows.
-                If result.Errors.Count > 0 Then
-                    For Each salida As CodeDom.Compiler.CompilerError In result.Errors
-                        SalidaError &= salida.ErrorText.ToString() & " --- "
+                If Not result.Success Then
+                    For Each salida In result.Diagnostics.Where(Function(x) x.Severity = DiagnosticSeverity.Error)
+                        SalidaError &= salida.GetMessage() & " --- "
                     Next
                     Throw New Exception(SalidaError)
                 End If
-                Dim generatedAssembly = result.CompiledAssembly
+                Dim generatedAssembly = System.Reflection.Assembly.Load(ms.ToArray)
                 ' The stored source must define a class RutinasJalberen with a Shared,
                 ' parameterless Ejecutar.
                 Dim programType As Type = generatedAssembly.GetType("RutinasJalberen")
@@ -149,7 +147,7 @@ Partial Public Class ucProcesos
 
     End Sub
 
-    Private Sub Nuevo(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
+    Private Sub Nuevo() Handles Me.BotonNuevoPulsado
         FuncionesDinamicas.AbrirAP(New ucProceso(Nothing), OtrosParametros)
     End Sub
 

@@ -17,7 +17,7 @@ Public Class ucProducto
         If idLog.HasValue Then
             Try
                 Dim lg As db.logs = bd.logs.First(Function(x) x.idLog = idLog)
-                ra = CType(Utilidades.DeserializarSinErrores(lg.Log, GetType(db.productos)), db.productos)
+                ra = CType(renveVik.Utilidades.DeserializarSinErrores(lg.Log, GetType(db.productos)), db.productos)
                 ' The user navigations are looked up so the read-only view can show who created
                 ' and who last modified the product.
                 If ra.idUsuarioCreador.HasValue Then ra.idUsuarioCreadorNavigation = bd.usuarios.FirstOrDefault(Function(x) x.idUsuario = ra.idUsuarioCreador.Value)
@@ -26,7 +26,7 @@ Public Class ucProducto
                 ' idRelacionado with Aplicacion "ARTICULOS". Only the first such entry is used.
                 If bd.logs.Any(Function(x) x.idRelacionado = lg.idLog AndAlso x.Aplicacion = "ARTICULOS") Then
                     Dim llog As db.logs = bd.logs.First(Function(x) x.idRelacionado = lg.idLog AndAlso x.Aplicacion = "ARTICULOS")
-                    Dim ListaPrecios As Object = Utilidades.DeserializarSinErrores(llog.Log, GetType(List(Of db.articulos)))
+                    Dim ListaPrecios As Object = renveVik.Utilidades.DeserializarSinErrores(llog.Log, GetType(List(Of db.articulos)))
                     For Each item In ListaPrecios
                         ra.articulos.Add(CType(item, db.articulos))
                     Next

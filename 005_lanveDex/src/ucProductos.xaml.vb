@@ -93,7 +93,7 @@ Public Class ucProductos
 
         qInicial = bd.productos.Where(Function(x) x.idEmpresa = Utilidades.EmpresaActual.idEmpresa)
         If Not IncluirBajas Then
-            qInicial = qInicial.Where(Function(x) x.FechaBaja = Nothing).OrderBy(Function(x) x.Descripcion)
+            qInicial = qInicial.Where(Function(x) x.FechaBaja Is Nothing).OrderBy(Function(x) x.Descripcion)
         End If
         q = qInicial
 

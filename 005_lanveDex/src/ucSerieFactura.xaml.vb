@@ -3,6 +3,7 @@ Imports bdFactu
 Imports zalveVik
 Imports renveVik
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 
 Public Class ucSerieFactura
     Inherits quataLio
@@ -16,7 +17,7 @@ Public Class ucSerieFactura
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
         If FuerzaNuevo OrElse Not _idSerie.HasValue Then
             ra = New db.seriesfacturas
-            ra.idEmpresa = db.EmpresaActual.idEmpresa
+            ra.idEmpresa = db.Utilidades.EmpresaActual.idEmpresa
             Me.DataContext = ra
             ' Clearing the id keeps a forced new record in the Nuevo state until a save stores its
             ' generated id again.
@@ -86,7 +87,7 @@ Public Class ucSerieFactura
         If Estado = EstadosAplicacion.Editando Then
             ' Excluding the series' own id lets an unchanged code be saved again. Only series of
             ' the current company count as duplicates.
-            If bd.seriesfacturas.Any(Function(x) x.idSerieFactura <> Me.ra.idSerieFactura AndAlso x.idEmpresa = db.EmpresaActual.idEmpresa AndAlso x.Serie = Me.ra.Serie) Then
+            If bd.seriesfacturas.Any(Function(x) x.idSerieFactura <> Me.ra.idSerieFactura AndAlso x.idEmpresa = db.Utilidades.EmpresaActual.idEmpresa AndAlso x.Serie = Me.ra.Serie) Then
                 mensajes.Add("ALMACENAR-SERIE_YA_EXISTENTE", "Ya existe esa serie de factura.")
             End If
             ' Both limits are inclusive, so 3 and 18 are accepted.

@@ -1,5 +1,7 @@
 Imports renveVik
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
+Imports Permisos = renveVik.Permisos
 Imports zalveVik
 Imports DevExpress.Xpf.Editors.Settings
 Imports bdFactu.dbcontext

@@ -1,5 +1,7 @@
 Imports System.Windows
 Imports bdFactu.db
+Imports Utilidades = bdFactu.db.Utilidades
+Imports Permisos = renveVik.Permisos
 Imports bdFactu.dbcontext
 Imports rennoNo8.Extensiones
 Imports renveVik
@@ -103,10 +105,10 @@ Public Class ucTraspasoCaja
             ' The origin box gets the negated amount and the destination the positive one, so the
             ' pair sums to zero: a transfer of 50 records -50 and +50. Each note names the other
             ' box and ends with the user's remarks, passed through Acortar(200).
-            Dim mdCajaOrigen As New movimientoscaja With {.Importe = -importe, .idCaja = idCajaOrigen, .Tipo = TiposMovimientoCaja.Traspaso, .Fecha = bd.AhoraMySql, .FechaCreacion = .Fecha, .idUsuario = Utilidades.idUsuario, .Observaciones = ("TRASPASO A CAJA " & cbCajaDestino.DisplayText & ". " & observaciones).Acortar(200)}
+            Dim mdCajaOrigen As New movimientoscaja With {.Importe = -importe, .idCaja = idCajaOrigen, .Tipo = TipoMovimientoEnum.Traspaso, .Fecha = bd.AhoraMySql, .FechaCreacion = .Fecha, .idUsuario = Utilidades.idUsuario, .Observaciones = ("TRASPASO A CAJA " & cbCajaDestino.DisplayText & ". " & observaciones).Acortar(200)}
             bd.movimientoscaja.Add(mdCajaOrigen)
 
-            Dim mdCajaDestino As New movimientoscaja With {.Importe = importe, .idCaja = idCajaDestino, .Tipo = TiposMovimientoCaja.Traspaso, .Fecha = bd.AhoraMySql, .FechaCreacion = .Fecha, .idUsuario = Utilidades.idUsuario, .Observaciones = ("TRASPASO DE CAJA " & cbCajaOrigen.DisplayText & ". " & observaciones).Acortar(200)}
+            Dim mdCajaDestino As New movimientoscaja With {.Importe = importe, .idCaja = idCajaDestino, .Tipo = TipoMovimientoEnum.Traspaso, .Fecha = bd.AhoraMySql, .FechaCreacion = .Fecha, .idUsuario = Utilidades.idUsuario, .Observaciones = ("TRASPASO DE CAJA " & cbCajaOrigen.DisplayText & ". " & observaciones).Acortar(200)}
             bd.movimientoscaja.Add(mdCajaDestino)
 
             ' Both movements are added before this single save call.

@@ -16,6 +16,7 @@ Imports DevExpress.Utils.Menu
 Imports DevExpress.Xpf.Core
 Imports bdFactu
 Imports bdFactu.db
+Imports Permisos = renveVik.Permisos
 Imports bdFactu.dbcontext
 Imports DevExpress.Xpf.Grid
 Imports DevExpress.Xpf.LayoutControl

@@ -49,8 +49,8 @@ Public Module Utilidades
     ''' <summary>
     ''' Nombres de los meses, de Enero a Diciembre.
     ''' </summary>
-    Public Function Meses() As List(Of String)
-        Return Enumerable.Range(1, 12).Select(Function(m) clFuncionesGenericas.MesEnCastellano(New Date(2000, m, 1))).ToList
+    Public Function Meses() As List(Of DescripcionValor)
+        Return Enumerable.Range(1, 12).Select(Function(m) New DescripcionValor With {.Descripcion = clFuncionesGenericas.MesEnCastellano(New Date(2000, m, 1)), .Valor = m}).ToList
     End Function
 
     ''' <summary>

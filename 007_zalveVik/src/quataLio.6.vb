@@ -181,11 +181,11 @@ Partial Public MustInherit Class quataLio
                 If sfd.ShowDialog Then
                     Select Case System.IO.Path.GetExtension(sfd.FileName).ToLower
                         Case ".pdf"
-                            CObj(tv).ExportToPdf(sfd.FileName)
+                            tv.ExportToPdf(sfd.FileName)
                         Case ".html"
-                            CObj(tv).ExportToHtml(sfd.FileName)
+                            tv.ExportToHtml(sfd.FileName)
                         Case ".txt"
-                            CObj(tv).ExportToText(sfd.FileName)
+                            tv.ExportToText(sfd.FileName)
                         Case ".csv"
                             tv.ExportToCsv(sfd.FileName)
                     End Select

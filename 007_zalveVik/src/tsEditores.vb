@@ -18,7 +18,7 @@ End Class
 ''' </summary>
 <ContentProperty("Rejilla")>
 Public Class tsSearchLookUpEdit
-    Inherits DevExpress.Xpf.Editors.Settings.ComboBoxEditSettings
+    Inherits LookUpEditSettings
     Public Property EditValue As Object
     Public Property Rejilla As tsGridControl
 End Class

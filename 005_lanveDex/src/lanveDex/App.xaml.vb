@@ -3,15 +3,12 @@ Imports DevExpress.Xpf.Core
 Imports System.Threading
 Imports System.Windows
 
-Namespace lanveDex
-
-Public Class App
-    Inherits Application
+Partial Public Class Application
 
     Private Sub OnAppStartup_UpdateThemeName(ByVal sender As Object, ByVal e As StartupEventArgs)
         ApplicationThemeHelper.UpdateApplicationThemeName()
     End Sub
-    Private Sub App_DispatcherUnhandledException(sender As Object, e As Windows.Threading.DispatcherUnhandledExceptionEventArgs) Handles Me.DispatcherUnhandledException
+    Private Sub App_DispatcherUnhandledException(sender As Object, e As System.Windows.Threading.DispatcherUnhandledExceptionEventArgs) Handles Me.DispatcherUnhandledException
         ' Handled stays False, so the application still shuts down once this box closes.
         MsgBox(e.Exception.Message)
     End Sub
@@ -24,5 +21,3 @@ Public Class App
     End Sub
 End Class
 
-
-End Namespace

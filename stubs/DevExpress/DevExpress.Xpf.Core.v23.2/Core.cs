@@ -29,7 +29,7 @@ namespace DevExpress.Xpf.Core
 
     public enum SplashScreenClosingMode { Default, OnParentClosed, ManualOnly }
 
-    /// <summary>One splash window at a time, holding a new T; SetState hands the state to its DataContext.</summary>
+    /// <summary>One splash window at a time: a new T (in a plain window unless T is one); SetState hands the state to its DataContext.</summary>
     public static class DXSplashScreen
     {
         static Window window;
@@ -39,14 +39,18 @@ namespace DevExpress.Xpf.Core
             SplashScreenClosingMode closingMode = SplashScreenClosingMode.Default) where T : new()
         {
             Close();
-            window = new Window { Content = new T(), WindowStyle = WindowStyle.None, SizeToContent = SizeToContent.WidthAndHeight,
-                ResizeMode = ResizeMode.NoResize, ShowInTaskbar = false, Topmost = true, WindowStartupLocation = startupLocation, Owner = owner };
+            object splash = new T();
+            window = splash as Window ?? new Window { Content = splash, WindowStyle = WindowStyle.None, SizeToContent = SizeToContent.WidthAndHeight,
+                ResizeMode = ResizeMode.NoResize, ShowInTaskbar = false, Topmost = true };
+            window.WindowStartupLocation = startupLocation;
+            window.Owner = owner;
             window.Show();
         }
 
         public static void SetState(object state)
         {
-            if (window?.Content is FrameworkElement content) content.DataContext = state;
+            if (window == null) return;
+            if (window.Content is FrameworkElement content) content.DataContext = state; else window.DataContext = state;
         }
 
         public static void Close()

@@ -57,10 +57,10 @@ namespace DevExpress.Xpf.Editors
         protected virtual void OnEditValueChanged(object oldValue, object newValue)
         {
             EditValueChanged?.Invoke(this, new EditValueChangedEventArgs(oldValue, newValue));
-            if (ValidateOnTextInput) DoValidate(UpdateEditorSource.ValueChanging);
         }
 
-        /// <summary>Raises Validate for the current value; the result is kept in HasValidationError and ValidationError.</summary>
+        /// <summary>Raises Validate for the current value (also when the editor loses focus, and on typing when
+        /// ValidateOnTextInput); the result is kept in HasValidationError and ValidationError.</summary>
         public bool DoValidate() => DoValidate(UpdateEditorSource.DoValidate);
         protected bool DoValidate(UpdateEditorSource source)
         {
@@ -93,7 +93,7 @@ namespace DevExpress.Xpf.Editors
         public int EditValuePostDelay { get; set; }
         public bool AllowNullInput { get; set; } = true;
         public object Header { get; set; }
-        public string DisplayText => DisplayTextConverter != null
+        public virtual string DisplayText => DisplayTextConverter != null
             ? DisplayTextConverter.Convert(EditValue, typeof(string), null, System.Globalization.CultureInfo.CurrentCulture)?.ToString()
             : Convert.ToString(EditValue);
     }
@@ -206,16 +206,16 @@ namespace DevExpress.Xpf.Editors
         public bool AllowLiveDataShaping { get; set; }
         public BaseEditStyleSettings StyleSettings { get; set; }
 
-        public object SelectedItem
+        /// <summary>The DisplayMember of the item whose ValueMember is EditValue.</summary>
+        public override string DisplayText
         {
             get
             {
-                if (ItemsSource is IEnumerable items)
+                if (DisplayTextConverter == null && ItemsSource is IEnumerable items)
                     foreach (var item in items)
-                        if (Equals(Member(item, ValueMember), EditValue)) return item;
-                return null;
+                        if (Equals(Member(item, ValueMember), EditValue)) return Convert.ToString(Member(item, DisplayMember));
+                return base.DisplayText;
             }
-            set => EditValue = value == null ? null : Member(value, ValueMember);
         }
 
         static object Member(object item, string name) =>

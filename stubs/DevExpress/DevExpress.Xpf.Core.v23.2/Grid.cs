@@ -12,6 +12,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Markup;
+using System.Xml.Linq;
 using DevExpress.Utils;
 using DevExpress.Xpf.Editors;
 using DevExpress.Xpf.Editors.Settings;
@@ -181,8 +182,7 @@ namespace DevExpress.Xpf.Grid
         {
             get
             {
-                var row = owner.Rows.FirstOrDefault(r => r != null);
-                var property = fieldName == null ? null : row?.GetType().GetProperty(fieldName);
+                var (_, property) = GridControl.Field(owner.Source.FirstOrDefault(r => r != null), fieldName);
                 return property == null ? null : new ColumnInfo(fieldName, property.PropertyType);
             }
         }
@@ -216,6 +216,7 @@ namespace DevExpress.Xpf.Grid
         public const int InvalidRowHandle = int.MinValue;
         public const int NewItemRowHandle = int.MinValue + 1;
 
+        internal List<object> Source = new List<object>();
         internal List<object> Rows = new List<object>();
         readonly HashSet<int> selected = new HashSet<int>();
         int selectionLocks;
@@ -261,11 +262,16 @@ namespace DevExpress.Xpf.Grid
             ApplyFilter(false);
         }
 
-        /// <summary>Rebuilds the visible rows from ItemsSource (all rows: there is no filter row).</summary>
+        /// <summary>Rebuilds the rows from ItemsSource, keeping those that IsRowVisible accepts; the selection is cleared.</summary>
         protected virtual void ApplyFilter(bool checkFilterEnabled, bool skipIfFilterEquals = false)
         {
-            Rows = ItemsSource is IEnumerable items ? items.Cast<object>().ToList() : new List<object>();
+            Source = ItemsSource is IEnumerable items ? items.Cast<object>().ToList() : new List<object>();
+            Rows = Source; // while IsRowVisible runs, a row handle is the list index
+            Rows = Source.Where((row, listIndex) => IsRowVisible(listIndex)).ToList();
+            if (selected.Count > 0) { selected.Clear(); OnSelectionChanged(); }
         }
+
+        protected virtual bool IsRowVisible(int listIndex) => true;
 
         public void RefreshData() => ApplyFilter(false);
         public void BeginDataUpdate() { }
@@ -273,10 +279,14 @@ namespace DevExpress.Xpf.Grid
 
         public int VisibleRowCount => Rows.Count;
         public object GetRow(int rowHandle) => rowHandle >= 0 && rowHandle < Rows.Count ? Rows[rowHandle] : null;
-        public object GetRowByListIndex(int listSourceRowIndex) => GetRow(listSourceRowIndex);
-        public int GetRowHandleByListIndex(int listIndex) => listIndex >= 0 && listIndex < Rows.Count ? listIndex : InvalidRowHandle;
-        public int GetListIndexByRowHandle(int rowHandle) => rowHandle >= 0 && rowHandle < Rows.Count ? rowHandle : -1;
-        public int GetRowHandleByVisibleIndex(int visibleIndex) => GetRowHandleByListIndex(visibleIndex);
+        public object GetRowByListIndex(int listSourceRowIndex) => listSourceRowIndex >= 0 && listSourceRowIndex < Source.Count ? Source[listSourceRowIndex] : null;
+        public int GetRowHandleByListIndex(int listIndex)
+        {
+            int handle = Rows.IndexOf(GetRowByListIndex(listIndex));
+            return handle < 0 ? InvalidRowHandle : handle;
+        }
+        public int GetListIndexByRowHandle(int rowHandle) => Source.IndexOf(GetRow(rowHandle));
+        public int GetRowHandleByVisibleIndex(int visibleIndex) => visibleIndex >= 0 && visibleIndex < Rows.Count ? visibleIndex : InvalidRowHandle;
         public bool IsGroupRowHandle(int rowHandle) => false;
         public bool IsGroupRowExpanded(int rowHandle) => false;
         public int GetChildRowCount(int rowHandle) => 0;
@@ -300,7 +310,6 @@ namespace DevExpress.Xpf.Grid
             if (!selectionChanged) SelectionChanged?.Invoke(this, new GridSelectionChangedEventArgs());
         }
 
-        public void RestoreLayoutFromStream(Stream stream) { }
     }
 
     public abstract class GridDataControlBase : DataControlBase { }
@@ -344,39 +353,63 @@ namespace DevExpress.Xpf.Grid
         public event RoutedEventHandler EndGrouping;
         public event RowFilterEventHandler CustomRowFilter;
 
-        protected override void ApplyFilter(bool checkFilterEnabled, bool skipIfFilterEquals = false)
+        /// <summary>A row is shown unless a CustomRowFilter handler handles it and hides it.</summary>
+        protected override bool IsRowVisible(int listIndex)
         {
-            base.ApplyFilter(checkFilterEnabled, skipIfFilterEquals);
-            if (CustomRowFilter == null) return;
-            var all = Rows;
-            Rows = new List<object>();
-            for (int i = 0; i < all.Count; i++)
-            {
-                var e = new RowFilterEventArgs(i);
-                CustomRowFilter(this, e);
-                if (!e.Handled || e.Visible) Rows.Add(all[i]);
-            }
+            if (CustomRowFilter == null) return true;
+            var e = new RowFilterEventArgs(listIndex);
+            CustomRowFilter(this, e);
+            return !e.Handled || e.Visible;
         }
 
         GridColumn Column(string fieldName) => Columns.FirstOrDefault(c => c.FieldName == fieldName);
 
-        public object GetCellValue(int rowHandle, GridColumn column) => column == null ? null : Field(GetRow(rowHandle), column.FieldName);
-        public object GetCellValue(int rowHandle, string fieldName) => Field(GetRow(rowHandle), fieldName);
+        public object GetCellValue(int rowHandle, GridColumn column) => GetCellValue(rowHandle, column?.FieldName);
+        public object GetCellValue(int rowHandle, string fieldName)
+        {
+            var (owner, property) = Field(GetRow(rowHandle), fieldName);
+            return property?.GetValue(owner);
+        }
         public string GetCellDisplayText(int rowHandle, GridColumn column) => Convert.ToString(GetCellValue(rowHandle, column));
         public string GetCellDisplayText(int rowHandle, string fieldName) => Convert.ToString(GetCellValue(rowHandle, fieldName));
         public void SetCellValue(int rowHandle, GridColumn column, object value) => SetCellValue(rowHandle, column?.FieldName, value);
         public void SetCellValue(int rowHandle, string fieldName, object value)
         {
-            var row = GetRow(rowHandle);
-            var property = fieldName == null ? null : row?.GetType().GetProperty(fieldName);
+            var (owner, property) = Field(GetRow(rowHandle), fieldName);
             if (property == null) return;
             var type = Nullable.GetUnderlyingType(property.PropertyType) ?? property.PropertyType;
-            property.SetValue(row, value == null || type.IsInstanceOfType(value) ? value : Convert.ChangeType(value, type));
+            property.SetValue(owner, value == null || type.IsInstanceOfType(value) ? value : Convert.ChangeType(value, type));
         }
         public void RefreshRow(int rowHandle) { }
 
-        static object Field(object row, string fieldName) =>
-            row == null || fieldName == null ? null : row.GetType().GetProperty(fieldName)?.GetValue(row);
+        /// <summary>Writes the columns' layout (visibility, order, width) as XML.</summary>
+        public void SaveLayoutToStream(Stream stream)
+        {
+            new XElement("Layout", Columns.Select(c => new XElement("Column",
+                new XAttribute("FieldName", c.FieldName ?? ""), new XAttribute("Visible", c.Visible),
+                new XAttribute("VisibleIndex", c.VisibleIndex), new XAttribute("Width", c.Width)))).Save(stream);
+        }
+
+        /// <summary>Applies a layout written by SaveLayoutToStream to the columns of the same FieldName.</summary>
+        public void RestoreLayoutFromStream(Stream stream)
+        {
+            foreach (var e in XElement.Load(stream).Elements("Column"))
+                if (Column((string)e.Attribute("FieldName")) is GridColumn c)
+                {
+                    c.Visible = (bool)e.Attribute("Visible");
+                    c.VisibleIndex = (int)e.Attribute("VisibleIndex");
+                    c.Width = (double)e.Attribute("Width");
+                }
+        }
+
+        /// <summary>The object and property a field name (a property path such as "a.b") reaches from the row.</summary>
+        internal static (object, System.Reflection.PropertyInfo) Field(object row, string fieldName)
+        {
+            if (row == null || string.IsNullOrEmpty(fieldName)) return (null, null);
+            var names = fieldName.Split('.');
+            for (int i = 0; i < names.Length - 1 && row != null; i++) row = row.GetType().GetProperty(names[i])?.GetValue(row);
+            return (row, row?.GetType().GetProperty(names[^1]));
+        }
     }
 
     [ContentProperty("Columns")]

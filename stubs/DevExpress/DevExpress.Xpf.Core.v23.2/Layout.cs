@@ -18,7 +18,7 @@ namespace DevExpress.Xpf.LayoutControl
     public enum LayoutItemLabelsAlignment { Default, Local }
     public enum ScrollBars { None, Auto }
 
-    /// <summary>Group whose View is a plain view value, or an object such as ExpandCollapseGroupView.</summary>
+    /// <summary>A LayoutGroup.View given as an object: a group that expands and collapses.</summary>
     public class ExpandCollapseGroupView { }
 
     public class LayoutGroup : StackPanel
@@ -29,6 +29,7 @@ namespace DevExpress.Xpf.LayoutControl
         public static readonly DependencyProperty ContentProperty = DependencyProperty.Register("Content", typeof(object), typeof(LayoutGroup));
         public object Content { get => GetValue(ContentProperty); set => SetValue(ContentProperty, value); }
         public object Header { get; set; }
+        /// <summary>A LayoutGroupView value, or a view object such as ExpandCollapseGroupView.</summary>
         public object View { get; set; } = LayoutGroupView.Group;
         public bool IsCollapsible { get; set; }
         public bool ShowBorder { get; set; } = true;
