@@ -1,52 +1,11 @@
-Imports System.Windows.Markup
-Imports DevExpress.Mvvm.UI.Interactivity
 Imports DevExpress.Xpf.Editors
 Imports DevExpress.Xpf.Grid
-Imports DevExpress.Xpf.Grid.LookUp
-
-''' <summary>
-''' Combo de búsqueda de las aplicaciones: lista desplegable con una rejilla (Rejilla).
-''' </summary>
-<ContentProperty("Rejilla")>
-Public Class tsComboBoxEdit
-    Inherits LookUpEdit
-    Public Property Rejilla As tsGridControl
-End Class
-
-''' <summary>
-''' Editor de búsqueda con rejilla para columnas (va en GridColumn.EditSettings).
-''' </summary>
-<ContentProperty("Rejilla")>
-Public Class tsSearchLookUpEdit
-    Inherits LookUpEditSettings
-    Public Property EditValue As Object
-    Public Property Rejilla As tsGridControl
-End Class
-
-Public Class tsDateEdit
-    Inherits DateEdit
-End Class
 
 ''' <summary>
 ''' Texto de varias líneas.
 ''' </summary>
 Public Class tsMemoEdit
     Inherits MemoEdit
-End Class
-
-Public Class tsLayoutGroup
-    Inherits DevExpress.Xpf.LayoutControl.LayoutGroup
-End Class
-
-''' <summary>
-''' Comportamiento de rejilla: el panel de búsqueda exige todas las palabras buscadas.
-''' </summary>
-Public Class tsSearchControlMultiSearch
-    Inherits Behavior(Of GridControl)
-    Protected Overrides Sub OnAttached()
-        MyBase.OnAttached()
-        If AssociatedObject.View IsNot Nothing Then AssociatedObject.View.SearchPanelParseMode = SearchPanelParseMode.And
-    End Sub
 End Class
 
 ''' <summary>

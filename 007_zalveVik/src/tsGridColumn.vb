@@ -18,11 +18,6 @@ Public Class tsGridColumn
     Public Property CapturarEnter As Boolean
 
     ''' <summary>
-    ''' Título corto de la columna.
-    ''' </summary>
-    Public Property RestoreHeader As String
-
-    ''' <summary>
     ''' Runs on each cell edit. Both bounds are inclusive, so a value equal to ValorMinimo or
     ''' ValorMaximo passes. An unset bound skips its check.
     ''' </summary>

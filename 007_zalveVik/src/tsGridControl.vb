@@ -564,45 +564,24 @@ Public Class tsGridControl
 
 #Region "Propiedades de XAML"
     ''' <summary>
-    ''' Texto del panel de búsqueda, enlazable.
+    ''' Muestra el panel de agrupación de la vista. Como TieneTotales, se guarda y se aplica a la
+    ''' vista al cargar, porque en XAML se fija antes de que la rejilla tenga su vista.
     ''' </summary>
-    Public Shared ReadOnly BusquedaTextoProperty As DependencyProperty = DependencyProperty.Register("BusquedaTexto", GetType(String), GetType(tsGridControl),
-        New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, Sub(d, e) If CType(d, tsGridControl).View IsNot Nothing Then CType(d, tsGridControl).View.SearchString = e.NewValue))
-    Public Property BusquedaTexto As String
-        Get
-            Return GetValue(BusquedaTextoProperty)
-        End Get
-        Set(value As String)
-            SetValue(BusquedaTextoProperty, value)
-        End Set
-    End Property
-
-    ''' <summary>
-    ''' Muestra el panel de agrupación de la vista.
-    ''' </summary>
-    Public Property TienePanelAgrupacion As Boolean
-        Get
-            Return TypeOf View Is TableView AndAlso CType(View, TableView).ShowGroupPanel
-        End Get
-        Set(value As Boolean)
-            If TypeOf View Is TableView Then CType(View, TableView).ShowGroupPanel = value
-        End Set
-    End Property
-
+    Public Property TienePanelAgrupacion As Boolean?
     ''' <summary>
     ''' Muestra la fila de totales de la vista.
     ''' </summary>
-    Public Property TieneTotales As Boolean
-        Get
-            Return TypeOf View Is TableView AndAlso CType(View, TableView).ShowTotalSummary
-        End Get
-        Set(value As Boolean)
-            If TypeOf View Is TableView Then CType(View, TableView).ShowTotalSummary = value
-        End Set
-    End Property
+    Public Property TieneTotales As Boolean?
+
+    Private Sub tsGridControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        Dim tv = TryCast(View, TableView)
+        If tv Is Nothing Then Exit Sub
+        If TienePanelAgrupacion.HasValue Then tv.ShowGroupPanel = TienePanelAgrupacion.Value
+        If TieneTotales.HasValue Then tv.ShowTotalSummary = TieneTotales.Value
+    End Sub
 
     ''' <summary>
-    ''' Marca adjunta de una vista paginada.
+    ''' Marca adjunta de una vista paginada (la vista de tabla no pagina: queda como dato).
     ''' </summary>
     Public Shared ReadOnly TienePaginadorProperty As DependencyProperty = DependencyProperty.RegisterAttached("TienePaginador", GetType(Boolean), GetType(tsGridControl))
     Public Shared Function GetTienePaginador(d As DependencyObject) As Boolean
@@ -612,16 +591,6 @@ Public Class tsGridControl
         d.SetValue(TienePaginadorProperty, value)
     End Sub
 
-    ''' <summary>
-    ''' Marca adjunta de la columna con la fecha de vencimiento.
-    ''' </summary>
-    Public Shared ReadOnly esFechaVencimientoProperty As DependencyProperty = DependencyProperty.RegisterAttached("esFechaVencimiento", GetType(Boolean), GetType(tsGridControl))
-    Public Shared Function GetesFechaVencimiento(d As DependencyObject) As Boolean
-        Return d.GetValue(esFechaVencimientoProperty)
-    End Function
-    Public Shared Sub SetesFechaVencimiento(d As DependencyObject, value As Boolean)
-        d.SetValue(esFechaVencimientoProperty, value)
-    End Sub
 #End Region
 
 #Region "Implementaciones Sobrescribibles"

@@ -27,16 +27,9 @@ Public Class tsLayoutItem
     ''' </summary>
     Public Property CampoTexto As String
     Public Property CampoValor As String
-    ''' <summary>
-    ''' Binding del valor del editor, cuando el editor no trae el suyo.
-    ''' </summary>
-    Public Property Binding As BindingBase
 
     Private Sub tsLayoutItem_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        Dim Editor = TryCast(Content, DevExpress.Xpf.Editors.BaseEdit)
-        If Editor Is Nothing Then Exit Sub
-        If Binding IsNot Nothing AndAlso Editor.GetBindingExpression(DevExpress.Xpf.Editors.BaseEdit.EditValueProperty) Is Nothing Then Editor.SetBinding(DevExpress.Xpf.Editors.BaseEdit.EditValueProperty, Binding)
-        Dim Lista = TryCast(Editor, DevExpress.Xpf.Editors.LookUpEditBase)
+        Dim Lista = TryCast(Content, DevExpress.Xpf.Editors.LookUpEditBase)
         If Lista IsNot Nothing Then
             If Not String.IsNullOrEmpty(CampoTexto) Then Lista.DisplayMember = CampoTexto
             If Not String.IsNullOrEmpty(CampoValor) Then Lista.ValueMember = CampoValor
