@@ -7,7 +7,6 @@ Imports renveVik.Bancos
 Imports renveVik.Extensiones
 Imports zalveVik
 Imports zalveVik.Utilidades
-Imports zalveVik.Utilidades.Varias
 Imports bdFactu
 Imports System.IO
 Imports Microsoft.Win32

@@ -10,7 +10,6 @@ Imports DevExpress.Xpf.Grid
 Imports renveVik
 Imports renveVik.Extensiones
 Imports zalveVik
-Imports Microsoft.EntityFrameworkCore
 
 ''' <summary>
 ''' Screen for one received invoice with three modes: new, an existing invoice loaded by _idFactura,

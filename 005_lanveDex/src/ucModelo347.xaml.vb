@@ -13,7 +13,6 @@ Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Editors
 Imports renveVik
 Imports zalveVik.Utilidades
-Imports zalveVik.Utilidades.Varias
 Imports renveVik.Extensiones.StringExtensions
 Imports Microsoft.EntityFrameworkCore
 Imports System.Net.Mail

@@ -9,7 +9,6 @@ Imports DevExpress.Xpf.Grid
 Imports Microsoft.Win32
 Imports renveVik
 Imports zalveVik
-Imports Microsoft.EntityFrameworkCore
 
 Partial Public Class ucPeticionesVerifactu
     Inherits quataLio

@@ -591,6 +591,20 @@ Public Class tsGridControl
         d.SetValue(TienePaginadorProperty, value)
     End Sub
 
+    ''' <summary>
+    ''' Texto del panel de búsqueda, enlazable.
+    ''' </summary>
+    Public Shared ReadOnly BusquedaTextoProperty As DependencyProperty = DependencyProperty.Register("BusquedaTexto", GetType(String), GetType(tsGridControl),
+        New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, Sub(d, e) If CType(d, tsGridControl).View IsNot Nothing Then CType(d, tsGridControl).View.SearchString = e.NewValue))
+    Public Property BusquedaTexto As String
+        Get
+            Return GetValue(BusquedaTextoProperty)
+        End Get
+        Set(value As String)
+            SetValue(BusquedaTextoProperty, value)
+        End Set
+    End Property
+
 #End Region
 
 #Region "Implementaciones Sobrescribibles"

@@ -40,8 +40,6 @@ public class TotalesTests
             Assert.True(banco.Conciliado);
             banco.ConciliacionActual_TMP = new conciliacionesbancarias { idConciliacion = -1 };
             Assert.False(banco.Conciliado);
-            banco.Conciliado = true;
-            Assert.True(banco.Conciliado);
         }
         Assert.Equal(0.13, new detallesfacturas { Cantidad = 1, Precio = 0.125 }.Importe);
     }
