@@ -348,6 +348,10 @@ namespace DevExpress.Xpf.Grid
         public GridSummaryItemCollection GroupSummary { get; } = new GridSummaryItemCollection();
         public GridColumn CurrentColumn { get; set; }
         public bool AutoExpandAllGroups { get; set; }
+        public bool AlwaysShowNewItemRow { get; set; }
+        public bool ColumnAssistant { get; set; }
+        public bool FetchColumnsFromItemSource { get; set; }
+        public Style AlternateRowStyle { get; set; }
 
         public event RoutedEventHandler StartGrouping;
         public event RoutedEventHandler EndGrouping;
@@ -623,6 +627,8 @@ namespace DevExpress.Xpf.Grid
         public ScrollBarVisibility ScrollBarVisibility { get; set; }
         public Style RowStyle { get; set; }
         public Style CellStyle { get; set; }
+        public static readonly DependencyProperty DetailHeaderContentProperty = DependencyProperty.Register("DetailHeaderContent", typeof(object), typeof(TableView));
+        public object DetailHeaderContent { get => GetValue(DetailHeaderContentProperty); set => SetValue(DetailHeaderContentProperty, value); }
         public ObservableCollection<FormatCondition> FormatConditions { get; } = new ObservableCollection<FormatCondition>();
         public GridSummaryItemCollection FixedTotalSummary { get; } = new GridSummaryItemCollection();
         public event CustomRowAppearanceEventHandler CustomRowAppearance;
