@@ -7,7 +7,7 @@ cd "$(dirname "$0")/.."
 
 DB=${LANVEDEX_TEST_DB:-lanvedex_test}
 if ! mysqladmin ping --silent 2>/dev/null; then
-  service mariadb start >/dev/null 2>&1 || (mysqld_safe >/dev/null 2>&1 &)
+  service mariadb start >/dev/null 2>&1 || { mkdir -p /run/mysqld; chown mysql:mysql /run/mysqld; (mysqld_safe >/dev/null 2>&1 &); }
   for _ in $(seq 60); do mysqladmin ping --silent 2>/dev/null && break; sleep 1; done
 fi
 mysql -uroot <<SQL
