@@ -2,9 +2,7 @@ Imports bdFactu
 Imports bdFactu.db
 Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Grid
-Imports Microsoft.EntityFrameworkCore
 Imports System.Linq.Dynamic.Core
-Imports System.Windows
 Imports zalveVik
 
 ''' <summary>
