@@ -1,7 +1,7 @@
 Namespace Enumeraciones
 ''' <summary>
-''' Tipo de una entrada del log de la aplicación (bdFactu.db.Utilidades.AñadeLog). Errores y
-''' advertencias se envían además por correo; el resto solo se escribe en el fichero.
+''' Type of an entry in the application log (bdFactu.db.Utilidades.AñadeLog). Errors and
+''' warnings are also sent by mail; the rest is only written to the file.
 ''' </summary>
 Public Enum TipoLog
     Informacion

@@ -1,23 +1,23 @@
 ''' <summary>
-''' Estado de una pantalla (zalveVik.quataLio.Estado). La máquina de estados de quataLio
-''' (CambiarEstado, RefrescaUC, Guardar) trabaja con los estados principales; el resto son otros
-''' nombres que usan las pantallas para el mismo estado y tienen su mismo valor. Tras guardar un
-''' registro nuevo quataLio pasa de Añadiendo a Editando, así que el estado de registro existente
-''' de cada pantalla es Editando y el de registro nuevo es Añadiendo.
+''' State of a screen (zalveVik.quataLio.Estado). quataLio's state machine
+''' (CambiarEstado, RefrescaUC, Guardar) works with the main states; the rest are other
+''' names the screens use for the same state and have its same value. After saving a
+''' new record quataLio goes from Añadiendo to Editando, so each screen's state for an existing
+''' record is Editando and its state for a new record is Añadiendo.
 ''' </summary>
 Public Enum EstadosAplicacion
-    ''' <summary>Listados y búsquedas: sin registro que guardar.</summary>
+    ''' <summary>Listings and searches: no record to save.</summary>
     Inicio
     Inactivo
-    ''' <summary>Error al cargar la pantalla: no se abre.</summary>
+    ''' <summary>Error while loading the screen: it does not open.</summary>
     Modal_Error_Inicio
-    ''' <summary>Registro nuevo.</summary>
+    ''' <summary>New record.</summary>
     EN_AÑADIR
-    ''' <summary>Registro existente: toma el bloqueo.</summary>
+    ''' <summary>Existing record: takes the lock.</summary>
     EN_MODIFICACION
-    ''' <summary>Registro existente mostrado, sin bloqueo.</summary>
+    ''' <summary>Existing record shown, without a lock.</summary>
     EN_EDICION
-    ''' <summary>Mientras se recarga tras eliminar el registro.</summary>
+    ''' <summary>While reloading after the record is deleted.</summary>
     LecturaOkPendienteNuevos
 
     Añadiendo = EN_AÑADIR

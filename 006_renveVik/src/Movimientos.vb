@@ -1,10 +1,10 @@
 ''' <summary>
-''' Movimientos de caja.
+''' Cash movements.
 ''' </summary>
 Public Class Movimientos
     ''' <summary>
-    ''' Tipo de un movimiento de caja (movimientoscaja.Tipo). Entrada es el cobro de una factura
-    ''' emitida, el tipo 0.
+    ''' Type of a cash movement (movimientoscaja.Tipo). Entrada is the collection of an issued
+    ''' invoice, type 0.
     ''' </summary>
     Public Enum Tipos
         Entrada = 0

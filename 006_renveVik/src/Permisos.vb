@@ -1,5 +1,5 @@
 ''' <summary>
-''' Permisos de un usuario sobre una aplicación (lanveDex.Comun.ObtienePermisos).
+''' Permissions of a user on an application (lanveDex.Comun.ObtienePermisos).
 ''' </summary>
 Public Class Permisos
     Public Property Consultar As Boolean

@@ -1,9 +1,9 @@
 ''' <summary>
-''' Acceso al sistema operativo.
+''' Access to the operating system.
 ''' </summary>
 Public Class Sistema
     ''' <summary>
-    ''' Abre el fichero con el programa que el sistema tiene asociado a su extensión.
+    ''' Opens the file with the program the system associates with its extension.
     ''' </summary>
     Public Shared Sub EjecutaFichero(Fichero As String)
         Process.Start(New ProcessStartInfo(Fichero) With {.UseShellExecute = True})

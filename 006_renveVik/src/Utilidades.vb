@@ -3,14 +3,14 @@ Imports System.IO
 Imports System.Xml.Serialization
 
 ''' <summary>
-''' Funciones generales de la aplicación.
+''' General functions of the application.
 ''' </summary>
 Public Module Utilidades
 
     ''' <summary>
-    ''' Valor de la etiqueta de un texto de acción de menú o proceso, con la forma
+    ''' Value of the tag in the action text of a menu row or process, of the form
     ''' &lt;CLASE&gt;lanveDex.FuncionesDinamicas&lt;/CLASE&gt;&lt;SUB&gt;AbrirAplicacion&lt;/SUB&gt;&lt;PAR&gt;lanveDex.ucEntidades&lt;/PAR&gt;.
-    ''' Devuelve "" si la etiqueta no está.
+    ''' Returns "" when the tag is not there.
     ''' </summary>
     Public Function Ttagi(Texto As String, Etiqueta As String) As String
         If Texto Is Nothing Then Return ""
@@ -23,8 +23,8 @@ Public Module Utilidades
     End Function
 
     ''' <summary>
-    ''' Busca un tipo por su nombre completo (sin distinguir mayúsculas) en los ensamblados
-    ''' cargados. Nothing si no está.
+    ''' Finds a type by its full name (case-insensitive) in the loaded
+    ''' assemblies. Nothing when it is not there.
     ''' </summary>
     Public Function FindType(Nombre As String) As Type
         For Each a In AppDomain.CurrentDomain.GetAssemblies()
@@ -35,8 +35,8 @@ Public Module Utilidades
     End Function
 
     ''' <summary>
-    ''' Valor de una clave en una cadena de pares: ExtraeValorCadena("a, Version=1.0.0.0", "Version", ",", "=")
-    ''' da "1.0.0.0". "" si la clave no está.
+    ''' Value of a key in a string of pairs: ExtraeValorCadena("a, Version=1.0.0.0", "Version", ",", "=")
+    ''' gives "1.0.0.0". "" when the key is not there.
     ''' </summary>
     Public Function ExtraeValorCadena(Cadena As String, Clave As String, SeparadorElementos As String, SeparadorValor As String) As String
         For Each elemento In Cadena.Split(SeparadorElementos)
@@ -47,15 +47,15 @@ Public Module Utilidades
     End Function
 
     ''' <summary>
-    ''' Nombres de los meses, de Enero a Diciembre.
+    ''' Names of the months, from January to December.
     ''' </summary>
     Public Function Meses() As List(Of DescripcionValor)
         Return Enumerable.Range(1, 12).Select(Function(m) New DescripcionValor With {.Descripcion = clFuncionesGenericas.MesEnCastellano(New Date(2000, m, 1)), .Valor = m}).ToList
     End Function
 
     ''' <summary>
-    ''' Convierte una fecha en texto: AAAAMMDD si FormatoAAAAMMDD, si no DDMMAAAA. Nothing si no es
-    ''' una fecha válida.
+    ''' Converts a date written as text: yyyyMMdd when FormatoAAAAMMDD, else ddMMyyyy. Nothing if it is not
+    ''' a valid date.
     ''' </summary>
     Public Function FechaStringADate(Fecha As String, FormatoAAAAMMDD As Boolean) As Date?
         Dim d As Date
@@ -68,15 +68,15 @@ Public Module Utilidades
     End Sub
 
     ''' <summary>
-    ''' Directorio temporal de la aplicación.
+    ''' Temporary directory of the application.
     ''' </summary>
     Private Function DirectorioTemporal(Aplicacion As String) As String
         Return Path.Combine(Path.GetTempPath(), Aplicacion)
     End Function
 
     ''' <summary>
-    ''' Crea un directorio nuevo dentro del temporal de la aplicación y lo devuelve terminado en
-    ''' separador.
+    ''' Creates a new directory inside the application's temporary one and returns it ending in a
+    ''' separator.
     ''' </summary>
     Public Function ObtieneDirectorioAleatorio(Aplicacion As String) As String
         Dim d = Path.Combine(DirectorioTemporal(Aplicacion), Path.GetRandomFileName())
@@ -85,14 +85,14 @@ Public Module Utilidades
     End Function
 
     ''' <summary>
-    ''' Ruta de un fichero temporal nuevo con la extensión dada (".pdf").
+    ''' Path of a new temporary file with the given extension (".pdf").
     ''' </summary>
     Public Function ObtieneFicheroAleatorio(Extension As String) As String
         Return Path.Combine(Path.GetTempPath(), Path.GetFileNameWithoutExtension(Path.GetRandomFileName()) & Extension)
     End Function
 
     ''' <summary>
-    ''' Borra el directorio temporal de la aplicación; lo que esté en uso se queda.
+    ''' Deletes the application's temporary directory; whatever is in use stays.
     ''' </summary>
     Public Sub EliminaDirectorioTemporal(Aplicacion As String)
         Try
@@ -102,7 +102,7 @@ Public Module Utilidades
     End Sub
 
     ''' <summary>
-    ''' Escribe los bytes en el fichero. Sin sobrescribir, un fichero existente da IOException.
+    ''' Writes the bytes to the file. Without overwriting, an existing file gives IOException.
     ''' </summary>
     Public Sub ByteArrayAFichero(byteArray As Byte(), fichero As String, sobrescribir As Boolean)
         Using fs As New FileStream(fichero, If(sobrescribir, FileMode.Create, FileMode.CreateNew))
@@ -113,9 +113,9 @@ Public Module Utilidades
     Private ReadOnly Serializadores As New Dictionary(Of Type, XmlSerializer)
 
     ''' <summary>
-    ''' XmlSerializer del tipo sin las propiedades de navegación (Overridable, como en las
-    ''' entidades), de modo que cada entidad se escribe solo con sus propios campos. Se guarda uno
-    ''' por tipo.
+    ''' XmlSerializer of the type without the navigation properties (Overridable, as in the
+    ''' entities), so that each entity is written with its own fields only. One is kept
+    ''' per type.
     ''' </summary>
     Private Function Serializador(Tipo As Type) As XmlSerializer
         SyncLock Serializadores
@@ -146,7 +146,7 @@ Public Module Utilidades
     End Function
 
     ''' <summary>
-    ''' El objeto en XML.
+    ''' The object as XML.
     ''' </summary>
     Public Function Serializar(Objeto As Object) As String
         Using sw As New StringWriter()
@@ -156,7 +156,7 @@ Public Module Utilidades
     End Function
 
     ''' <summary>
-    ''' Escribe el objeto en XML en el fichero.
+    ''' Writes the object as XML to the file.
     ''' </summary>
     Public Sub Serializar(Objeto As Object, Fichero As String)
         Using fs As New FileStream(Fichero, FileMode.Create)
@@ -165,7 +165,7 @@ Public Module Utilidades
     End Sub
 
     ''' <summary>
-    ''' Lee un objeto del tipo dado del XML que escribe Serializar.
+    ''' Reads an object of the given type from the XML that Serializar writes.
     ''' </summary>
     Public Function Deserializar(Xml As String, Tipo As Type) As Object
         Using sr As New StringReader(Xml)
@@ -174,8 +174,8 @@ Public Module Utilidades
     End Function
 
     ''' <summary>
-    ''' Como Deserializar, pero devuelve Nothing en lugar de lanzar una excepción si el XML no se
-    ''' puede leer.
+    ''' Like Deserializar, but returns Nothing instead of throwing an exception when the XML cannot
+    ''' be read.
     ''' </summary>
     Public Function DeserializarSinErrores(Xml As String, Tipo As Type) As Object
         Try

@@ -1,9 +1,9 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Comprueba un documento de identidad español: NIF (8 cifras y letra), NIE (X, Y o Z, 7 cifras y
-''' letra) o CIF (letra, 7 cifras y dígito o letra de control). Se ignoran espacios, guiones y
-''' puntos y no distingue mayúsculas.
+''' Checks a Spanish identity document: NIF (8 digits and a letter), NIE (X, Y or Z, 7 digits and
+''' a letter) or CIF (letter, 7 digits and a check digit or letter). Spaces, hyphens and
+''' dots are ignored, and case does not matter.
 ''' </summary>
 Public Class ValidarDocumentoIdentidad
     Private Const LetrasNIF As String = "TRWAGMYFPDXBNJZSQVHLCKE"
@@ -21,16 +21,16 @@ Public Class ValidarDocumentoIdentidad
     End Function
 
     ''' <summary>
-    ''' La letra inicial vale 0 (X), 1 (Y) o 2 (Z) y el resto se comprueba como un NIF.
+    ''' The leading letter counts as 0 (X), 1 (Y) or 2 (Z) and the rest is checked as a NIF.
     ''' </summary>
     Private Shared Function EsNIE(d As String) As Boolean
         Return Regex.IsMatch(d, "^[XYZ]\d{7}[A-Z]$") AndAlso EsNIF("XYZ".IndexOf(d(0)).ToString & d.Substring(1))
     End Function
 
     ''' <summary>
-    ''' Control: las cifras en posición par se suman; las de posición impar se doblan y se suman
-    ''' sus dígitos. El dígito es (10 - suma mod 10) mod 10 y la letra la de ese índice en
-    ''' "JABCDEFGHI". Las sociedades A, B, E y H llevan dígito; N, P, Q, R, S y W letra.
+    ''' Check: the digits in even positions are added; those in odd positions are doubled and their
+    ''' digits added. The digit is (10 - sum mod 10) mod 10 and the letter the one at that index in
+    ''' "JABCDEFGHI". Companies A, B, E and H take a digit; N, P, Q, R, S and W a letter.
     ''' </summary>
     Private Shared Function EsCIF(d As String) As Boolean
         If Not Regex.IsMatch(d, "^[ABCDEFGHJNPQRSUVW]\d{7}[0-9A-J]$") Then Return False

@@ -1,20 +1,20 @@
 Imports DevExpress.Xpf.Docking
 
 ''' <summary>
-''' Estado compartido por todas las aplicaciones abiertas: el gestor de paneles de la ventana
-''' principal y el refresco de las aplicaciones que muestran datos guardados por otra.
+''' State shared by all the open applications: the panel manager of the main window and the
+''' refreshing of the applications that show data saved by another one.
 ''' </summary>
 Public Class Comun
 
     ''' <summary>
-    ''' Gestor de paneles de la ventana principal. quataLio lo toma del primer DocumentGroup que abre.
+    ''' Panel manager of the main window. quataLio takes it from the first DocumentGroup it opens.
     ''' </summary>
     Public Shared Property dm As DockLayoutManager
 
     ''' <summary>
-    ''' Recorre los paneles que cuelgan de Contenedor y refresca, si lo admiten (HabilitarRefresco),
-    ''' las aplicaciones del tipo TipoAplicacion: las búsquedas que listan el registro guardado. Se
-    ''' saltan Origen y el panel del propio registro (Tag = idRegistro).
+    ''' Walks the panels under Contenedor and refreshes, when they allow it (HabilitarRefresco),
+    ''' the applications of type TipoAplicacion: the searches that list the saved record. Origen
+    ''' and the panel of the record itself (Tag = idRegistro) are skipped.
     ''' </summary>
     Public Shared Sub RefrescaAplicaciones(Contenedor As Object, Origen As quataLio, idRegistro As String, TipoAplicacion As Type)
         Dim Grupo = TryCast(Contenedor, LayoutGroup)

@@ -1,13 +1,13 @@
 Imports DevExpress.Xpf.Editors.Validation
 
 ''' <summary>
-''' Opciones generales del marco de pantallas; la aplicación las fija al arrancar. Son campos
-''' compartidos, así FuncionModoSuperUsuario(ap) llama directamente al delegado.
+''' General options of the screen framework; the application sets them at start-up. They are
+''' shared fields, so FuncionModoSuperUsuario(ap) calls the delegate directly.
 ''' </summary>
 Public Class Configuracion
     Public Shared ComportamientoValidacion As InvalidValueBehavior = InvalidValueBehavior.WaitForValidValue
     ''' <summary>
-    ''' Decide si el usuario puede pasar a modo super usuario (Mayús+Pausa) en la aplicación dada.
+    ''' Decides whether the user may switch to superuser mode (Shift+Pause) in the given application.
     ''' </summary>
     Public Shared FuncionModoSuperUsuario As Func(Of quataLio, Boolean)
     Public Shared MostrarBotonCerrarEnPestaña As Boolean

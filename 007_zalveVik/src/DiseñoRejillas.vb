@@ -5,7 +5,7 @@ Public Enum OperacionDiseñoEnum
 End Enum
 
 ''' <summary>
-''' Diseño guardado de las rejillas de una aplicación; se guarda serializado en XML.
+''' Saved layout of the grids of an application; it is stored serialized as XML.
 ''' </summary>
 Public Class DiseñoRejillas
     Public Property Rejillas As New List(Of DiseñoRejilla)
@@ -13,14 +13,14 @@ End Class
 
 Public Class DiseñoRejilla
     ''' <summary>
-    ''' PropiedadesTS.Id de la rejilla.
+    ''' PropiedadesTS.Id of the grid.
     ''' </summary>
     Public Property Id As String
     Public Property Diseño As Byte()
 End Class
 
 ''' <summary>
-''' Un diseño de la lista que muestra dxwDiseñoColumnas.
+''' A layout in the list that dxwDiseñoColumnas shows.
 ''' </summary>
 Public Class DiseñoGuardado
     Public Property idDiseño As Integer

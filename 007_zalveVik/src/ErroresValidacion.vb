@@ -5,8 +5,8 @@ Imports DevExpress.Xpf.Grid
 Imports DevExpress.XtraEditors.DXErrorProvider
 
 ''' <summary>
-''' Errores de validación de una aplicación, por id (un error por id), mostrados en el panel de
-''' mensajes de su contenedor, que sólo se ve cuando hay errores.
+''' Validation errors of an application, by id (one error per id), shown in the message panel
+''' of its container, which is only visible when there are errors.
 ''' </summary>
 Public Class ErroresValidacion
 
@@ -26,8 +26,8 @@ Public Class ErroresValidacion
     End Property
 
     ''' <summary>
-    ''' Añade el error (sustituye al de igual id). Si e es la validación de un editor o de una fila,
-    ''' un error crítico la marca como no válida.
+    ''' Adds the error (replacing the one with the same id). When e is the validation of an editor or a row,
+    ''' a critical error marks it as invalid.
     ''' </summary>
     Public Sub AgregaError(ErrorValidacion As ErrorValidacion, e As Object)
         Quita(Function(x) x.id = ErrorValidacion.id)
@@ -49,7 +49,7 @@ Public Class ErroresValidacion
     End Sub
 
     ''' <summary>
-    ''' Quita los errores cuyo id empieza por Prefijo.
+    ''' Removes the errors whose id starts with Prefijo.
     ''' </summary>
     Public Sub LimpiarErrores(Prefijo As String)
         Quita(Function(x) x.id IsNot Nothing AndAlso x.id.StartsWith(Prefijo))
@@ -57,7 +57,7 @@ Public Class ErroresValidacion
     End Sub
 
     ''' <summary>
-    ''' Con Todos quita todos los errores.
+    ''' With Todos, removes all the errors.
     ''' </summary>
     Public Sub LimpiarErrores(Todos As Boolean)
         If Todos Then Errores.Clear()
@@ -71,7 +71,7 @@ Public Class ErroresValidacion
     End Sub
 
     ''' <summary>
-    ''' Vuelca los mensajes en el panel y lo muestra sólo si hay alguno.
+    ''' Puts the messages in the panel and shows it only when there is any.
     ''' </summary>
     Public Sub RellenaErrores()
         Lista.ItemsSource = Errores.Select(Function(er) er.ErrorContent).ToList

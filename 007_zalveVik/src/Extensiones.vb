@@ -1,14 +1,14 @@
 Imports System.Runtime.CompilerServices
 
 ''' <summary>
-''' Extensiones de uso general del marco.
+''' General-purpose extensions of the framework.
 ''' </summary>
 Public Module Extensiones
 
     ''' <summary>
-    ''' Tabla con una columna por propiedad pública de valor simple (números, texto, fechas, enumerados)
-    ''' del tipo de los elementos (el del primer elemento cuando T es Object) y una fila por elemento;
-    ''' las navegaciones se omiten, DateOnly pasa a fecha y Nothing queda como DBNull.
+    ''' Table with one column per public property of simple value (numbers, text, dates, enums)
+    ''' of the items' type (the first item's when T is Object) and one row per item;
+    ''' navigations are left out, DateOnly becomes a date and Nothing becomes DBNull.
     ''' </summary>
     <Extension()>
     Public Function CopyToDataTable(Of T)(Datos As IEnumerable(Of T)) As DataTable

@@ -5,8 +5,8 @@ Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Grid
 
 ''' <summary>
-''' Contenedor de cada aplicación (quataLio): barra de botones, panel de contenido, panel de mensajes
-''' y animaciones. quataLio lo crea en ConfiguraAplicacion y lo coloca en su DocumentPanel.
+''' Container of each application (quataLio): button bar, content panel, message panel
+''' and animations. quataLio creates it in ConfiguraAplicacion and places it in its DocumentPanel.
 ''' </summary>
 Public Class Frm
 
@@ -24,7 +24,7 @@ Public Class Frm
     End Sub
 
     ''' <summary>
-    ''' Guardar devuelve True cuando no se ha guardado; sólo tras guardar se abre la búsqueda.
+    ''' Guardar returns True when nothing was saved; the search opens only after saving.
     ''' </summary>
     Public Sub btGuardarYBuscar_ItemClick(sender As Object, e As ItemClickEventArgs)
         If Not _Aplicacion.Guardar(sender, e) Then _Aplicacion.LanzaGuardarYBuscarNuevoRegistro()
@@ -47,8 +47,8 @@ Public Class Frm
     End Sub
 
     ''' <summary>
-    ''' Con la casilla marcada la rejilla de selección muestra su columna de selección múltiple, y
-    ''' Eliminar borra los registros marcados.
+    ''' With the box checked, the selection grid shows its multiple-selection column, and
+    ''' Eliminar deletes the checked records.
     ''' </summary>
     Private Sub btSeleccionar_ItemClick(sender As Object, e As ItemClickEventArgs)
         Dim g = _Aplicacion.GridSeleccion
@@ -85,8 +85,8 @@ Public Class Frm
     End Sub
 
     ''' <summary>
-    ''' Exporta a Excel la rejilla de selección (o la primera rejilla): sólo los registros marcados
-    ''' cuando la selección está activa, si no la vista entera.
+    ''' Exports the selection grid (or the first grid) to Excel: only the checked records
+    ''' when selection is active, otherwise the whole view.
     ''' </summary>
     Private Sub btExportar_ItemClick(sender As Object, e As ItemClickEventArgs)
         Try
@@ -109,7 +109,7 @@ Public Class Frm
     End Sub
 
     ''' <summary>
-    ''' La ayuda recibe el nombre completo del tipo de la aplicación, el mismo código que el diseño.
+    ''' Help receives the full type name of the application, the same code as the layout.
     ''' </summary>
     Private Sub btAyuda_ItemClick(sender As Object, e As ItemClickEventArgs)
         _Aplicacion.DelegadoAyuda?.Invoke(_Aplicacion.GetType().ToString())
@@ -118,8 +118,8 @@ Public Class Frm
 
 #Region "Diseño de rejillas"
     ''' <summary>
-    ''' Diseño de todas las rejillas de la aplicación, como DiseñoRejillas serializado en texto UTF-16.
-    ''' Una rejilla sin Id toma su nombre, o "tsRejilla-n" por su posición.
+    ''' Layout of all the grids of the application, as DiseñoRejillas serialized to UTF-16 text.
+    ''' A grid without an Id takes its name, or "tsRejilla-n" by its position.
     ''' </summary>
     Public Function ObtieneDiseñoActual() As Byte()
         Dim DR As New DiseñoRejillas
@@ -147,7 +147,7 @@ Public Class Frm
     End Sub
 
     ''' <summary>
-    ''' Vuelve al diseño que tenían las rejillas antes de aplicar el guardado.
+    ''' Restores the layout the grids had before the saved one was applied.
     ''' </summary>
     Private Sub btDiseñoOriginal_ItemClick(sender As Object, e As ItemClickEventArgs)
         If _Aplicacion.DiseñoOriginal Is Nothing Then Exit Sub
@@ -161,8 +161,8 @@ Public Class Frm
 
 #Region "Animaciones"
     ''' <summary>
-    ''' Muestra un aviso que aparece y se desvanece. En rojo, con errores pendientes, abre además la
-    ''' ventana de errores junto a la aplicación.
+    ''' Shows a notice that appears and fades away. In red, with pending errors, it also opens the
+    ''' errors window next to the application.
     ''' </summary>
     Public Sub IniciaAnimacion(Texto As String, Color As Color)
         tbAnimacion.Text = Texto
@@ -178,7 +178,7 @@ Public Class Frm
     End Sub
 
     ''' <summary>
-    ''' Aviso que parpadea sin fin (modo super usuario).
+    ''' Notice that blinks endlessly (superuser mode).
     ''' </summary>
     Public Sub IniciaAnimacionBlink(Texto As String, Color As Color)
         tbAnimacionBlink.Text = Texto

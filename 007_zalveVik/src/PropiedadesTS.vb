@@ -1,5 +1,5 @@
 ''' <summary>
-''' Cómo se puede modificar un campo o una rejilla según el registro sea nuevo o existente.
+''' How a field or a grid can be modified depending on whether the record is new or existing.
 ''' </summary>
 Public Enum TiposModificacion
     Modificable
@@ -9,8 +9,8 @@ Public Enum TiposModificacion
 End Enum
 
 ''' <summary>
-''' Propiedades de un control de una aplicación (tsLayoutItem, tsGridControl o un editor con
-''' tsPropiedadTS.Propiedadest). NumeroObjeto lo pone quataLio al recorrer la pantalla.
+''' Properties of a control of an application (tsLayoutItem, tsGridControl or an editor with
+''' tsPropiedadTS.Propiedadest). quataLio sets NumeroObjeto as it walks the screen.
 ''' </summary>
 Public Class PropiedadesTS
     Public Property NumeroObjeto As Integer
@@ -18,25 +18,25 @@ Public Class PropiedadesTS
     Public Property Obligatorio As Boolean
     Public Property Unico As Boolean
     ''' <summary>
-    ''' Intro pasa al siguiente control.
+    ''' Enter moves to the next control.
     ''' </summary>
     Public Property CapturarEnter As Boolean = True
     ''' <summary>
-    ''' El control es destino de Intro; la navegación sólo se detiene en estos.
+    ''' The control is a target of Enter; navigation only stops on these.
     ''' </summary>
     Public Property UsualCorreccion As Boolean = True
     Public Property MayusculasMinusculas As CharacterCasing = CharacterCasing.Normal
     Public Property NombreCampo As String
     Public Property NombreMostrar As String
     ''' <summary>
-    ''' Clave del diseño guardado de una rejilla.
+    ''' Key of the saved layout of a grid.
     ''' </summary>
     Public Property Id As String
 End Class
 
 ''' <summary>
-''' Propiedades propias de una tsGridControl: permisos, borrado y exportación de líneas, y campos
-''' obligatorios o únicos de cada fila (nombres separados por comas).
+''' Properties of a tsGridControl itself: permissions, deleting and exporting lines, and the fields
+''' required or unique in each row (names separated by commas).
 ''' </summary>
 Public Class PropiedadesTSGC
     Public Property PermisosDefecto As renveVik.Permisos
@@ -49,7 +49,7 @@ Public Class PropiedadesTSGC
 End Class
 
 ''' <summary>
-''' Propiedad adjunta para dar PropiedadesTS a un editor desde XAML.
+''' Attached property that gives an editor its PropiedadesTS from XAML.
 ''' </summary>
 Public Class tsPropiedadTS
     Public Shared ReadOnly PropiedadestProperty As DependencyProperty = DependencyProperty.RegisterAttached("Propiedadest", GetType(PropiedadesTS), GetType(tsPropiedadTS))

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Resultado de dxwInicioAplicacion.
+''' Result of dxwInicioAplicacion.
 ''' </summary>
 Public Enum RespuestaInicioAplicacion
     BUSQUEDA_RAPIDA
@@ -9,7 +9,7 @@ Public Enum RespuestaInicioAplicacion
 End Enum
 
 ''' <summary>
-''' Acción que ofrece una aplicación en su lista de acciones (Frm.cbAcciones).
+''' Action an application offers in its list of actions (Frm.cbAcciones).
 ''' </summary>
 Public Class Accion
     Public Property idAccion As Integer
@@ -17,7 +17,7 @@ Public Class Accion
 End Class
 
 ''' <summary>
-''' Plantilla de impresión que ofrece una aplicación (Frm.cbPlantillaAImprimir).
+''' Print template an application offers (Frm.cbPlantillaAImprimir).
 ''' </summary>
 Public Class Plantilla
     Public Property idPlantilla As Integer

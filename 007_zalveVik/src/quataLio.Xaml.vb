@@ -1,5 +1,5 @@
 ''' <summary>
-''' Datos del registro que una pantalla declara en su XAML.
+''' Record data that a screen declares in its XAML.
 ''' </summary>
 Partial Public MustInherit Class quataLio
     Inherits UserControl
@@ -26,7 +26,7 @@ Partial Public MustInherit Class quataLio
 
     Public Property NombreTabla As String
     ''' <summary>
-    ''' Código del permiso de la aplicación.
+    ''' Code of the application's permission.
     ''' </summary>
     Public Property _ap As String
     Public Property _destacar As Boolean

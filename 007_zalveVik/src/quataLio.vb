@@ -59,8 +59,8 @@ Partial Public MustInherit Class quataLio
 	Public Property ObjetoActual As Object
 	Private _Contexto As ItsContexto
 	''' <summary>
-	''' Al cambiar de contexto se escucha su GuardandoCambios, para refrescar las demás aplicaciones
-	''' tras cualquier guardado.
+	''' When the context changes its GuardandoCambios is handled, to refresh the other applications
+	''' after any save.
 	''' </summary>
 	Public Property Contexto As ItsContexto
 		Get

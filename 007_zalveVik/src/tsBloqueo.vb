@@ -1,7 +1,7 @@
 ''' <summary>
-''' Bloqueo de un registro abierto, tal como lo devuelve el delegado de bloqueo de la aplicación.
-''' Version crece con cada guardado del registro; quataLio la compara para detectar cambios de otra
-''' sesión.
+''' Lock on an open record, as the lock delegate of the application returns it.
+''' Version grows with each save of the record; quataLio compares it to detect changes from another
+''' session.
 ''' </summary>
 Public Class tsBloqueo
     Public Enum TipoBloqueoEnum
@@ -14,7 +14,7 @@ Public Class tsBloqueo
     Public Property Tipobloqueo As TipoBloqueoEnum
     Public Property PermitirGuardarConCambios As Boolean
     ''' <summary>
-    ''' Bloqueos del mismo registro que tienen otras sesiones.
+    ''' Locks on the same record held by other sessions.
     ''' </summary>
     Public Property OtrosBloqueos As Integer
 

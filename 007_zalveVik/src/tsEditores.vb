@@ -2,14 +2,14 @@ Imports DevExpress.Xpf.Editors
 Imports DevExpress.Xpf.Grid
 
 ''' <summary>
-''' Texto de varias líneas.
+''' Multi-line text.
 ''' </summary>
 Public Class tsMemoEdit
     Inherits MemoEdit
 End Class
 
 ''' <summary>
-''' Fondo alterno de las filas de una rejilla (RowStyle): las impares sombreadas.
+''' Alternating background of the rows of a grid (RowStyle): odd rows shaded.
 ''' </summary>
 Public Class ColorFilaConverter
     Implements IValueConverter
@@ -30,7 +30,7 @@ Public Class ColorFilaConverter
 End Class
 
 ''' <summary>
-''' Pie de una rejilla con el número de filas que muestra.
+''' Footer of a grid with the number of rows it shows.
 ''' </summary>
 Public Class uc_GroupFooter
     Inherits UserControl

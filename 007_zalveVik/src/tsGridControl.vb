@@ -564,12 +564,12 @@ Public Class tsGridControl
 
 #Region "Propiedades de XAML"
     ''' <summary>
-    ''' Muestra el panel de agrupación de la vista. Como TieneTotales, se guarda y se aplica a la
-    ''' vista al cargar, porque en XAML se fija antes de que la rejilla tenga su vista.
+    ''' Shows the group panel of the view. Like TieneTotales, it is kept and applied to the
+    ''' view on loading, because XAML sets it before the grid has its view.
     ''' </summary>
     Public Property TienePanelAgrupacion As Boolean?
     ''' <summary>
-    ''' Muestra la fila de totales de la vista.
+    ''' Shows the totals row of the view.
     ''' </summary>
     Public Property TieneTotales As Boolean?
 
@@ -581,7 +581,7 @@ Public Class tsGridControl
     End Sub
 
     ''' <summary>
-    ''' Marca adjunta de una vista paginada (la vista de tabla no pagina: queda como dato).
+    ''' Attached flag of a paged view (the table view does not page: it stays as data).
     ''' </summary>
     Public Shared ReadOnly TienePaginadorProperty As DependencyProperty = DependencyProperty.RegisterAttached("TienePaginador", GetType(Boolean), GetType(tsGridControl))
     Public Shared Function GetTienePaginador(d As DependencyObject) As Boolean
@@ -592,7 +592,7 @@ Public Class tsGridControl
     End Sub
 
     ''' <summary>
-    ''' Texto del panel de búsqueda, enlazable.
+    ''' Text of the search panel, bindable.
     ''' </summary>
     Public Shared ReadOnly BusquedaTextoProperty As DependencyProperty = DependencyProperty.Register("BusquedaTexto", GetType(String), GetType(tsGridControl),
         New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, Sub(d, e) If CType(d, tsGridControl).View IsNot Nothing Then CType(d, tsGridControl).View.SearchString = e.NewValue))

@@ -12,7 +12,7 @@ Public Class tsLayoutItem
     Public Event cargado()
 
     ''' <summary>
-    ''' Campo que edita el elemento (PropiedadesTS.NombreCampo).
+    ''' Field the item edits (PropiedadesTS.NombreCampo).
     ''' </summary>
     Public Property NombreCampo As String
         Get
@@ -23,7 +23,7 @@ Public Class tsLayoutItem
         End Set
     End Property
     ''' <summary>
-    ''' Campos que muestra y guarda un editor de lista (DisplayMember y ValueMember).
+    ''' Fields a list editor shows and stores (DisplayMember and ValueMember).
     ''' </summary>
     Public Property CampoTexto As String
     Public Property CampoValor As String

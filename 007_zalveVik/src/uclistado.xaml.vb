@@ -4,7 +4,7 @@ Imports System.Windows
 
 Public Class ucListado
     ''' <summary>
-    ''' Muestra los datos, de sólo lectura, en una pestaña nueva del grupo.
+    ''' Shows the data, read-only, in a new tab of the group.
     ''' </summary>
     Public Shared Sub MuestraListado(ByVal Datos As Object, ByVal Titulo As String, ByVal dg As DocumentGroup)
         Dim Listado As New ucListado With {._Titulo = Titulo, ._Datos = Datos}

@@ -1,14 +1,14 @@
 Namespace Bancos
 
 ''' <summary>
-''' Cálculos bancarios: IBAN (ISO 13616, módulo 97), dígitos de control de la cuenta española y
-''' identificador de acreedor SEPA.
+''' Bank calculations: IBAN (ISO 13616, modulo 97), check digits of a Spanish account and the
+''' SEPA creditor identifier.
 ''' </summary>
 Public Class Genericas
 
     ''' <summary>
-    ''' Un IBAN es correcto si tiene la forma país, dos dígitos y hasta 30 letras o cifras, y su
-    ''' resto módulo 97 es 1. Los espacios no cuentan.
+    ''' An IBAN is valid when it has the form country, two digits and up to 30 letters or digits, and its
+    ''' remainder modulo 97 is 1. Spaces do not count.
     ''' </summary>
     Public Shared Function IBANCorrecto(ByVal IBAN As String) As Boolean
         If IBAN Is Nothing Then Return False
@@ -18,14 +18,14 @@ Public Class Genericas
     End Function
 
     ''' <summary>
-    ''' Identificador de acreedor SEPA: país, dígitos de control sobre NIF y país, sufijo y NIF.
+    ''' SEPA creditor identifier: country, check digits over NIF and country, suffix and NIF.
     ''' </summary>
     Public Shared Function CalcularIdentificadorSEPA(ByVal NIF As String, ByVal Pais As String, ByVal Sufijo As String) As String
         Return Pais & DigitosIBAN(NIF & Pais) & Sufijo & NIF
     End Function
 
     ''' <summary>
-    ''' IBAN de una cuenta: país, dígitos de control y la cuenta (entidad, oficina, control y número).
+    ''' IBAN of an account: country, check digits and the account (bank, branch, check and number).
     ''' </summary>
     Public Shared Function CalcularIBAN(ByVal Pais As String, ByVal Entidad As String, ByVal Oficina As String, ByVal DC As String, ByVal Cuenta As String) As String
         Dim BBAN As String = Entidad & Oficina & DC & Cuenta
@@ -33,9 +33,9 @@ Public Class Genericas
     End Function
 
     ''' <summary>
-    ''' Los dos dígitos de control de una cuenta española: el primero de entidad y oficina, el segundo
-    ''' del número de cuenta. Las partes se completan con ceros a la izquierda (4, 4 y 10 cifras), de
-    ''' modo que se puede llamar también con números.
+    ''' The two check digits of a Spanish account: the first from bank and branch, the second
+    ''' from the account number. The parts are padded with zeros on the left (4, 4 and 10 digits), so
+    ''' it can also be called with numbers.
     ''' </summary>
     Public Shared Function CalcularDigitoControlBancario(ByVal Entidad As String, ByVal Oficina As String, ByVal Cuenta As String) As String
         Return DigitoControl("00" & Entidad.PadLeft(4, "0"c) & Oficina.PadLeft(4, "0"c)) & DigitoControl(Cuenta.PadLeft(10, "0"c))
@@ -52,14 +52,14 @@ Public Class Genericas
     End Function
 
     ''' <summary>
-    ''' 98 menos el resto módulo 97 de la cadena seguida de "00", con dos cifras.
+    ''' 98 minus the remainder modulo 97 of the string followed by "00", as two digits.
     ''' </summary>
     Private Shared Function DigitosIBAN(ByVal Cadena As String) As String
         Return (98 - Modulo97(Cadena & "00")).ToString("00")
     End Function
 
     ''' <summary>
-    ''' Resto módulo 97 de la cadena leída como número, con cada letra como 10 (A) a 35 (Z).
+    ''' Remainder modulo 97 of the string read as a number, with each letter as 10 (A) to 35 (Z).
     ''' </summary>
     Private Shared Function Modulo97(ByVal Cadena As String) As Integer
         Dim Resto As Integer = 0

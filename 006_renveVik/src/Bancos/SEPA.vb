@@ -1,8 +1,8 @@
 Namespace Bancos.SEPA
 
 ''' <summary>
-''' Datos de un fichero de adeudos directos SEPA (19.14): el presentador, la fecha de cargo y los
-''' acreedores con sus recibos.
+''' Data of a SEPA direct debit file (19.14): the initiating party, the collection date and the
+''' creditors with their receipts.
 ''' </summary>
 Public Class DatosFichero
     Public Property ReferenciaIdentificativa As String
@@ -12,7 +12,7 @@ Public Class DatosFichero
 End Class
 
 ''' <summary>
-''' Acreedor (o presentador: nombre, NIF y sufijo), su cuenta de abono y sus recibos.
+''' Creditor (or initiating party: name, NIF and suffix), its credit account and its receipts.
 ''' </summary>
 Public Class DatosAcreedor
     Public Property Nombre As String
@@ -27,7 +27,7 @@ Public Class DatosAcreedor
 End Class
 
 ''' <summary>
-''' Recibo que se adeuda en la cuenta del deudor, con los datos de su mandato.
+''' Receipt debited to the debtor's account, with the details of its mandate.
 ''' </summary>
 Public Class DatosRecibo
     Public Property CodigoReferencia As String

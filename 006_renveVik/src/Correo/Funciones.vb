@@ -5,9 +5,9 @@ Imports System.Net.Mail
 Namespace Correo
 Public Class Funciones
     ''' <summary>
-    ''' Envía un correo por SMTP. Destino, cc y cco admiten varias direcciones separadas por ";" o
-    ''' ",". El remitente es la dirección que figura como origen; si va vacío se usa el usuario.
-    ''' Con ssl se usa STARTTLS.
+    ''' Sends an e-mail through SMTP. destino, cc and cco take several addresses separated by ";" or
+    ''' ",". The sender is the address shown as the origin; when it is empty the user is used.
+    ''' With ssl, STARTTLS is used.
     ''' </summary>
     Public Shared Sub EnviaCorreo(servidor As String, usuario As String, destino As String, asunto As String, mensaje As String, adjuntos As List(Of FicheroAdjunto), cc As String, cco As String, remitente As String, password As String, puerto As Integer, ssl As Boolean)
         Using correo As New MailMessage()

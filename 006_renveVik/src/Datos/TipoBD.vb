@@ -1,7 +1,7 @@
 Namespace Enumeraciones
 
 ''' <summary>
-''' Tipo de servidor de una base de datos (Datos.BBDD.Tipo).
+''' Server type of a database (Datos.BBDD.Tipo).
 ''' </summary>
 Public Enum TipoBD
     MySql

@@ -3,13 +3,13 @@ Imports System.Runtime.CompilerServices
 Namespace Extensiones
 Partial Public Module StringExtensions
     ''' <summary>
-    ''' Caracteres de HP Roman-8 de &amp;HA0 a &amp;HFE, en ese orden. Por debajo de &amp;HA0 el juego
-    ''' coincide con Windows.
+    ''' HP Roman-8 characters from &amp;HA0 to &amp;HFE, in that order. Below &amp;HA0 the set
+    ''' matches Windows.
     ''' </summary>
     Private ReadOnly Roman8Superior As String = ChrW(&HA0) & "ÀÂÈÊËÎÏ´ˋˆ¨˜ÙÛ₤¯Ýý°ÇçÑñ¡¿¤£¥§ƒ¢âêôûáéóúàèòùäëöüÅîØÆåíøæÄìÖÜÉïßÔÁÃãÐðÍÌÓÒÕõŠšÚŸÿÞþ·µ¶¾—¼½ªº«■»±"
 
     ''' <summary>
-    ''' Texto en hexadecimal (dos cifras por byte) a cadena, un carácter por byte.
+    ''' Hexadecimal text (two digits per byte) to a string, one character per byte.
     ''' </summary>
     <Extension()>
     Public Function HexToString(Hex As String) As String
@@ -17,7 +17,7 @@ Partial Public Module StringExtensions
     End Function
 
     ''' <summary>
-    ''' Cadena cuyos caracteres son bytes de HP Roman-8 a texto de Windows.
+    ''' String whose characters are HP Roman-8 bytes to Windows text.
     ''' </summary>
     <Extension()>
     Public Function ConvierteDeRoman8AWindows(Cadena As String) As String
@@ -30,8 +30,8 @@ Partial Public Module StringExtensions
     End Function
 
     ''' <summary>
-    ''' Cambia cada carácter de Origen por el de la misma posición en Destino; los que no están en
-    ''' Permitidos quedan como espacio.
+    ''' Replaces each character of Origen with the one at the same position in Destino; those not in
+    ''' Permitidos become a space.
     ''' </summary>
     <Extension()>
     Public Function ConvierteAAlfanumerico(Cadena As String, Origen As String, Destino As String, Permitidos As String) As String
@@ -45,7 +45,7 @@ Partial Public Module StringExtensions
     End Function
 
     ''' <summary>
-    ''' Nothing a cadena vacía.
+    ''' Nothing to an empty string.
     ''' </summary>
     <Extension()>
     Public Function NothingAVacio(Cadena As String) As String

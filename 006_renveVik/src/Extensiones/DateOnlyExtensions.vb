@@ -3,7 +3,7 @@ Imports System.Runtime.CompilerServices
 Namespace Extensiones
 Public Module DateOnlyExtensions
     ''' <summary>
-    ''' La fecha a las 00:00.
+    ''' The date at 00:00.
     ''' </summary>
     <Extension()>
     Public Function ToDateTime(Fecha As DateOnly) As DateTime

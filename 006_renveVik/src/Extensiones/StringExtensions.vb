@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 Namespace Extensiones
 Partial Public Module StringExtensions
     ''' <summary>
-    ''' Corta la cadena a Longitud caracteres como máximo. Nothing queda en Nothing.
+    ''' Cuts the string to at most Longitud characters. Nothing stays Nothing.
     ''' </summary>
     <Extension()>
     Public Function Acortar(Cadena As String, Longitud As Integer) As String
@@ -15,7 +15,7 @@ Partial Public Module StringExtensions
     End Function
 
     ''' <summary>
-    ''' Una dirección de correo con usuario, "@" y un dominio con punto, sin espacios.
+    ''' An e-mail address with a user, "@" and a domain with a dot, without spaces.
     ''' </summary>
     <Extension()>
     Public Function EsEmailValido(Cadena As String) As Boolean
@@ -24,7 +24,7 @@ Partial Public Module StringExtensions
     End Function
 
     ''' <summary>
-    ''' Quita tildes y diéresis: "canción" da "cancion" y "ñ" da "n".
+    ''' Removes accents and diaereses: "canción" gives "cancion" and "ñ" gives "n".
     ''' </summary>
     <Extension()>
     Public Function RemoveDiacritics(Cadena As String) As String

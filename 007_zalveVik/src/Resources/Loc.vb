@@ -3,8 +3,8 @@ Imports System.Windows.Markup
 
 Namespace Global.Resources
     ''' <summary>
-    ''' Texto de la interfaz por clave ({loc:Loc Clave}), leído de Textos.resx; una clave que falta
-    ''' se muestra tal cual.
+    ''' Interface text by key ({loc:Loc Clave}), read from Textos.resx; a missing key
+    ''' is shown as it is.
     ''' </summary>
     Public Class Loc
         Inherits MarkupExtension
