@@ -12,7 +12,7 @@ Public Module Extensiones
     ''' </summary>
     <Extension()>
     Public Function CopyToDataTable(Of T)(Datos As IEnumerable(Of T)) As DataTable
-        Dim Tabla As New DataTable
+        Dim Tabla As New DataTable("Datos")
         Dim Tipo As Type = GetType(T)
         If Tipo Is GetType(Object) AndAlso Datos.Any(Function(d) d IsNot Nothing) Then Tipo = Datos.First(Function(d) d IsNot Nothing).GetType
         Dim Simples = {GetType(String), GetType(Decimal), GetType(Date), GetType(DateOnly), GetType(TimeSpan), GetType(Guid)}

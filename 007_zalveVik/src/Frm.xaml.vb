@@ -50,7 +50,7 @@ Public Class Frm
     ''' Con la casilla marcada la rejilla de selección muestra su columna de selección múltiple, y
     ''' Eliminar borra los registros marcados.
     ''' </summary>
-    Private Sub btSeleccionar_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btSeleccionar_CheckedChanged(sender As Object, e As ItemClickEventArgs)
         Dim g = _Aplicacion.GridSeleccion
         If g Is Nothing Then Exit Sub
         Dim Marcado As Boolean = (btSeleccionar.IsChecked = True)

@@ -222,8 +222,8 @@ Partial Public MustInherit Class quataLio
     End Function
 
     ''' <summary>
-    ''' In EN_AÑADIR only the secondary contexts are reloaded. In EN_EDICION only the main one is
-    ''' reloaded.
+    ''' In EN_AÑADIR only the secondary contexts are reloaded. In EN_EDICION, and in the list
+    ''' states Inicio and Inactivo, only the main one is reloaded.
     ''' </summary>
     Public Sub RefrescaUC(Optional ForzarCambioEstado As Boolean = False, Optional Background As Boolean = False)
 
@@ -249,7 +249,7 @@ Partial Public MustInherit Class quataLio
                 Case renveVik.EstadosAplicacion.EN_AÑADIR
                     Me.EstableceDataContextSecundarios(Background)
 
-                Case renveVik.EstadosAplicacion.EN_EDICION
+                Case renveVik.EstadosAplicacion.EN_EDICION, renveVik.EstadosAplicacion.Inicio, renveVik.EstadosAplicacion.Inactivo
                     Contexto = ObtieneBD()
                     DCPrincipal(Background, False, True)
 

@@ -38,8 +38,11 @@ namespace DevExpress.Xpf.Bars
 
     public class BarCheckItem : BarButtonItem
     {
-        public static readonly DependencyProperty IsCheckedProperty = DependencyProperty.Register("IsChecked", typeof(bool?), typeof(BarCheckItem), new PropertyMetadata(false));
+        public static readonly DependencyProperty IsCheckedProperty = DependencyProperty.Register("IsChecked", typeof(bool?), typeof(BarCheckItem),
+            new PropertyMetadata(false, (d, e) => ((BarCheckItem)d).CheckedChanged?.Invoke(d, new ItemClickEventArgs((BarItem)d))));
         public bool? IsChecked { get => (bool?)GetValue(IsCheckedProperty); set => SetValue(IsCheckedProperty, value); }
+        /// <summary>Raised whenever IsChecked changes, by a click or from code.</summary>
+        public event ItemClickEventHandler CheckedChanged;
     }
 
     [ContentProperty("ItemLinks")]
