@@ -50,7 +50,7 @@ Public Class Frm
     ''' With the box checked, the selection grid shows its multiple-selection column, and
     ''' Eliminar deletes the checked records.
     ''' </summary>
-    Private Sub btSeleccionar_ItemClick(sender As Object, e As ItemClickEventArgs)
+    Private Sub btSeleccionar_CheckedChanged(sender As Object, e As ItemClickEventArgs)
         Dim g = _Aplicacion.GridSeleccion
         If g Is Nothing Then Exit Sub
         Dim Marcado As Boolean = (btSeleccionar.IsChecked = True)
