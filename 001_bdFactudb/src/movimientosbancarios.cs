@@ -237,7 +237,8 @@ namespace bdFactu.db
 
                 return (idConciliacion != null ? true : false);
             }
-            set { _Conciliado = value; OnPropertyChanged(bdfactu.ao.Conciliado); }
+            // A ticked line joins the reconciliation being edited; an unticked one leaves it.
+            set { _Conciliado = value; idConciliacionNavigation = value ? ConciliacionActual_TMP : null; OnPropertyChanged(bdfactu.ao.Conciliado); }
         }
         [NotMapped]
         public virtual conciliacionesbancarias? ConciliacionActual_TMP

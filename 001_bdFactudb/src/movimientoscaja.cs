@@ -678,7 +678,8 @@ public class movimientoscaja : INotifyPropertyChanged
             // En caso contrario actúa de manera informativa y lee el estado identificado en Movimientosdecaja
             return idConciliacion != null;
         }
-        set { _Conciliado = value; OnPropertyChanged(nameof(Conciliado)); }
+        // A ticked row joins the reconciliation being edited; an unticked one leaves it.
+        set { _Conciliado = value; idConciliacionNavigation = value ? ConciliacionActual_TMP : null; OnPropertyChanged(nameof(Conciliado)); }
     }
 
     private conciliacionesbancarias _ConciliacionActual_TMP;

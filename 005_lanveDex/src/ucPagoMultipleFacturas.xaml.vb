@@ -220,12 +220,12 @@ Public Class ucPagoMultipleFacturas
                                               .idUsuario = db.Utilidades.idUsuario,
                                               .Observaciones = If(teObservaciones.EditValue IsNot Nothing, teObservaciones.EditValue.ToString, "")}
                 Linea.EstableceNumeroRecibo()
-                ' Sums only the movements already attached to the invoice; the new receipt is
-                ' added on the next line, so its amount is not part of this total.
+                f.movimientoscaja.Add(Linea)
+                ' Sums the movements attached to the invoice, the new receipt included, so an
+                ' invoice paid in full is left with nothing pending.
                 f.ImportePagado = Math.Round(f.movimientoscaja.Sum(Function(x) x.Importe), 2, MidpointRounding.AwayFromZero)
                 ' DateOnly keeps just the day of the chosen payment date and drops any time part.
                 f.FechaPago = New DateOnly(FechaPago.Year, FechaPago.Month, FechaPago.Day)
-                f.movimientoscaja.Add(Linea)
                 ' Saves once per invoice, so if a later invoice fails, the earlier receipts stay
                 ' saved and the catch only shows the message.
                 bd.SaveChanges()

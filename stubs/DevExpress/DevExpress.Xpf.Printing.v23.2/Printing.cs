@@ -1,8 +1,8 @@
 // Stand-in for DevExpress WPF/Reporting 23.2 (commercial, not served), assembly
 // DevExpress.Xpf.Printing.v23.2: reports, printing system, document preview and the report
-// designer. A report holds its layout (loaded and saved as given) and its parameters and data
-// source; building, showing, printing and exporting report documents is not part of the stand-in
-// and throws NotSupportedException.
+// designer. A report holds its layout (loaded and saved as given), its parameters and data source,
+// and the bands and labels a report built in code adds; building, showing, printing and exporting
+// report documents is not part of the stand-in and throws NotSupportedException.
 using System;
 using System.Collections.ObjectModel;
 using System.IO;
@@ -86,6 +86,7 @@ namespace DevExpress.XtraReports.UI
         byte[] layout = Array.Empty<byte>();
         public string Name { get; set; }
         public object DataSource { get; set; }
+        public Collection<Band> Bands { get; } = new Collection<Band>();
         public ParameterCollection Parameters { get; } = new ParameterCollection();
         public PrintingSystemBase PrintingSystem { get; } = new PrintingSystemBase();
 
@@ -124,6 +125,38 @@ namespace DevExpress.XtraReports.UI
         public void ExportToCsv(string path) => throw PrintingSystemBase.NoDocuments();
         public void ExportToCsv(Stream stream) => throw PrintingSystemBase.NoDocuments();
         public void Dispose() { }
+    }
+
+    /// <summary>Report band: its height and the controls it holds.</summary>
+    public abstract class Band
+    {
+        public float HeightF { get; set; }
+        public Collection<XRControl> Controls { get; } = new Collection<XRControl>();
+    }
+    public class DetailBand : Band { }
+    /// <summary>Detail report: its bands repeat for each item of the DataMember collection.</summary>
+    public class DetailReportBand : Band
+    {
+        public string DataMember { get; set; }
+        public Collection<Band> Bands { get; } = new Collection<Band>();
+    }
+
+    /// <summary>Report control: its text, format, bounds and expression bindings, as set.</summary>
+    public class XRControl
+    {
+        public string Text { get; set; }
+        public string TextFormatString { get; set; }
+        public System.Drawing.RectangleF BoundsF { get; set; }
+        public Collection<ExpressionBinding> ExpressionBindings { get; } = new Collection<ExpressionBinding>();
+    }
+    public class XRLabel : XRControl { }
+
+    /// <summary>Binds a control property to an expression such as "[Campo]"; nothing evaluates it.</summary>
+    public class ExpressionBinding
+    {
+        public ExpressionBinding(string propertyName, string expression) { PropertyName = propertyName; Expression = expression; }
+        public string PropertyName { get; }
+        public string Expression { get; }
     }
 }
 
