@@ -136,7 +136,8 @@ public partial class tscFactu : ItsContexto
     /// <summary>
     /// Saves the pending changes. Each changed entity type's static GuardandoCambios hook runs
     /// first; with GeneraLogs, every saved row of the table named by Aplicacion gets a logs row
-    /// whose Log is the serialized row (its mapped columns), which 005 reads back.
+    /// whose Log is the serialized row (its mapped columns), which 005 reads back; an invoice's
+    /// lines (DETALLESFACTURAS) and a cash movement's file (FICHEROS) get a logs row related to it.
     /// </summary>
     public int GuardarCambios()
     {
@@ -148,14 +149,26 @@ public partial class tscFactu : ItsContexto
         if (GeneraLogs)
             foreach (var c in cambios.Where(x => x.Metadata.GetTableName().ToUpper() == Aplicacion))
             {
-                var copia = Activator.CreateInstance(c.Metadata.ClrType);
-                foreach (var p in c.Metadata.GetProperties().Where(x => x.PropertyInfo != null))
-                    p.PropertyInfo.SetValue(copia, p.PropertyInfo.GetValue(c.Entity));
                 object id = c.Metadata.FindPrimaryKey().Properties[0].PropertyInfo.GetValue(c.Entity);
-                db.logs.GeneraLog(this, c.Metadata.GetTableName(), Aplicacion, id is int i ? i : 0, null, c.State.ToString(), renveVik.Utilidades.Serializar(copia), SuperUsuario);
+                int idLog = db.logs.GeneraLog(this, c.Metadata.GetTableName(), Aplicacion, id is int i ? i : 0, null, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(c.Entity)), SuperUsuario);
+                // 005 rebuilds an invoice's lines and a cash movement's file from the logs related to this one.
+                if (c.Entity is facturas f)
+                    db.logs.GeneraLog(this, "detallesfacturas", "DETALLESFACTURAS", f.idFactura, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(f.detallesfacturas.Select(Copia).Cast<detallesfacturas>().ToList()), SuperUsuario);
+                else if (c.Entity is movimientoscaja m && m.idFicheroNavigation != null)
+                    db.logs.GeneraLog(this, "ficheros", "FICHEROS", m.idFicheroNavigation.idFichero, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(m.idFicheroNavigation)), SuperUsuario);
             }
         GuardandoCambios?.Invoke(this, EventArgs.Empty);
         return n;
+    }
+
+    /// <summary>A plain instance of the entity's type holding its mapped columns, as the change log serializes it.</summary>
+    private object Copia(object Entidad)
+    {
+        var t = Entry(Entidad).Metadata;
+        var copia = Activator.CreateInstance(t.ClrType);
+        foreach (var p in t.GetProperties().Where(x => x.PropertyInfo != null))
+            p.PropertyInfo.SetValue(copia, p.PropertyInfo.GetValue(Entidad));
+        return copia;
     }
 
     public int ObtieneLongitudCampo(string NombreTabla, string NombreCampo) => this.ObtieneMaximaLongitudCampo("bdFactu.db", NombreTabla, NombreCampo);

@@ -575,7 +575,7 @@ Public Class ucFacturaRecibida
     Private Sub tvDetalle_InitNewRow(sender As Object, e As InitNewRowEventArgs) Handles tvDetalle.InitNewRow
         ' New lines default to the type with the highest ValorNumerico1. First throws if no IVA
         ' types are loaded.
-        gcDetalle.SetCellValue(e.RowHandle, "idTipoIVA", (From x In ivas Order By x.ValorNumerico1 Descending).First.idEnumeracion)
+        gcDetalle.SetCellValue(e.RowHandle, "idTipoIva", (From x In ivas Order By x.ValorNumerico1 Descending).First.idEnumeracion)
     End Sub
 
     Private Sub tvDetalle_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles tvDetalle.PreviewKeyDown

@@ -9,6 +9,8 @@ Public Class DescripcionValor
     ''' Los miembros de una enumeración, con su nombre ("_" como espacio) y su valor.
     ''' </summary>
     Public Shared Function EnumADescripcionValor(TipoEnum As Type) As List(Of DescripcionValor)
-        Return [Enum].GetValues(TipoEnum).Cast(Of Object).Select(Function(v) New DescripcionValor With {.Descripcion = [Enum].GetName(TipoEnum, v).Replace("_", " "), .Valor = Convert.ToInt32(v)}).ToList
+        ' Aliases share a value: each value comes once, under the first member declared with it.
+        Dim Campos = TipoEnum.GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).OrderBy(Function(f) f.MetadataToken).ToList
+        Return [Enum].GetValues(TipoEnum).Cast(Of Object).Distinct.Select(Function(v) New DescripcionValor With {.Descripcion = Campos.First(Function(f) f.GetValue(Nothing).Equals(v)).Name.Replace("_", " "), .Valor = Convert.ToInt32(v)}).ToList
     End Function
 End Class

@@ -23,15 +23,20 @@ public class LogsTests
 
     /// <summary>
     /// A context opened with logs for FACTURAS writes, on each save, a snapshot of each saved
-    /// invoice that 005 reads back with DeserializarSinErrores; other tables are not logged there.
+    /// invoice with its lines (a DETALLESFACTURAS log related to it) that 005 reads back with
+    /// DeserializarSinErrores; other tables are not logged there.
     /// </summary>
     [Fact]
     public void GuardarCambios_EscribeLaInstantaneaQue005Lee()
     {
         using var bd = tscFactu.NuevoContexto("", true, false, true, "FACTURAS");
         var f = Datos.Factura(bd, Datos.Serie(bd, "L" + Datos.Sufijo()), "L/0001", new DateOnly(2025, 4, 30));
+        var producto = new productos { Descripcion = "PRODUCTO", idEmpresa = 1 };
+        int iva = bd.enumeraciones.First(x => x.Codigo == "PIVA.21").idEnumeracion;
+        f.detallesfacturas.Add(new detallesfacturas { idProductoNavigation = producto, Cantidad = 1, Precio = 100, idTipoIVA = iva, PorcentajeIVA = 21 });
         bd.GuardarCambios();
         f.Observaciones = "CAMBIADA";
+        f.detallesfacturas.Add(new detallesfacturas { idProductoNavigation = producto, Cantidad = 2, Precio = 5, idTipoIVA = iva, Observaciones = "SEGUNDA" });
         bd.GuardarCambios();
 
         using var otro = tscFactu.NuevoContexto();
@@ -39,6 +44,29 @@ public class LogsTests
         Assert.Equal(new[] { "Added", "Modified" }, l.Select(x => x.Tipo));
         var copia = (facturas)renveVik.Utilidades.DeserializarSinErrores(l[1].Log, typeof(facturas));
         Assert.Equal((f.idFactura, "L/0001", new DateOnly(2025, 4, 30), "CAMBIADA", 121.0, f.idCliente), (copia.idFactura, copia.NumeroFactura, copia.FechaFactura, copia.Observaciones, copia.TotalFactura, copia.idCliente));
+        var lineas = otro.logs.Single(x => x.idRelacionado == l[1].idLog && x.Aplicacion == "DETALLESFACTURAS");
+        var d = (List<detallesfacturas>)renveVik.Utilidades.DeserializarSinErrores(lineas.Log, typeof(List<detallesfacturas>));
+        Assert.Equal(new[] { (f.idFactura, producto.idProducto, 1.0, 100.0, iva, (string)null), (f.idFactura, producto.idProducto, 2.0, 5.0, iva, "SEGUNDA") },
+            d.OrderBy(x => x.idDetalle).Select(x => (x.idFactura, x.idProducto, x.Cantidad, x.Precio, x.idTipoIVA, x.Observaciones)));
         Assert.False(otro.logs.Any(x => x.idRelacionado == null && x.Aplicacion == "FACTURAS" && x.Tabla != "facturas"));
+    }
+
+    /// <summary>A cash movement's log gets its file as a FICHEROS log related to it, read back as ucMovimientoCaja reads it.</summary>
+    [Fact]
+    public void GuardarCambios_EscribeElFicheroDelMovimiento()
+    {
+        using var bd = tscFactu.NuevoContexto("", true, false, true, "MOVIMIENTOSCAJA");
+        var fecha = new DateTime(2025, 2, 3, 10, 0, 0);
+        var caja = bd.cajas.Add(new cajas { Descripcion = "Caja fichero test", idEmpresa = 1 }).Entity;
+        var m = new movimientoscaja { Importe = 5, Tipo = (int)TipoMovimientoEnum.OTROS_GASTOS_O_INGRESOS, Fecha = fecha, FechaCreacion = fecha,
+            idFicheroNavigation = new ficheros { Descripcion = "TICKET", Fecha = fecha, NombreFichero = "ticket.pdf", Fichero = new byte[] { 1, 2, 3 } } };
+        caja.movimientoscaja.Add(m);
+        bd.GuardarCambios();
+
+        using var otro = tscFactu.NuevoContexto();
+        var l = otro.logs.Single(x => x.id == m.idMovimiento && x.Aplicacion == "MOVIMIENTOSCAJA");
+        var fichero = (ficheros)renveVik.Utilidades.DeserializarSinErrores(otro.logs.Single(x => x.idRelacionado == l.idLog && x.Aplicacion == "FICHEROS").Log, typeof(ficheros));
+        Assert.Equal((m.idFichero.Value, "TICKET", "ticket.pdf"), (fichero.idFichero, fichero.Descripcion, fichero.NombreFichero));
+        Assert.Equal(new byte[] { 1, 2, 3 }, fichero.Fichero);
     }
 }

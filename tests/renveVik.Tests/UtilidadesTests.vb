@@ -9,6 +9,14 @@ Public Class UtilidadesTests
         Public Overridable Property Relacionado As Dato
     End Class
 
+    ' Aliases as in TipoMovimientoEnum: same value, declared after the member they name.
+    Public Enum TipoConAlias
+        RECIBO_PROVEEDOR = 2
+        OTROS_GASTOS_O_INGRESOS = 1
+        CompraGasto = RECIBO_PROVEEDOR
+        Descapitalizacion = OTROS_GASTOS_O_INGRESOS
+    End Enum
+
     <Fact>
     Public Sub Ttagi_y_FindType_leen_una_accion_de_menu()
         Dim accion = "<CLASE>renveVik.Sistema</CLASE><SUB>EjecutaFichero</SUB><PAR>renveVik.Tests.UtilidadesTests</PAR>"
@@ -34,6 +42,9 @@ Public Class UtilidadesTests
         Dim l = DescripcionValor.EnumADescripcionValor(GetType(tsExcepcion.ModoBusquedaEnum))
         Assert.Equal({"EnTodaLaCadena", "DesdeExcepcionSiguiente", "SoloEnExcepcionActual"}, l.Select(Function(x) x.Descripcion))
         Assert.Equal({0, 1, 2}, l.Select(Function(x) x.Valor))
+        l = DescripcionValor.EnumADescripcionValor(GetType(TipoConAlias))
+        Assert.Equal({"OTROS GASTOS O INGRESOS", "RECIBO PROVEEDOR"}, l.Select(Function(x) x.Descripcion))
+        Assert.Equal({1, 2}, l.Select(Function(x) x.Valor))
     End Sub
 
     <Fact>
