@@ -647,7 +647,7 @@ CREATE TABLE `movimientosbancarios` (
     `Importe` double NOT NULL,
     `NumeroDocumento` varchar(200) NULL,
     `ReferenciaBanco` varchar(200) NULL,
-    `Detalle` varchar(200) NULL,
+    `Detalle` longtext NULL,
     `idConciliacion` int NULL,
     CONSTRAINT `PK_movimientosbancarios` PRIMARY KEY (`idMovimientoBancario`),
     CONSTRAINT `FK_movimientosbancarios_conciliacionesbancarias_idConciliacion` FOREIGN KEY (`idConciliacion`) REFERENCES `conciliacionesbancarias` (`idConciliacion`),

@@ -141,8 +141,8 @@ namespace bdFactu.db
 
         private static List<string> _ListadoSeries = null;
         /// <summary>
-        /// Loaded from the database on first read and reused afterwards, so series added later are
-        /// not in it.
+        /// Loaded from the database on first read and reused afterwards; ObtieneNumeroFactura reads
+        /// it again for a series added later.
         /// </summary>
         public static List<string> ListadoSeries
         {
@@ -167,8 +167,9 @@ namespace bdFactu.db
             {
                 string sNumeroFactura = "";
                 // Locks on the string instance held in the cached list, so calls for the same
-                // series run one at a time within this process. First throws when Serie is not in
-                // the list.
+                // series run one at a time within this process. A series not in the list makes it
+                // read again; First throws when Serie does not exist.
+                if (!ListadoSeries.Contains(Serie)) _ListadoSeries = null;
                 lock (ListadoSeries.First(x=>x==Serie))
                 {
                     var db = tscFactu.NuevoContexto("");

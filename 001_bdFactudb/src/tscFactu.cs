@@ -127,7 +127,7 @@ public partial class tscFactu : ItsContexto
     /// <summary>Length of the text columns by name; null leaves a column unbounded (text).</summary>
     private static int? LongitudCampo(string campo) => campo switch
     {
-        _ when campo.StartsWith("Observaciones") || campo is "Log" or "Cuerpo" or "Accion" or "Ayuda" or "ValorAlfabeticoLargo" or "Huella" or "ErrorVerifactu" or "OtrosDatos" or "MensajeError" or "Destinatario" or "Copia" or "CopiaOculta" or "RutaFicheroAdjunto" => null,
+        _ when campo.StartsWith("Observaciones") || campo is "Log" or "Detalle" or "Cuerpo" or "Accion" or "Ayuda" or "ValorAlfabeticoLargo" or "Huella" or "ErrorVerifactu" or "OtrosDatos" or "MensajeError" or "Destinatario" or "Copia" or "CopiaOculta" or "RutaFicheroAdjunto" => null,
         _ when campo.StartsWith("Telefono") || campo is "CIF" or "NIF" or "DocumentoIdentidad" or "FAX" or "DC" or "Serie" or "BIC" or "Tipo" => 20,
         _ when campo.StartsWith("Codigo") || campo.StartsWith("Email") || campo.StartsWith("ValorAlfabetico") || campo is "IBAN" or "Usuario" or "ip" or "Tabla" or "Aplicacion" or "VersionPrograma" or "CSV" or "SHA1Passwd" => 50,
         _ => 200,
@@ -179,5 +179,9 @@ public partial class tscFactu : ItsContexto
 
     public void AñadeObjeto(object Objeto) => Add(Objeto);
 
-    public void EliminaObjeto(object Objeto) => Remove(Objeto);
+    /// <summary>Deletes a tracked row; a row the context does not track yet, or null, has nothing to remove.</summary>
+    public void EliminaObjeto(object Objeto)
+    {
+        if (Objeto != null && Entry(Objeto).State != EntityState.Detached) Remove(Objeto);
+    }
 }

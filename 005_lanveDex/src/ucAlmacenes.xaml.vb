@@ -46,7 +46,7 @@ Public Class ucAlmacenes
 
     Public Overrides ReadOnly Property NombreTablaBase As String
         Get
-            Return "Almacenes"
+            Return "almacenes"
         End Get
     End Property
     Public Overrides ReadOnly Property DescripcionRegistro As String

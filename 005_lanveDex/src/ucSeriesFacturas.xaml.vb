@@ -15,7 +15,7 @@ Public Class ucSeriesFacturas
     End Sub
 
     Public Overrides Sub Cargado()
-
+        HabilitarRefresco = True
     End Sub
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
@@ -28,7 +28,7 @@ Public Class ucSeriesFacturas
             gcSeries.ItemsSource = (From x In bd.seriesfacturas Where x.idEmpresa = Utilidades.EmpresaActual.idEmpresa And x.FechaBaja Is Nothing Order By x.idSerieFactura).ToList
         End If
 
-        Return EstadosAplicacion.EnGrabar
+        Return EstadosAplicacion.Normal
     End Function
 
     Public Overrides Sub EstableceDataContextSecundarios(Optional Background As Boolean = False)

@@ -397,13 +397,10 @@ Partial Public MustInherit Class quataLio
                 End If
 
                 ' In the Inicio and Inactivo states there is nothing to save. Delete is also
-                ' hidden unless a selection grid exists.
+                ' hidden unless a selection grid exists, which Cargado sets.
                 If Estado = EstadosAplicacion.Inicio OrElse Estado = EstadosAplicacion.Inactivo Then
                     ContenedorAplicacion.btGuardar.IsVisible = False
                     ContenedorAplicacion.btGuardarYBuscar.IsVisible = False
-                    If GridSeleccion Is Nothing Then
-                        _ContenedorAplicacion.btEliminar.IsVisible = False
-                    End If
                     HabilitarRefresco = False
                 Else
                     HabilitarRefresco = True
@@ -412,6 +409,9 @@ Partial Public MustInherit Class quataLio
                 Cargado()
 
                 If GridSeleccion Is Nothing Then ContenedorAplicacion.btSeleccionar.IsVisible = False
+                If (Estado = EstadosAplicacion.Inicio OrElse Estado = EstadosAplicacion.Inactivo) AndAlso GridSeleccion Is Nothing Then
+                    _ContenedorAplicacion.btEliminar.IsVisible = False
+                End If
 
                 ' Search buttons need a search control type and are never shown in window
                 ' mode.

@@ -67,10 +67,10 @@ Partial Public MustInherit Class quataLio
                         ' ObtieneLongitudCampo needs.
                         If tsgc.NombreTablaBase Is Nothing OrElse tsgc.NombreTablaBase.ToString = "" Then tsgc.NombreTablaBase = NombreTablaBase
                         Try
-                            ' The length comes from Contexto only for an editable grid, an enabled
-                            ' column and no MaxLength set yet. A result of 0 or less leaves the
-                            ' editor unlimited.
-                            If tsgc.PropiedadesTS.Modificable <> TiposModificacion.NoModificable AndAlso gc.IsEnabled = True AndAlso tes.MaxLength = 0 Then
+                            ' The length comes from Contexto only for an editable grid with a base
+                            ' table, an enabled column and no MaxLength set yet. A result of 0 or
+                            ' less leaves the editor unlimited.
+                            If tsgc.PropiedadesTS.Modificable <> TiposModificacion.NoModificable AndAlso tsgc.NombreTablaBase <> "" AndAlso gc.IsEnabled = True AndAlso tes.MaxLength = 0 Then
                                 Dim LongCampo As Integer
                                 LongCampo = Contexto.ObtieneLongitudCampo(tsgc.NombreTablaBase, gc.FieldName)
                                 If LongCampo > 0 Then tes.MaxLength = LongCampo

@@ -32,4 +32,36 @@ public class ContextoTests
         using var otro = tscFactu.NuevoContexto();
         Assert.False(otro.fiestas.Any(x => x.idFiesta == f.idFiesta));
     }
+
+    /// <summary>
+    /// "Elimina línea" on a line just added to a saved invoice, and Escape on an empty new-item
+    /// row, leave nothing to remove: the invoice saves with its other lines.
+    /// </summary>
+    [Fact]
+    public void EliminaObjeto_LineaNuevaSinGuardar()
+    {
+        int idFactura;
+        using (var bd = tscFactu.NuevoContexto())
+        {
+            var f = Datos.Factura(bd, Datos.Serie(bd, "E" + Datos.Sufijo()), "E/0001", new DateOnly(2025, 2, 1));
+            int iva = bd.enumeraciones.First(x => x.Codigo == "PIVA.21").idEnumeracion;
+            f.detallesfacturas.Add(new detallesfacturas { idProductoNavigation = new productos { Descripcion = "PRODUCTO", idEmpresa = 1 }, Cantidad = 1, Precio = 100, idTipoIVA = iva });
+            bd.GuardarCambios();
+            idFactura = f.idFactura;
+        }
+        using (var bd = tscFactu.NuevoContexto())
+        {
+            ItsContexto c = bd;
+            var f = bd.facturas.Single(x => x.idFactura == idFactura);
+            var d = f.detallesfacturas.First();
+            var linea = new detallesfacturas { idProducto = d.idProducto, Cantidad = 2, Precio = 5, idTipoIVA = d.idTipoIVA };
+            f.detallesfacturas.Add(linea);
+            c.EliminaObjeto(linea);
+            f.detallesfacturas.Remove(linea);
+            c.EliminaObjeto(null);
+            c.GuardarCambios();
+        }
+        using var otro = tscFactu.NuevoContexto();
+        Assert.Equal(new[] { 100.0 }, otro.detallesfacturas.Where(x => x.idFactura == idFactura).Select(x => x.Precio));
+    }
 }

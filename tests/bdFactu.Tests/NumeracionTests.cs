@@ -49,4 +49,23 @@ public class NumeracionTests
             Assert.Equal("R/0001.003", recibo.NumeroRecibo);
         }
     }
+
+    /// <summary>A series added after an invoice was numbered in this run is numbered too.</summary>
+    [Fact]
+    public void ObtieneNumeroFactura_SerieNuevaEnLaSesion()
+    {
+        string s = Datos.Sufijo();
+        using (var bd = tscFactu.NuevoContexto())
+        {
+            Datos.Serie(bd, "N" + s, 1);
+            bd.GuardarCambios();
+        }
+        Assert.Equal($"N{s}/0001", seriesfacturas.ObtieneNumeroFactura("N" + s, new DateOnly(2025, 3, 1)));
+        using (var bd = tscFactu.NuevoContexto())
+        {
+            Datos.Serie(bd, "M" + s, 1);
+            bd.GuardarCambios();
+        }
+        Assert.Equal($"M{s}/0001", seriesfacturas.ObtieneNumeroFactura("M" + s, new DateOnly(2025, 3, 1)));
+    }
 }
