@@ -137,7 +137,8 @@ public partial class tscFactu : ItsContexto
     /// Saves the pending changes. Each changed entity type's static GuardandoCambios hook runs
     /// first; with GeneraLogs, every saved row of the table named by Aplicacion gets a logs row
     /// whose Log is the serialized row (its mapped columns), which 005 reads back; an invoice's
-    /// lines (DETALLESFACTURAS) and a cash movement's file (FICHEROS) get a logs row related to it.
+    /// lines (DETALLESFACTURAS), a cash movement's file (FICHEROS) and a received invoice's lines,
+    /// receipts, supplier and file get a logs row related to it.
     /// </summary>
     public int GuardarCambios()
     {
@@ -151,11 +152,21 @@ public partial class tscFactu : ItsContexto
             {
                 object id = c.Metadata.FindPrimaryKey().Properties[0].PropertyInfo.GetValue(c.Entity);
                 int idLog = db.logs.GeneraLog(this, c.Metadata.GetTableName(), Aplicacion, id is int i ? i : 0, null, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(c.Entity)), SuperUsuario);
-                // 005 rebuilds an invoice's lines and a cash movement's file from the logs related to this one.
+                // 005 rebuilds an invoice's lines, a cash movement's file and a received invoice's lines, receipts,
+                // supplier and file from the logs related to this one.
                 if (c.Entity is facturas f)
                     db.logs.GeneraLog(this, "detallesfacturas", "DETALLESFACTURAS", f.idFactura, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(f.detallesfacturas.Select(Copia).Cast<detallesfacturas>().ToList()), SuperUsuario);
                 else if (c.Entity is movimientoscaja m && m.idFicheroNavigation != null)
                     db.logs.GeneraLog(this, "ficheros", "FICHEROS", m.idFicheroNavigation.idFichero, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(m.idFicheroNavigation)), SuperUsuario);
+                else if (c.Entity is facturasrecibidas r)
+                {
+                    db.logs.GeneraLog(this, "detallesfacturasrecibidas", "DETALLESFACTURASRECIBIDAS", r.idFactura, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(r.detallesfacturasrecibidas.Select(Copia).Cast<detallesfacturasrecibidas>().ToList()), SuperUsuario);
+                    db.logs.GeneraLog(this, "movimientoscaja", "MOVIMIENTOSCAJA_FR", r.idFactura, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(r.movimientoscaja.Select(Copia).Cast<movimientoscaja>().ToList()), SuperUsuario);
+                    if (r.idProveedorNavigation != null)
+                        db.logs.GeneraLog(this, "entidades", "ENTIDADES", r.idProveedorNavigation.idEntidad, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(r.idProveedorNavigation)), SuperUsuario);
+                    if (r.idFicheroNavigation != null)
+                        db.logs.GeneraLog(this, "ficheros", "FICHEROS", r.idFicheroNavigation.idFichero, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(r.idFicheroNavigation)), SuperUsuario);
+                }
             }
         GuardandoCambios?.Invoke(this, EventArgs.Empty);
         return n;

@@ -96,7 +96,7 @@ Public Class ucConciliacionBancariaant
 
             Case "referenciadocumento"
                 If rw.idFactura.HasValue Then
-
+                    AbrirAP(New ucFacturaEmitida(rw.idFactura.Value), OtrosParametros)
                 Else
                     Dim ide = rw.idFacturaRecibida.Value
                     AbrirAP(New ucFacturaRecibida(ide), OtrosParametros)

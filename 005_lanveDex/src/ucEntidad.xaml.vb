@@ -115,7 +115,7 @@ Partial Public Class ucEntidad
     Public Overrides Function ObtieneBD() As ItsContexto
         ' bd is only assigned here and every other member reads it, so this has to run before the
         ' data context is set.
-        bd = tscFactu.NuevoContexto("", True, False, False, "")
+        bd = tscFactu.NuevoContexto("", True, False, True, "ENTIDADES")
         Return bd
     End Function
 

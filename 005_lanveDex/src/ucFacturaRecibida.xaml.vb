@@ -133,7 +133,7 @@ Public Class ucFacturaRecibida
     End Function
     Public Overrides Function ObtieneBD() As ItsContexto
         ' Each instance of the screen gets its own context, and bd is used by every query here.
-        bd = bdFactu.tscFactu.NuevoContexto("", True, False, False, "")
+        bd = bdFactu.tscFactu.NuevoContexto("", True, False, True, "FACTURASRECIBIDAS")
         Return bd
     End Function
 

@@ -111,7 +111,7 @@ Public Class ucMovimientoCaja
 	End Function
 
 	Public Overrides Function ObtieneBD() As ItsContexto
-		bd = tscFactu.NuevoContexto("", True, False, False, "")
+		bd = tscFactu.NuevoContexto("", True, False, True, "MOVIMIENTOSCAJA")
 		Return bd
 	End Function
 

@@ -397,10 +397,14 @@ Partial Public MustInherit Class quataLio
                 End If
 
                 ' In the Inicio and Inactivo states there is nothing to save. Delete is also
-                ' hidden unless a selection grid exists, which Cargado sets.
+                ' hidden unless a selection grid exists before Cargado; lists set theirs in
+                ' Cargado, so they show no Delete.
                 If Estado = EstadosAplicacion.Inicio OrElse Estado = EstadosAplicacion.Inactivo Then
                     ContenedorAplicacion.btGuardar.IsVisible = False
                     ContenedorAplicacion.btGuardarYBuscar.IsVisible = False
+                    If GridSeleccion Is Nothing Then
+                        _ContenedorAplicacion.btEliminar.IsVisible = False
+                    End If
                     HabilitarRefresco = False
                 Else
                     HabilitarRefresco = True
@@ -409,9 +413,6 @@ Partial Public MustInherit Class quataLio
                 Cargado()
 
                 If GridSeleccion Is Nothing Then ContenedorAplicacion.btSeleccionar.IsVisible = False
-                If (Estado = EstadosAplicacion.Inicio OrElse Estado = EstadosAplicacion.Inactivo) AndAlso GridSeleccion Is Nothing Then
-                    _ContenedorAplicacion.btEliminar.IsVisible = False
-                End If
 
                 ' Search buttons need a search control type and are never shown in window
                 ' mode.

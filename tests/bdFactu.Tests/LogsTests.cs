@@ -69,4 +69,34 @@ public class LogsTests
         Assert.Equal((m.idFichero.Value, "TICKET", "ticket.pdf"), (fichero.idFichero, fichero.Descripcion, fichero.NombreFichero));
         Assert.Equal(new byte[] { 1, 2, 3 }, fichero.Fichero);
     }
+
+    /// <summary>
+    /// A received invoice saved through a context opened as ucFacturaRecibida opens it gets its
+    /// FACTURASRECIBIDAS log, with its lines, receipts and supplier as logs related to it.
+    /// </summary>
+    [Fact]
+    public void GuardarCambios_EscribeLaFacturaRecibidaConSusLineasYRecibos()
+    {
+        using var bd = tscFactu.NuevoContexto("", true, false, true, "FACTURASRECIBIDAS");
+        var proveedor = new entidades { RazonSocial = "PROVEEDOR " + Datos.Sufijo(), EsProveedor = true, idEmpresa = 1 };
+        var fecha = new DateOnly(2025, 5, 6);
+        var r = bd.facturasrecibidas.Add(new facturasrecibidas { NumeroFactura = "R-1", FechaFactura = fecha, FechaRegistro = fecha, idProveedorNavigation = proveedor,
+            TotalBaseImponible = 100, TotalIVA = 21, TotalFactura = 121 }).Entity;
+        int iva = bd.enumeraciones.First(x => x.Codigo == "PIVA.21").idEnumeracion;
+        r.detallesfacturasrecibidas.Add(new detallesfacturasrecibidas { idProductoNavigation = new productos { Descripcion = "COMPRA", idEmpresa = 1 }, Cantidad = 1, Precio = 100, idTipoIva = iva });
+        r.movimientoscaja.Add(new movimientoscaja { idCajaNavigation = new cajas { Descripcion = "Caja recibida test", idEmpresa = 1 }, Importe = -121,
+            Tipo = (int)TipoMovimientoEnum.RECIBO_PROVEEDOR, Fecha = DateTime.Today, FechaCreacion = DateTime.Today });
+        bd.GuardarCambios();
+
+        using var otro = tscFactu.NuevoContexto();
+        var l = otro.logs.Single(x => x.id == r.idFactura && x.Aplicacion == "FACTURASRECIBIDAS");
+        var copia = (facturasrecibidas)renveVik.Utilidades.DeserializarSinErrores(l.Log, typeof(facturasrecibidas));
+        Assert.Equal(("R-1", proveedor.idEntidad, 121.0), (copia.NumeroFactura, copia.idProveedor, copia.TotalFactura));
+        Leido<List<detallesfacturasrecibidas>>(otro, l, "DETALLESFACTURASRECIBIDAS", d => Assert.Equal((r.idFactura, 100.0), (d.Single().idFactura, d.Single().Precio)));
+        Leido<List<movimientoscaja>>(otro, l, "MOVIMIENTOSCAJA_FR", m => Assert.Equal((r.idFactura, -121.0), (m.Single().idFacturaRecibida, m.Single().Importe)));
+        Leido<entidades>(otro, l, "ENTIDADES", p => Assert.Equal(proveedor.RazonSocial, p.RazonSocial));
+    }
+
+    static void Leido<T>(tscFactu bd, logs Log, string Aplicacion, Action<T> Comprueba) =>
+        Comprueba((T)renveVik.Utilidades.DeserializarSinErrores(bd.logs.Single(x => x.idRelacionado == Log.idLog && x.Aplicacion == Aplicacion).Log, typeof(T)));
 }
