@@ -154,19 +154,20 @@ public partial class tscFactu : ItsContexto
                 int idLog = db.logs.GeneraLog(this, c.Metadata.GetTableName(), Aplicacion, id is int i ? i : 0, null, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(c.Entity)), SuperUsuario);
                 // 005 rebuilds an invoice's lines, a cash movement's file and a received invoice's lines, receipts,
                 // supplier and file from the logs related to this one.
+                void Relacionado(string Tabla, string AplicacionRelacionada, int idRelacionado, object Objeto) =>
+                    db.logs.GeneraLog(this, Tabla, AplicacionRelacionada, idRelacionado, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Objeto), SuperUsuario);
                 if (c.Entity is facturas f)
-                    db.logs.GeneraLog(this, "detallesfacturas", "DETALLESFACTURAS", f.idFactura, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(f.detallesfacturas.Select(Copia).Cast<detallesfacturas>().ToList()), SuperUsuario);
-                else if (c.Entity is movimientoscaja m && m.idFicheroNavigation != null)
-                    db.logs.GeneraLog(this, "ficheros", "FICHEROS", m.idFicheroNavigation.idFichero, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(m.idFicheroNavigation)), SuperUsuario);
+                    Relacionado("detallesfacturas", "DETALLESFACTURAS", f.idFactura, f.detallesfacturas.Select(Copia).Cast<detallesfacturas>().ToList());
                 else if (c.Entity is facturasrecibidas r)
                 {
-                    db.logs.GeneraLog(this, "detallesfacturasrecibidas", "DETALLESFACTURASRECIBIDAS", r.idFactura, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(r.detallesfacturasrecibidas.Select(Copia).Cast<detallesfacturasrecibidas>().ToList()), SuperUsuario);
-                    db.logs.GeneraLog(this, "movimientoscaja", "MOVIMIENTOSCAJA_FR", r.idFactura, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(r.movimientoscaja.Select(Copia).Cast<movimientoscaja>().ToList()), SuperUsuario);
+                    Relacionado("detallesfacturasrecibidas", "DETALLESFACTURASRECIBIDAS", r.idFactura, r.detallesfacturasrecibidas.Select(Copia).Cast<detallesfacturasrecibidas>().ToList());
+                    Relacionado("movimientoscaja", "MOVIMIENTOSCAJA_FR", r.idFactura, r.movimientoscaja.Select(Copia).Cast<movimientoscaja>().ToList());
                     if (r.idProveedorNavigation != null)
-                        db.logs.GeneraLog(this, "entidades", "ENTIDADES", r.idProveedorNavigation.idEntidad, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(r.idProveedorNavigation)), SuperUsuario);
-                    if (r.idFicheroNavigation != null)
-                        db.logs.GeneraLog(this, "ficheros", "FICHEROS", r.idFicheroNavigation.idFichero, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(r.idFicheroNavigation)), SuperUsuario);
+                        Relacionado("entidades", "ENTIDADES", r.idProveedorNavigation.idEntidad, Copia(r.idProveedorNavigation));
                 }
+                var fichero = (c.Entity as movimientoscaja)?.idFicheroNavigation ?? (c.Entity as facturasrecibidas)?.idFicheroNavigation;
+                if (fichero != null)
+                    Relacionado("ficheros", "FICHEROS", fichero.idFichero, Copia(fichero));
             }
         GuardandoCambios?.Invoke(this, EventArgs.Empty);
         return n;
