@@ -59,9 +59,9 @@ Public Class ucEntidades
     End Function
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As renveVik.EstadosAplicacion
-        ' Entities load here only when Background is True; otherwise the grid fills when the
-        ' search button is pressed.
-        If Background Then ObtieneEntidadesAsync(bd, Background)
+        ' Entities load here when Background or Refrescar is True, running the current search on
+        ' the new context; otherwise the grid fills when the search button is pressed.
+        If Background OrElse Refrescar Then ObtieneEntidadesAsync(bd, Background)
         Return renveVik.EstadosAplicacion.Modificacion
     End Function
 
