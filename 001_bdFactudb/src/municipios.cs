@@ -286,7 +286,7 @@ namespace bdFactu.db
                     if (bd.codigospostales.Any(x => (x.CodigoPostal == CodigoPostal) & (x.CodigoMunicipioNavigation.Nombre == Poblacion)))
                     {
                         //Asignamos la población a la dirección mediante el código postal
-                        return CodigosPostales.First(x => (x.CodigoPostal == CodigoPostal) & (x.CodigoMunicipioNavigation.Nombre == Poblacion)).CodigoMunicipio;
+                        return bd.codigospostales.First(x => (x.CodigoPostal == CodigoPostal) & (x.CodigoMunicipioNavigation.Nombre == Poblacion)).CodigoMunicipio;
                     }
                     else
                     {

@@ -28,6 +28,10 @@ public class MunicipiosTests
         Assert.True(bd.codigospostales.Any(x => x.CodigoPostal == "99002" && x.CodigoMunicipio == "99001"));
         Assert.Equal("99A00", municipios.ObtieneCodigoMunicipioMasCoincidente(bd, "99003", "OTRO PUEBLO"));
         Assert.Equal("OTRO PUEBLO", bd.municipios.Single(x => x.CodigoMunicipio == "99A00").Nombre);
+        // A postcode of two towns: the exact name is read from the database, not the list passed in.
+        bd.codigospostales.Add(new codigospostales { CodigoMunicipio = "99A00", CodigoPostal = "99001" });
+        bd.GuardarCambios();
+        Assert.Equal("99001", municipios.ObtieneCodigoMunicipioMasCoincidente(bd, new List<codigospostales>(), new List<municipios>(), "99001", "VILLA DE PRUEBA"));
 
         municipios.ListaPoblaciones = null;
         var e = new entidades { CodigoMunicipio = "99001", CodigoPostal = "99001" };
