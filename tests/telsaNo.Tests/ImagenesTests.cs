@@ -62,6 +62,20 @@ namespace telsaNo.Tests
         }
 
         [Fact]
+        public void CrearBitMapFirmas_JustificadoLlenaElAnchoDelSello()
+        {
+            var textos = new List<DatosTextos> {
+                new DatosTextos { NombreFuente = "DejaVu Sans", texto = "AB", size = 10, colorTexto = Brushes.Black,
+                    PosicionEsquina = Enums.EsquinaEnum.SUPERIOR_IZQUIERDA, AlineacionTexto = Enums.AlineamientoEnum.JUSTIFICADO } };
+
+            // 600 x 300 px: the text runs along the width, so "B" ends at the right edge.
+            Bitmap firma = Imagenes.crearBitMapFirmas(textos, new List<DatosImagenFirma>(), null, new TSpdf.Kernel.Geom.Rectangle(0, 0, 72, 36));
+
+            Assert.True(Pintados(firma, (x, y) => x < 100) > 0);
+            Assert.True(Pintados(firma, (x, y) => x > 500) > 0);
+        }
+
+        [Fact]
         public void CrearBitMapFirmas_FuenteDesconocida_Falla()
         {
             var textos = new List<DatosTextos> { new DatosTextos { NombreFuente = "NoExiste", texto = "A", size = 10, colorTexto = Brushes.Black } };

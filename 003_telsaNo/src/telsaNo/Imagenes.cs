@@ -54,6 +54,8 @@ namespace telsaNo
             
             foreach (DatosTextos texto in listadoTextos) {
                 Font fuente = null;
+                IntPtr fontPointer = IntPtr.Zero;
+                PrivateFontCollection fontCollection = null;
                 // An installed family with the exact name wins over an embedded font of the same
                 // name.
                 if(FontFamily.Families.Any(x => x.Name == texto.NombreFuente))
@@ -64,10 +66,10 @@ namespace telsaNo
                 
                     // AddMemoryFont needs the font bytes in unmanaged memory, so they are copied
                     // into a block taken with AllocCoTaskMem.
-                    IntPtr fontPointer = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(length);
+                    fontPointer = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(length);
                     System.Runtime.InteropServices.Marshal.Copy(datosfuente.memoryFont, 0, fontPointer, length);
                     
-                    PrivateFontCollection fontCollection = new PrivateFontCollection();
+                    fontCollection = new PrivateFontCollection();
                   
                     fontCollection.AddMemoryFont(fontPointer,length);
                     
@@ -97,15 +99,22 @@ namespace telsaNo
                 if (texto.AlineacionTexto!=Enums.AlineamientoEnum.JUSTIFICADO)
                     graph.DrawString(texto.texto, fuente,texto.colorTexto,new PointF(posicionX,posicionY));
                 else
-                    DrawJustifiedString(ref graph, texto.texto, fuente, texto.colorTexto, new RectangleF(posicionX, posicionY, hAux, tam.Height), drawFormat);
+                    DrawJustifiedString(ref graph, texto.texto, fuente, texto.colorTexto, new RectangleF(posicionX, posicionY, (texto.anguloRotacion == 90 || texto.anguloRotacion == 270) ? hAux : wAux, tam.Height), drawFormat);
 
                 // Resets the rotation so it does not add up across elements.
                 graph.ResetTransform();
+                if (fontPointer != IntPtr.Zero)
+                {
+                    fuente.Dispose();
+                    fontCollection.Dispose();
+                    Marshal.FreeCoTaskMem(fontPointer);
+                }
             }
 
             foreach (DatosImagenFirma firma in listadoImagenes) {
                 MemoryStream memImgAux = new MemoryStream();
                 memImgAux.Write(firma.Imagen,0, firma.Imagen.Length);
+                memImgAux.Position = 0;
                 // The image is drawn stretched over a rectangle the size of the whole stamp,
                 // swapped to height x width when the stamp is taller than wide. Its own size is
                 // used only for positioning.
