@@ -15,6 +15,7 @@ Public Class InformesGenerico
         Using tr As New StreamWriter(New MemoryStream())
             tr.Write(xrText)
             tr.Flush()
+            tr.BaseStream.Position = 0
             Try
                 Dim x As XtraReport = XtraReport.FromStream(tr.BaseStream, True)
                 ExcelAInforme(Titulo, x, GrupoDocumentos, dc, FicheroDestino, Parametros, MostrarPanelParametros)
@@ -100,6 +101,7 @@ Public Class InformesGenerico
         Using tr As New StreamWriter(New MemoryStream())
             tr.Write(xrText)
             tr.Flush()
+            tr.BaseStream.Position = 0
             Try
                 Dim x As XtraReport = XtraReport.FromStream(tr.BaseStream, True)
                 MuestraImpresos(Titulo, x, Datasource, GrupoDocumentos, dc, FicheroDestino, Parametros, MostrarPanelParametros)

@@ -22,6 +22,7 @@ Public Class tsXtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
             writer.Write(infB)
             writer.Flush()
+            writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
         End Using
         ' When the template has no "Fecha" parameter, First throws and the empty catch ignores it,
@@ -50,6 +51,7 @@ Public Class tsXtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
             writer.Write(infB)
             writer.Flush()
+            writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
         End Using
         Try
@@ -74,6 +76,7 @@ Public Class tsXtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
             writer.Write(infB)
             writer.Flush()
+            writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
         End Using
         Try
@@ -98,6 +101,7 @@ Public Class tsXtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
             writer.Write(infB)
             writer.Flush()
+            writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
         End Using
         Try
@@ -126,6 +130,7 @@ Public Class tsXtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
             writer.Write(infB)
             writer.Flush()
+            writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
         End Using
         Try
