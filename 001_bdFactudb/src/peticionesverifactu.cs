@@ -21,39 +21,39 @@ public class peticionesverifactu : INotifyPropertyChanged
 	}
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int adv;
+	private int idPeticion_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private byte[] adw = null;
+	private byte[] Peticion_ = null;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private DateTime adx;
+	private DateTime FechaHoraPeticion_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private DateTime? ady;
+	private DateTime? FechaHoraRespuesta_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private byte[] adz;
+	private byte[] Respuesta_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private string aea;
+	private string CSV_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int aeb;
+	private int Estado_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private ICollection<registrosverifactu> aec = new List<registrosverifactu>();
+	private ICollection<registrosverifactu> registrosverifactu_ = new List<registrosverifactu>();
 	public int idPeticion
 	{
 		get
 		{
-			return adv;
+			return idPeticion_;
 		}
 		set
 		{
-			if (adv != value)
+			if (idPeticion_ != value)
 			{
-				adv = value;
+				idPeticion_ = value;
 				OnPropertyChanged("idPeticion");
 			}
 		}
@@ -63,13 +63,13 @@ public class peticionesverifactu : INotifyPropertyChanged
 	{
 		get
 		{
-			return adw;
+			return Peticion_;
 		}
 		set
 		{
-			if (!object.Equals(adw, value))
+			if (!object.Equals(Peticion_, value))
 			{
-				adw = value;
+				Peticion_ = value;
 				OnPropertyChanged("Peticion");
 			}
 		}
@@ -79,13 +79,13 @@ public class peticionesverifactu : INotifyPropertyChanged
 	{
 		get
 		{
-			return adx;
+			return FechaHoraPeticion_;
 		}
 		set
 		{
-			if (!DateTime.Equals(adx, value))
+			if (!DateTime.Equals(FechaHoraPeticion_, value))
 			{
-				adx = value;
+				FechaHoraPeticion_ = value;
 				OnPropertyChanged("FechaHoraPeticion");
 			}
 		}
@@ -95,13 +95,13 @@ public class peticionesverifactu : INotifyPropertyChanged
 	{
 		get
 		{
-			return ady;
+			return FechaHoraRespuesta_;
 		}
 		set
 		{
-			if (!Nullable.Equals(ady, value))
+			if (!Nullable.Equals(FechaHoraRespuesta_, value))
 			{
-				ady = value;
+				FechaHoraRespuesta_ = value;
 				OnPropertyChanged("FechaHoraRespuesta");
 			}
 		}
@@ -111,13 +111,13 @@ public class peticionesverifactu : INotifyPropertyChanged
 	{
 		get
 		{
-			return adz;
+			return Respuesta_;
 		}
 		set
 		{
-			if (!object.Equals(adz, value))
+			if (!object.Equals(Respuesta_, value))
 			{
-				adz = value;
+				Respuesta_ = value;
 				OnPropertyChanged("Respuesta");
 			}
 		}
@@ -127,13 +127,13 @@ public class peticionesverifactu : INotifyPropertyChanged
 	{
 		get
 		{
-			return aea;
+			return CSV_;
 		}
 		set
 		{
-			if (!string.Equals(aea, value, StringComparison.Ordinal))
+			if (!string.Equals(CSV_, value, StringComparison.Ordinal))
 			{
-				aea = value;
+				CSV_ = value;
 				OnPropertyChanged("CSV");
 			}
 		}
@@ -143,13 +143,13 @@ public class peticionesverifactu : INotifyPropertyChanged
 	{
 		get
 		{
-			return aeb;
+			return Estado_;
 		}
 		set
 		{
-			if (aeb != value)
+			if (Estado_ != value)
 			{
-				aeb = value;
+				Estado_ = value;
 				OnPropertyChanged("DescripcionEstado");
 				OnPropertyChanged("Estado");
 			}
@@ -160,13 +160,13 @@ public class peticionesverifactu : INotifyPropertyChanged
 	{
 		get
 		{
-			return aec;
+			return registrosverifactu_;
 		}
 		set
 		{
-			if (!object.Equals(aec, value))
+			if (!object.Equals(registrosverifactu_, value))
 			{
-				aec = value;
+				registrosverifactu_ = value;
 				OnPropertyChanged("registrosverifactu");
 			}
 		}

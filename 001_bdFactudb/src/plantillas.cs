@@ -11,66 +11,66 @@ namespace bdFactu.db;
 public class plantillas : INotifyPropertyChanged
 {
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int aed;
+	private int idPlantilla_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private string aee;
+	private string Codigo_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private string aef = null;
+	private string Descripcion_ = null;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int? aeg;
+	private int? idTipo_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private string aeh;
+	private string Observaciones_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int aei;
+	private int idGrupo_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private bool aej;
+	private bool Oculta_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private bool aek;
+	private bool TipoListado_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int? ael;
+	private int? idPermiso_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int? aem;
+	private int? idFichero_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private bool? aen;
+	private bool? Oculto_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int? aeo;
+	private int? Orden_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private int? aep;
+	private int? idEmpresa_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private enumeraciones aes = null;
+	private enumeraciones idGrupoNavigation_ = null;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private empresas aeq;
+	private empresas idEmpresaNavigation_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private ficheros aer;
+	private ficheros idFicheroNavigation_;
 
 	[DebuggerBrowsable(DebuggerBrowsableState.Never)]
-	private permisos aet;
+	private permisos idPermisoNavigation_;
 	public int idPlantilla
 	{
 		get
 		{
-			return aed;
+			return idPlantilla_;
 		}
 		set
 		{
-			if (aed != value)
+			if (idPlantilla_ != value)
 			{
-				aed = value;
+				idPlantilla_ = value;
 				OnPropertyChanged("idPlantilla");
 			}
 		}
@@ -80,13 +80,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aee;
+			return Codigo_;
 		}
 		set
 		{
-			if (!string.Equals(aee, value, StringComparison.Ordinal))
+			if (!string.Equals(Codigo_, value, StringComparison.Ordinal))
 			{
-				aee = value;
+				Codigo_ = value;
 				OnPropertyChanged("Codigo");
 			}
 		}
@@ -96,13 +96,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aef;
+			return Descripcion_;
 		}
 		set
 		{
-			if (!string.Equals(aef, value, StringComparison.Ordinal))
+			if (!string.Equals(Descripcion_, value, StringComparison.Ordinal))
 			{
-				aef = value;
+				Descripcion_ = value;
 				OnPropertyChanged("Descripcion");
 			}
 		}
@@ -112,13 +112,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aeg;
+			return idTipo_;
 		}
 		set
 		{
-			if (!(aeg == value))
+			if (!(idTipo_ == value))
 			{
-				aeg = value;
+				idTipo_ = value;
 				OnPropertyChanged("idTipo");
 			}
 		}
@@ -128,13 +128,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aeh;
+			return Observaciones_;
 		}
 		set
 		{
-			if (!string.Equals(aeh, value, StringComparison.Ordinal))
+			if (!string.Equals(Observaciones_, value, StringComparison.Ordinal))
 			{
-				aeh = value;
+				Observaciones_ = value;
 				OnPropertyChanged("Observaciones");
 			}
 		}
@@ -144,13 +144,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aei;
+			return idGrupo_;
 		}
 		set
 		{
-			if (aei != value)
+			if (idGrupo_ != value)
 			{
-				aei = value;
+				idGrupo_ = value;
 				OnPropertyChanged("idGrupo");
 			}
 		}
@@ -160,13 +160,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aej;
+			return Oculta_;
 		}
 		set
 		{
-			if (aej != value)
+			if (Oculta_ != value)
 			{
-				aej = value;
+				Oculta_ = value;
 				OnPropertyChanged("Oculta");
 			}
 		}
@@ -176,13 +176,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aek;
+			return TipoListado_;
 		}
 		set
 		{
-			if (aek != value)
+			if (TipoListado_ != value)
 			{
-				aek = value;
+				TipoListado_ = value;
 				OnPropertyChanged("TipoListado");
 			}
 		}
@@ -192,13 +192,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return ael;
+			return idPermiso_;
 		}
 		set
 		{
-			if (!(ael == value))
+			if (!(idPermiso_ == value))
 			{
-				ael = value;
+				idPermiso_ = value;
 				OnPropertyChanged("idPermiso");
 			}
 		}
@@ -208,13 +208,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aem;
+			return idFichero_;
 		}
 		set
 		{
-			if (!(aem == value))
+			if (!(idFichero_ == value))
 			{
-				aem = value;
+				idFichero_ = value;
 				OnPropertyChanged("idFichero");
 			}
 		}
@@ -224,15 +224,15 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aen;
+			return Oculto_;
 		}
 		set
 		{
-			bool? flag = aen;
+			bool? flag = Oculto_;
 			bool? flag2 = value;
 			if (!(flag.GetValueOrDefault() == flag2.GetValueOrDefault() && flag.HasValue == flag2.HasValue))
 			{
-				aen = value;
+				Oculto_ = value;
 				OnPropertyChanged("Oculto");
 			}
 		}
@@ -242,13 +242,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aeo;
+			return Orden_;
 		}
 		set
 		{
-			if (!(aeo == value))
+			if (!(Orden_ == value))
 			{
-				aeo = value;
+				Orden_ = value;
 				OnPropertyChanged("Orden");
 			}
 		}
@@ -258,13 +258,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aep;
+			return idEmpresa_;
 		}
 		set
 		{
-			if (!(aep == value))
+			if (!(idEmpresa_ == value))
 			{
-				aep = value;
+				idEmpresa_ = value;
 				OnPropertyChanged("idEmpresa");
 			}
 		}
@@ -274,13 +274,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aeq;
+			return idEmpresaNavigation_;
 		}
 		set
 		{
-			if (!object.Equals(aeq, value))
+			if (!object.Equals(idEmpresaNavigation_, value))
 			{
-				aeq = value;
+				idEmpresaNavigation_ = value;
 				OnPropertyChanged("idEmpresaNavigation");
 			}
 		}
@@ -290,13 +290,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aer;
+			return idFicheroNavigation_;
 		}
 		set
 		{
-			if (!object.Equals(aer, value))
+			if (!object.Equals(idFicheroNavigation_, value))
 			{
-				aer = value;
+				idFicheroNavigation_ = value;
 				OnPropertyChanged("idFicheroNavigation");
 			}
 		}
@@ -306,13 +306,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aes;
+			return idGrupoNavigation_;
 		}
 		set
 		{
-			if (!object.Equals(aes, value))
+			if (!object.Equals(idGrupoNavigation_, value))
 			{
-				aes = value;
+				idGrupoNavigation_ = value;
 				OnPropertyChanged("idGrupoNavigation");
 			}
 		}
@@ -322,13 +322,13 @@ public class plantillas : INotifyPropertyChanged
 	{
 		get
 		{
-			return aet;
+			return idPermisoNavigation_;
 		}
 		set
 		{
-			if (!object.Equals(aet, value))
+			if (!object.Equals(idPermisoNavigation_, value))
 			{
-				aet = value;
+				idPermisoNavigation_ = value;
 				OnPropertyChanged("idPermisoNavigation");
 			}
 		}
