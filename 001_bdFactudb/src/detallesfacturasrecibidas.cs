@@ -26,7 +26,7 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
         set {
             if (_idDetalle == value) return;
             _idDetalle = value;
-            OnPropertyChanged(ao.idDetalle);
+            OnPropertyChanged(PropertyChangedArgs.idDetalle);
         }
     }
     public int idFactura {
@@ -34,7 +34,7 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
         set {
             if (_idFactura == value) return;
             _idFactura = value;
-            OnPropertyChanged(ao.idFactura);
+            OnPropertyChanged(PropertyChangedArgs.idFactura);
         }
     }
     public int idProducto {
@@ -42,7 +42,7 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
         set {
             if (_idProducto == value) return;
             _idProducto = value;
-            OnPropertyChanged(ao.idProducto);
+            OnPropertyChanged(PropertyChangedArgs.idProducto);
         }
     }
     public double Cantidad {
@@ -53,8 +53,8 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
             // = 2.46912 shows as 2.4691.
             if (_cantidad == value) return;
             _cantidad = value;
-            OnPropertyChanged(ao.Importe);
-            OnPropertyChanged(ao.Cantidad);
+            OnPropertyChanged(PropertyChangedArgs.Importe);
+            OnPropertyChanged(PropertyChangedArgs.Cantidad);
         }
     }
     public double Precio {
@@ -63,8 +63,8 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
             // A new price changes Importe too, for the same reason as Cantidad.
             if (_precio == value) return;
             _precio = value;
-            OnPropertyChanged(ao.Importe);
-            OnPropertyChanged(ao.Precio);
+            OnPropertyChanged(PropertyChangedArgs.Importe);
+            OnPropertyChanged(PropertyChangedArgs.Precio);
         }
     }
     public int idTipoIva {
@@ -72,7 +72,7 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
         set {
             if (_idTipoIva == value) return;
             _idTipoIva = value;
-            OnPropertyChanged(ao.idTipoIva);
+            OnPropertyChanged(PropertyChangedArgs.idTipoIva);
         }
     }
     public double? PorcentajeIVA {
@@ -82,7 +82,7 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
             // nothing.
             if (Nullable.Equals(_porcentajeIVA, value)) return;
             _porcentajeIVA = value;
-            OnPropertyChanged(ao.PorcentajeIVA);
+            OnPropertyChanged(PropertyChangedArgs.PorcentajeIVA);
         }
     }
     public string? Observaciones {
@@ -92,8 +92,8 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
             if (string.Equals(_observaciones, value, StringComparison.Ordinal)) return;
             _observaciones = value;
             // Descripcion ends with these observations, so it is refreshed along with them.
-            OnPropertyChanged(ao.Descripcion);
-            OnPropertyChanged(ao.Observaciones);
+            OnPropertyChanged(PropertyChangedArgs.Descripcion);
+            OnPropertyChanged(PropertyChangedArgs.Observaciones);
         }
     }
 
@@ -102,7 +102,7 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Equals(_idFacturaNavigation, value)) return;
             _idFacturaNavigation = value;
-            OnPropertyChanged(ao.idFacturaNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idFacturaNavigation);
         }
     }
 
@@ -115,8 +115,8 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
             // the product is swapped, and reading it needs this navigation loaded.
             if (Equals(_idProductoNavigation, value)) return;
             _idProductoNavigation = value;
-            OnPropertyChanged(ao.Descripcion);
-            OnPropertyChanged(ao.idProductoNavigation);
+            OnPropertyChanged(PropertyChangedArgs.Descripcion);
+            OnPropertyChanged(PropertyChangedArgs.idProductoNavigation);
         }
     }
 
@@ -127,7 +127,7 @@ public class detallesfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Equals(_idTipoIvaNavigation, value)) return;
             _idTipoIvaNavigation = value;
-            OnPropertyChanged(ao.idTipoIvaNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idTipoIvaNavigation);
         }
     }
 

@@ -48,7 +48,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (_idDocumento == value) return;
             _idDocumento = value;
-            OnPropertyChanged(ao.idDocumento);
+            OnPropertyChanged(PropertyChangedArgs.idDocumento);
         }
     }
     public string Descripcion {
@@ -58,7 +58,7 @@ public class documentosfacturas : INotifyPropertyChanged
             // screens.
             if (string.Equals(_descripcion, value, StringComparison.Ordinal)) return;
             _descripcion = value;
-            OnPropertyChanged(ao.Descripcion);
+            OnPropertyChanged(PropertyChangedArgs.Descripcion);
         }
     }
     public DateTime? Fecha {
@@ -66,7 +66,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_fecha, value)) return;
             _fecha = value;
-            OnPropertyChanged(ao.Fecha);
+            OnPropertyChanged(PropertyChangedArgs.Fecha);
         }
     }
     public int? idFichero {
@@ -74,7 +74,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_idFichero, value)) return;
             _idFichero = value;
-            OnPropertyChanged(ao.idFichero);
+            OnPropertyChanged(PropertyChangedArgs.idFichero);
         }
     }
     public int? idFactura {
@@ -82,7 +82,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_idFactura, value)) return;
             _idFactura = value;
-            OnPropertyChanged(ao.idFactura);
+            OnPropertyChanged(PropertyChangedArgs.idFactura);
         }
     }
     public int? idUsuario {
@@ -90,7 +90,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_idUsuario, value)) return;
             _idUsuario = value;
-            OnPropertyChanged(ao.idUsuario);
+            OnPropertyChanged(PropertyChangedArgs.idUsuario);
         }
     }
     public int Tipo {
@@ -100,8 +100,8 @@ public class documentosfacturas : INotifyPropertyChanged
             _tipo = value;
             // DescripcionTipo has no setter and is computed from Tipo, so it is announced whenever
             // Tipo changes.
-            OnPropertyChanged(ao.DescripcionTipo);
-            OnPropertyChanged(ao.Tipo);
+            OnPropertyChanged(PropertyChangedArgs.DescripcionTipo);
+            OnPropertyChanged(PropertyChangedArgs.Tipo);
         }
     }
     public virtual facturas? idFacturaNavigation {
@@ -109,7 +109,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (Equals(_idFacturaNavigation, value)) return;
             _idFacturaNavigation = value;
-            OnPropertyChanged(ao.idFacturaNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idFacturaNavigation);
         }
     }
     public virtual ficheros? idFicheroNavigation {
@@ -117,7 +117,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (Equals(_idFicheroNavigation, value)) return;
             _idFicheroNavigation = value;
-            OnPropertyChanged(ao.idFicheroNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idFicheroNavigation);
         }
     }
     public virtual usuarios? idUsuarioNavigation {
@@ -125,7 +125,7 @@ public class documentosfacturas : INotifyPropertyChanged
         set {
             if (Equals(_idUsuarioNavigation, value)) return;
             _idUsuarioNavigation = value;
-            OnPropertyChanged(ao.idUsuarioNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idUsuarioNavigation);
         }
     }
     #endregion propiedades y campos

@@ -47,7 +47,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
         set {
             if (_idDocumento == value) return;
             _idDocumento = value;
-            OnPropertyChanged(ao.idDocumento);
+            OnPropertyChanged(PropertyChangedArgs.idDocumento);
         }
     }
     public string? Descripcion {
@@ -57,7 +57,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
             // screens.
             if (string.Equals(_descripcion, value, StringComparison.Ordinal)) return;
             _descripcion = value;
-            OnPropertyChanged(ao.Descripcion);
+            OnPropertyChanged(PropertyChangedArgs.Descripcion);
         }
     }
     public DateTime? Fecha {
@@ -67,7 +67,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
             // nothing.
             if (Nullable.Equals(_fecha, value)) return;
             _fecha = value;
-            OnPropertyChanged(ao.Fecha);
+            OnPropertyChanged(PropertyChangedArgs.Fecha);
         }
     }
     public int? idFichero {
@@ -75,7 +75,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_idFichero, value)) return;
             _idFichero = value;
-            OnPropertyChanged(ao.idFichero);
+            OnPropertyChanged(PropertyChangedArgs.idFichero);
         }
     }
     public int? idFactura {
@@ -83,7 +83,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_idFactura, value)) return;
             _idFactura = value;
-            OnPropertyChanged(ao.idFactura);
+            OnPropertyChanged(PropertyChangedArgs.idFactura);
         }
     }
     public int? idUsuario {
@@ -91,7 +91,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_idUsuario, value)) return;
             _idUsuario = value;
-            OnPropertyChanged(ao.idUsuario);
+            OnPropertyChanged(PropertyChangedArgs.idUsuario);
         }
     }
     public int Tipo {
@@ -101,8 +101,8 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
             _tipo = value;
             // DescripcionTipo is derived from Tipo, so it is refreshed here before Tipo itself is
             // announced.
-            OnPropertyChanged(ao.DescripcionTipo);
-            OnPropertyChanged(ao.Tipo);
+            OnPropertyChanged(PropertyChangedArgs.DescripcionTipo);
+            OnPropertyChanged(PropertyChangedArgs.Tipo);
         }
     }
     public virtual facturasrecibidas? idFacturaNavigation {
@@ -110,7 +110,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Equals(_idFacturaNavigation, value)) return;
             _idFacturaNavigation = value;
-            OnPropertyChanged(ao.idFacturaNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idFacturaNavigation);
         }
     }
     public virtual ficheros? idFicheroNavigation {
@@ -118,7 +118,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Equals(_idFicheroNavigation, value)) return;
             _idFicheroNavigation = value;
-            OnPropertyChanged(ao.idFicheroNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idFicheroNavigation);
         }
     }
     public virtual usuarios? idUsuarioNavigation {
@@ -126,7 +126,7 @@ public class documentosfacturasrecibidas : INotifyPropertyChanged
         set {
             if (Equals(_idUsuarioNavigation, value)) return;
             _idUsuarioNavigation = value;
-            OnPropertyChanged(ao.idUsuarioNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idUsuarioNavigation);
         }
     }
     #endregion propiedades y campos

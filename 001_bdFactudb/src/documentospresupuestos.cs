@@ -31,7 +31,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (_idDocumento == value) return;
             _idDocumento = value;
-            OnPropertyChanged(ao.idDocumento);
+            OnPropertyChanged(PropertyChangedArgs.idDocumento);
         }
     }
     public int idPresupuesto {
@@ -39,7 +39,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (_idPresupuesto == value) return;
             _idPresupuesto = value;
-            OnPropertyChanged(ao.idPresupuesto);
+            OnPropertyChanged(PropertyChangedArgs.idPresupuesto);
         }
     }
     public int idTipoDocumento {
@@ -47,7 +47,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (_idTipoDocumento == value) return;
             _idTipoDocumento = value;
-            OnPropertyChanged(ao.idTipoDocumento);
+            OnPropertyChanged(PropertyChangedArgs.idTipoDocumento);
         }
     }
     public int? idFichero {
@@ -57,7 +57,7 @@ public class documentospresupuestos : INotifyPropertyChanged
             // event.
             if (Nullable.Equals(_idFichero, value)) return;
             _idFichero = value;
-            OnPropertyChanged(ao.idFichero);
+            OnPropertyChanged(PropertyChangedArgs.idFichero);
         }
     }
     public DateTime? Fecha {
@@ -65,7 +65,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (Nullable.Equals(_fecha, value)) return;
             _fecha = value;
-            OnPropertyChanged(ao.Fecha);
+            OnPropertyChanged(PropertyChangedArgs.Fecha);
         }
     }
     public string? Descripcion {
@@ -73,7 +73,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (string.Equals(_descripcion, value, StringComparison.Ordinal)) return;
             _descripcion = value;
-            OnPropertyChanged(ao.Descripcion);
+            OnPropertyChanged(PropertyChangedArgs.Descripcion);
         }
     }
     public int idUsuario {
@@ -81,7 +81,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (_idUsuario == value) return;
             _idUsuario = value;
-            OnPropertyChanged(ao.idUsuario);
+            OnPropertyChanged(PropertyChangedArgs.idUsuario);
         }
     }
     public virtual ficheros? idFicheroNavigation {
@@ -89,7 +89,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (Equals(_idFicheroNavigation, value)) return;
             _idFicheroNavigation = value;
-            OnPropertyChanged(ao.idFicheroNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idFicheroNavigation);
         }
     }
     public virtual presupuestos idPresupuestoNavigation {
@@ -97,7 +97,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (Equals(_idPresupuestoNavigation, value)) return;
             _idPresupuestoNavigation = value;
-            OnPropertyChanged(ao.idPresupuestoNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idPresupuestoNavigation);
         }
     }
 
@@ -112,7 +112,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (Equals(_idTipoDocumentoNavigation, value)) return;
             _idTipoDocumentoNavigation = value;
-            OnPropertyChanged(ao.idTipoDocumentoNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idTipoDocumentoNavigation);
         }
     }
 
@@ -123,7 +123,7 @@ public class documentospresupuestos : INotifyPropertyChanged
         set {
             if (Equals(_idUsuarioNavigation, value)) return;
             _idUsuarioNavigation = value;
-            OnPropertyChanged(ao.idUsuarioNavigation);
+            OnPropertyChanged(PropertyChangedArgs.idUsuarioNavigation);
         }
     }
 

@@ -26,7 +26,7 @@ public partial class empresas : INotifyPropertyChanged
             if (idEmpresa_ == value)
                 return;
             idEmpresa_ = value;
-            OnPropertyChanged(ao.idEmpresa);
+            OnPropertyChanged(PropertyChangedArgs.idEmpresa);
         }
     }
         
@@ -46,7 +46,7 @@ public partial class empresas : INotifyPropertyChanged
             if (string.Equals(RazonSocial_, value, StringComparison.Ordinal))
                 return;
             RazonSocial_ = value;
-            OnPropertyChanged(ao.RazonSocial);
+            OnPropertyChanged(PropertyChangedArgs.RazonSocial);
         }
     }
         
@@ -62,7 +62,7 @@ public partial class empresas : INotifyPropertyChanged
             if (System.Nullable.Equals(FechaBaja_, value))
                 return;
             FechaBaja_ = value;
-            OnPropertyChanged(ao.FechaBaja);
+            OnPropertyChanged(PropertyChangedArgs.FechaBaja);
         }
     }
         
@@ -80,7 +80,7 @@ public partial class empresas : INotifyPropertyChanged
             if (System.Nullable.Equals(idLogo1_, value))
                 return;
             idLogo1_ = value;
-            OnPropertyChanged(ao.idLogo1);
+            OnPropertyChanged(PropertyChangedArgs.idLogo1);
         }
     }
         
@@ -94,7 +94,7 @@ public partial class empresas : INotifyPropertyChanged
             if (System.Nullable.Equals(idLogo2_, value))
                 return;
             idLogo2_ = value;
-            OnPropertyChanged(ao.idLogo2);
+            OnPropertyChanged(PropertyChangedArgs.idLogo2);
         }
     }
         
@@ -108,7 +108,7 @@ public partial class empresas : INotifyPropertyChanged
             if (string.Equals(Domicilio_, value, StringComparison.Ordinal))
                 return;
             Domicilio_ = value;
-            OnPropertyChanged(ao.Domicilio);
+            OnPropertyChanged(PropertyChangedArgs.Domicilio);
         }
     }
         
@@ -122,7 +122,7 @@ public partial class empresas : INotifyPropertyChanged
             if (string.Equals(Poblacion_, value, StringComparison.Ordinal))
                 return;
             Poblacion_ = value;
-            OnPropertyChanged(ao.Poblacion);
+            OnPropertyChanged(PropertyChangedArgs.Poblacion);
         }
     }
         
@@ -136,7 +136,7 @@ public partial class empresas : INotifyPropertyChanged
             if (string.Equals(CIF_, value, StringComparison.Ordinal))
                 return;
             CIF_ = value;
-            OnPropertyChanged(ao.CIF);
+            OnPropertyChanged(PropertyChangedArgs.CIF);
         }
     }
         
@@ -153,7 +153,7 @@ public partial class empresas : INotifyPropertyChanged
             if (DescAmpliadaEnFE_ == value)
                 return;
             DescAmpliadaEnFE_ = value;
-            OnPropertyChanged(ao.DescAmpliadaEnFE);
+            OnPropertyChanged(PropertyChangedArgs.DescAmpliadaEnFE);
         }
     }
         
@@ -170,7 +170,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(almacenes_, value))
                 return;
             almacenes_ = value;
-            OnPropertyChanged(ao.almacenes);
+            OnPropertyChanged(PropertyChangedArgs.almacenes);
         }
     }
 
@@ -184,7 +184,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(cajas_, value))
                 return;
             cajas_ = value;
-            OnPropertyChanged(ao.cajas);
+            OnPropertyChanged(PropertyChangedArgs.cajas);
         }
     }
 
@@ -198,7 +198,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(cuentascorreo_, value))
                 return;
             cuentascorreo_ = value;
-            OnPropertyChanged(ao.cuentascorreo);
+            OnPropertyChanged(PropertyChangedArgs.cuentascorreo);
         }
     }
 
@@ -212,7 +212,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(entidades_, value))
                 return;
             entidades_ = value;
-            OnPropertyChanged(ao.entidades);
+            OnPropertyChanged(PropertyChangedArgs.entidades);
         }
     }
         
@@ -228,7 +228,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(idLogo1Navigation_, value))
                 return;
             idLogo1Navigation_ = value;
-            OnPropertyChanged(ao.idLogo1Navigation);
+            OnPropertyChanged(PropertyChangedArgs.idLogo1Navigation);
         }
     }
         
@@ -242,7 +242,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(idLogo2Navigation_, value))
                 return;
             idLogo2Navigation_ = value;
-            OnPropertyChanged(ao.idLogo2Navigation);
+            OnPropertyChanged(PropertyChangedArgs.idLogo2Navigation);
         }
     }
 
@@ -256,7 +256,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(plantillas_, value))
                 return;
             plantillas_ = value;
-            OnPropertyChanged(ao.plantillas);
+            OnPropertyChanged(PropertyChangedArgs.plantillas);
         }
     }
 
@@ -270,7 +270,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(productos_, value))
                 return;
             productos_ = value;
-            OnPropertyChanged(ao.productos);
+            OnPropertyChanged(PropertyChangedArgs.productos);
         }
     }
 
@@ -284,7 +284,7 @@ public partial class empresas : INotifyPropertyChanged
             if (Equals(seriesfacturas_, value))
                 return;
             seriesfacturas_ = value;
-            OnPropertyChanged(ao.seriesfacturas);
+            OnPropertyChanged(PropertyChangedArgs.seriesfacturas);
         }
     }
 }

@@ -28,7 +28,7 @@ namespace bdFactu.db
                 }
 
                 _idMovimientoBancario = value;
-                OnPropertyChanged(bdfactu.ao.idMovimientoBancario);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.idMovimientoBancario);
             }
         }
         public int idExtractoBancario
@@ -42,7 +42,7 @@ namespace bdFactu.db
                 }
 
                 _idExtractoBancario = value;
-                OnPropertyChanged(bdfactu.ao.idExtractoBancario);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.idExtractoBancario);
             }
         }
         public DateOnly FechaOperacion
@@ -56,7 +56,7 @@ namespace bdFactu.db
                 }
 
                 _fechaOperacion = value;
-                OnPropertyChanged(bdfactu.ao.FechaOperacion);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.FechaOperacion);
             }
         }
         public DateOnly FechaValor
@@ -70,7 +70,7 @@ namespace bdFactu.db
                 }
 
                 _fechaValor = value;
-                OnPropertyChanged(bdfactu.ao.FechaValor);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.FechaValor);
             }
         }
         public string? CodigoConcepto
@@ -84,7 +84,7 @@ namespace bdFactu.db
                 }
 
                 _codigoConcepto = value;
-                OnPropertyChanged(bdfactu.ao.CodigoConcepto);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.CodigoConcepto);
             }
         }
         public string? ConceptoPropio
@@ -98,7 +98,7 @@ namespace bdFactu.db
                 }
 
                 _conceptoPropio = value;
-                OnPropertyChanged(bdfactu.ao.ConceptoPropio);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.ConceptoPropio);
             }
         }
         public double Importe
@@ -114,7 +114,7 @@ namespace bdFactu.db
                 }
 
                 _importe = value;
-                OnPropertyChanged(bdfactu.ao.Importe);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.Importe);
             }
         }
         public string? NumeroDocumento
@@ -128,7 +128,7 @@ namespace bdFactu.db
                 }
 
                 _numeroDocumento = value;
-                OnPropertyChanged(bdfactu.ao.NumeroDocumento);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.NumeroDocumento);
             }
         }
         public string? ReferenciaBanco
@@ -142,7 +142,7 @@ namespace bdFactu.db
                 }
 
                 _referenciaBanco = value;
-                OnPropertyChanged(bdfactu.ao.ReferenciaBanco);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.ReferenciaBanco);
             }
         }
         public string? Detalle
@@ -156,7 +156,7 @@ namespace bdFactu.db
                 }
 
                 _detalle = value;
-                OnPropertyChanged(bdfactu.ao.Detalle);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.Detalle);
             }
         }
         public int? idConciliacion
@@ -172,9 +172,9 @@ namespace bdFactu.db
                 _idConciliacion = value;
                 // Conciliado and ConciliadoEn have no setters and are computed from this id, so
                 // bound screens only refresh them through these extra notifications.
-                OnPropertyChanged(bdfactu.ao.Conciliado);
-                OnPropertyChanged(bdfactu.ao.ConciliadoEn);
-                OnPropertyChanged(bdfactu.ao.idConciliacion);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.Conciliado);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.ConciliadoEn);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.idConciliacion);
             }
         }
         public virtual conciliacionesbancarias? idConciliacionNavigation
@@ -192,8 +192,8 @@ namespace bdFactu.db
                 _idConciliacionNavigation = value;
                 // ConciliadoEn reads Anno and Mes through this navigation, so its text must
                 // refresh when the navigation changes. Conciliado does not read it.
-                OnPropertyChanged(bdfactu.ao.ConciliadoEn);
-                OnPropertyChanged(bdfactu.ao.idConciliacionNavigation);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.ConciliadoEn);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.idConciliacionNavigation);
             }
         }
         public virtual extractosbancarios? idExtractoBancarioNavigation
@@ -207,7 +207,7 @@ namespace bdFactu.db
                 }
 
                 _idExtractoBancarioNavigation = value;
-                OnPropertyChanged(bdfactu.ao.idExtractoBancarioNavigation);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.idExtractoBancarioNavigation);
             }
         }
 
@@ -238,7 +238,7 @@ namespace bdFactu.db
                 return (idConciliacion != null ? true : false);
             }
             // A ticked line joins the reconciliation being edited; an unticked one leaves it.
-            set { _Conciliado = value; idConciliacionNavigation = value ? ConciliacionActual_TMP : null; OnPropertyChanged(bdfactu.ao.Conciliado); }
+            set { _Conciliado = value; idConciliacionNavigation = value ? ConciliacionActual_TMP : null; OnPropertyChanged(bdfactu.PropertyChangedArgs.Conciliado); }
         }
         [NotMapped]
         public virtual conciliacionesbancarias? ConciliacionActual_TMP
@@ -254,9 +254,9 @@ namespace bdFactu.db
                 _conciliacionActual_TMP = value;
                 // Both computed properties compare against this reconciliation, so changing it can
                 // flip Conciliado and change the ConciliadoEn text.
-                OnPropertyChanged(bdfactu.ao.Conciliado);
-                OnPropertyChanged(bdfactu.ao.ConciliadoEn);
-                OnPropertyChanged(bdfactu.ao.ConciliacionActual_TMP);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.Conciliado);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.ConciliadoEn);
+                OnPropertyChanged(bdfactu.PropertyChangedArgs.ConciliacionActual_TMP);
             }
         }
         /// <summary>

@@ -6,7 +6,7 @@ namespace bdfactu
     /// Cached change-notification arguments, one per property name, shared by the entities that
     /// raise PropertyChanged by hand (the same shape PropertyChanged.Fody emits).
     /// </summary>
-    internal static class ao
+    internal static class PropertyChangedArgs
     {
         internal static readonly PropertyChangedEventArgs CIF = new PropertyChangedEventArgs("CIF");
         internal static readonly PropertyChangedEventArgs Cantidad = new PropertyChangedEventArgs("Cantidad");
