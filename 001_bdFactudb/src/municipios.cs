@@ -359,7 +359,7 @@ namespace bdFactu.db
             else
             {
                 ult = char.Parse(munmax.CodigoMunicipio.Substring(2, 1));
-                ult2 = (int)int.Parse(munmax.CodigoMunicipio.Substring(3)) + 1;
+                ult2 = int.Parse(munmax.CodigoMunicipio.Substring(3)) + 1;
                 if (ult2 > 99)
                 {
                     ult = (char)(Strings.AscW(ult) + 1);
@@ -367,13 +367,12 @@ namespace bdFactu.db
                 }
             }
 
-            string mun = Municipio;
             // PadLeft keeps two digits, so 8 becomes "08".
             string codmun = codpro + ult + ult2.ToString().PadLeft(2, char.Parse("0"));
             // The {0}-style placeholders are sent as parameters. The two inserts run as separate
             // statements on their own context.
-            int respuesta = bd.Database.ExecuteSqlRaw("INSERT INTO municipios (`CodigoMunicipio`, `CodigoProvincia`, `Nombre`) VALUES ({0}, {1}, {2})", codmun, codpro, mun);
-            int respuesta2 = bd.Database.ExecuteSqlRaw("INSERT INTO codigospostales (`CodigoMunicipio`, `CodigoPostal`) VALUES ({0}, {1})", codmun, CodigoPostal);
+            bd.Database.ExecuteSqlRaw("INSERT INTO municipios (`CodigoMunicipio`, `CodigoProvincia`, `Nombre`) VALUES ({0}, {1}, {2})", codmun, codpro, Municipio);
+            bd.Database.ExecuteSqlRaw("INSERT INTO codigospostales (`CodigoMunicipio`, `CodigoPostal`) VALUES ({0}, {1})", codmun, CodigoPostal);
             return codmun;
         }
 
@@ -387,7 +386,7 @@ namespace bdFactu.db
             bool Existe = bd.codigospostales.Any(x => (x.CodigoMunicipio == CodigoMunicipio) & (x.CodigoPostal == CodigoPostal));
             if (!Existe)
             {
-                int respuesta = bd.Database.ExecuteSqlRaw("INSERT INTO codigospostales (`CodigoMunicipio`, `CodigoPostal`) VALUES ({0}, {1})", CodigoMunicipio, CodigoPostal);
+                bd.Database.ExecuteSqlRaw("INSERT INTO codigospostales (`CodigoMunicipio`, `CodigoPostal`) VALUES ({0}, {1})", CodigoMunicipio, CodigoPostal);
             }
         }
 

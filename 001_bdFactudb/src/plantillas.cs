@@ -228,9 +228,7 @@ public class plantillas : INotifyPropertyChanged
 		}
 		set
 		{
-			bool? flag = Oculto_;
-			bool? flag2 = value;
-			if (!(flag.GetValueOrDefault() == flag2.GetValueOrDefault() && flag.HasValue == flag2.HasValue))
+			if (!Nullable.Equals(Oculto_, value))
 			{
 				Oculto_ = value;
 				OnPropertyChanged("Oculto");

@@ -89,7 +89,6 @@ namespace telsaNo
                 posicionX=calcularX(texto.distanciaX, texto.distanciaY, texto.PosicionEsquina, imagenfinal, texto.anguloRotacion, (int)tam.Width, (int)tam.Height);
                 posicionY=calcularY(texto.distanciaY, texto.distanciaX, texto.PosicionEsquina, imagenfinal, texto.anguloRotacion, (int)tam.Width, (int)tam.Height);
                 
-                PointF pf = new PointF(texto.distanciaX, texto.distanciaY);
                 graph.TextRenderingHint = TextRenderingHint.AntiAliasGridFit;
                 StringFormat drawFormat = new StringFormat();
                 graph.TranslateTransform(0, 0);
