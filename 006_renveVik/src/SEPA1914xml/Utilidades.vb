@@ -147,7 +147,6 @@ Namespace SEPA1914xml
 
                     ' Comenzamos a recorrer los recibos del acreedor
                     Dim DirectDebitTransactionInformation91 As New List(Of SEPA_1914XML.DirectDebitTransactionInformation9)
-                    Dim Refenrenciabase As String = Now.ToString("yyyyMMddhhmmss")
                     ' A local declared inside a loop without an initializer is not reset on each
                     ' pass. The counter keeps running across all creditors, so instruction numbers
                     ' do not restart per creditor.
