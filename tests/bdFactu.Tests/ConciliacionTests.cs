@@ -19,7 +19,7 @@ public class ConciliacionTests
         int banco;
         using (var bd = tscFactu.NuevoContexto())
         {
-            var caja = new cajas { Descripcion = "CAJA CONCILIACION", idEmpresa = 1, IBAN = "ES" + Datos.Sufijo(), Tipo = 1 };
+            var caja = new cajas { Descripcion = "CAJA CONCILIACION", idEmpresa = 1, IBAN = "ES" + Datos.Sufijo(), Tipo = (int)cajas.TipoCajaEnum.BANCO };
             var extracto = new extractosbancarios { idCajaNavigation = caja, idUsuario = 1, FechaLectura = fecha, FechaInicial = new DateOnly(2025, 4, 1), FechaFinal = new DateOnly(2025, 4, 30) };
             var movimientos = new[] { 30.0, -12.5, 7 }.Select(x => bd.movimientoscaja.Add(new movimientoscaja { idCajaNavigation = caja, Importe = x, Fecha = fecha, FechaCreacion = fecha }).Entity).ToList();
             var linea = bd.movimientosbancarios.Add(new movimientosbancarios { idExtractoBancarioNavigation = extracto, Importe = 17.5, FechaOperacion = new DateOnly(2025, 4, 10) }).Entity;

@@ -19,8 +19,8 @@ public class VerifactuTests
             bd.enumeraciones.Add(new enumeraciones { idGrupoEnumeracion = 13, Codigo = "VF.SI-2030", Fecha1 = new DateTime(2030, 1, 1), ValorNumerico4 = 1 });
             var prod = Datos.Factura(bd, Datos.Serie(bd, "V" + Datos.Sufijo(), 0, 3), "V/0001", new DateOnly(2030, 6, 1), 100, 21.005);
             var test = Datos.Factura(bd, Datos.Serie(bd, "W" + Datos.Sufijo(), 0, 1), "W/0001", new DateOnly(2025, 6, 1));
-            prod.registrosverifactu.Add(new registrosverifactu { Estado = 3, FechaGeneracion = DateTime.Now });
-            prod.registrosverifactu.Add(new registrosverifactu { Estado = 2, FechaGeneracion = DateTime.Now });
+            prod.registrosverifactu.Add(new registrosverifactu { Estado = (int)registrosverifactu.EstadoEnum.INCORRECTO, FechaGeneracion = DateTime.Now });
+            prod.registrosverifactu.Add(new registrosverifactu { Estado = (int)registrosverifactu.EstadoEnum.ACEPTADO_CON_ERRORES, FechaGeneracion = DateTime.Now });
             bd.GuardarCambios();
             (idProd, idTest) = (prod.idFactura, test.idFactura);
         }
