@@ -631,13 +631,13 @@ public class movimientoscaja : INotifyPropertyChanged
             // Needs idFacturaNavigation and its movimientoscaja loaded. Only numbers containing a
             // dot count. The descending sort is on the text, and the three-digit padding keeps
             // that text order matching the numbers, so "F23.010" sorts above "F23.009".
-            var _RecibosAntes = idFacturaNavigation.movimientoscaja.ToList().Where((x) => x.NumeroRecibo.NothingAVacio().Contains("."))
+            var ultimoRecibo = idFacturaNavigation.movimientoscaja.ToList().Where((x) => x.NumeroRecibo.NothingAVacio().Contains("."))
                 .OrderByDescending(x => x.NumeroRecibo).FirstOrDefault();
 
             int Indice = 1;
             // The part after the first dot must convert to an integer, and the new counter is that
             // value plus one.
-            if (_RecibosAntes != null) Indice = Conversions.ToInteger(_RecibosAntes.NumeroRecibo.Split('.')[1]) + 1;
+            if (ultimoRecibo != null) Indice = Conversions.ToInteger(ultimoRecibo.NumeroRecibo.Split('.')[1]) + 1;
 
             // Builds the next receipt number from the invoice number, a dot and a three-digit
             // counter. Invoice "F23" with "F23.002" already on file gives "F23.003"; with no

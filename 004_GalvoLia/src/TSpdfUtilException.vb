@@ -2,11 +2,8 @@ Public Class tsPDFUtilException
     Inherits Exception
     Public ReadOnly Property ErrorCode As String
 
-    ''' <summary>
-    ''' The first argument becomes the exception Message, not a parameter name.
-    ''' </summary>
-    Public Sub New(paramName As String, CodigoError As String)
-        MyBase.New(paramName)
+    Public Sub New(Mensaje As String, CodigoError As String)
+        MyBase.New(Mensaje)
         ErrorCode = CodigoError
     End Sub
 End Class

@@ -64,9 +64,9 @@ Public Module DbContextExtensions
                 ' A missing table throws, while a missing field returns -1, so -1 alone cannot
                 ' reveal a wrong table name.
                 If tipo Is Nothing Then Throw New Exception("Tabla " & NombreTablaBase & " no encontrada")
-                Dim tipoC = tipo.FindProperty(NombreCampo)
-                If tipoC Is Nothing Then Return -1
-                Dim longMax = tipoC.GetMaxLength()
+                Dim propiedad = tipo.FindProperty(NombreCampo)
+                If propiedad Is Nothing Then Return -1
+                Dim longMax = propiedad.GetMaxLength()
                 If longMax.HasValue Then
                     Return longMax
                 Else
@@ -148,7 +148,7 @@ Public Module DbContextExtensions
 
         ' This is a Dynamic LINQ predicate in which @0 binds to Parametros(0). For example,
         ' "Codigo" becomes "Codigo==@0".
-        Dim CampoIndice As String = NombreCampo & "==@0"
+        Dim Condicion As String = NombreCampo & "==@0"
         ' The value is always passed as a String, and Nothing is replaced before the conversion.
         Dim Parametros As New List(Of Object) From {If(Valor Is Nothing, "", CStr(Valor))}
 
@@ -160,13 +160,13 @@ Public Module DbContextExtensions
             ' not count it as its own duplicate.
             Dim ValorIndice As Object = bd.Entry(Entidad).Property(QueCampoIndice).CurrentValue
             ' For example, the predicate becomes "Codigo==@0 && Id!=@1".
-            CampoIndice &= " && " & QueCampoIndice & "!=@1"
+            Condicion &= " && " & QueCampoIndice & "!=@1"
             Parametros.Add(ValorIndice)
         End If
 
         ' Any is True when another row matches. The result is inverted below, so True means
         ' unique.
-        Dim existe As Boolean = bd.Query(EspacioNombres & "." & NombreTabla).Any(CampoIndice, Parametros.ToArray())
+        Dim existe As Boolean = bd.Query(EspacioNombres & "." & NombreTabla).Any(Condicion, Parametros.ToArray())
 
         '   TRUE=Campo es único
         Return Not existe
