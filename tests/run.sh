@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Builds every part in the solution and runs every test: starts MariaDB when it is not running,
-# creates a fresh test database from 001's SQL, points the program at it (LANVEDEX_CONEXION),
-# runs dotnet test, then 003's tests under Mono.
+# creates a fresh test database from bdFactu's SQL, points the program at it (LANVEDEX_CONEXION),
+# runs dotnet test, then telsaNo's tests under Mono.
 set -euo pipefail
 cd "$(dirname "$0")/.."
 
@@ -18,14 +18,14 @@ CREATE USER IF NOT EXISTS 'lanvedex'@'127.0.0.1' IDENTIFIED BY 'lanvedex';
 GRANT ALL ON *.* TO 'lanvedex'@'localhost';
 GRANT ALL ON *.* TO 'lanvedex'@'127.0.0.1';
 SQL
-for f in 001_bdFactudb/sql/*.sql; do
+for f in bdFactu/sql/*.sql; do
   [ -e "$f" ] && mysql -uroot "$DB" < "$f"
 done
 export LANVEDEX_CONEXION="Server=127.0.0.1;Port=3306;Database=$DB;User=lanvedex;Password=lanvedex;"
 
 dotnet test lanveDex.slnx
 
-# 003 draws with System.Drawing (GDI+): net48, run under Mono with libgdiplus.
+# telsaNo draws with System.Drawing (GDI+): net48, run under Mono with libgdiplus.
 dotnet build tests/telsaNo.Tests/telsaNo.Tests.csproj
 nuget_dir=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
 mono "$nuget_dir/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/telsaNo.Tests/bin/Debug/net48/telsaNo.Tests.dll

@@ -1,5 +1,5 @@
 // Stand-in for the TSpdf PDF API's fonts (namespace TSpdf.Kernel.Font), which no registry serves:
-// only the members that 003_telsaNo calls. The fourteen standard PDF fonts come from
+// only the members that telsaNo calls. The fourteen standard PDF fonts come from
 // iTextSharp.LGPLv2.Core.
 using iTextSharp.text.pdf;
 

@@ -1,5 +1,5 @@
 // Stand-in for the TSpdf PDF API's geometry (namespace TSpdf.Kernel.Geom), which no registry
-// serves: only the members that 003_telsaNo calls. It holds the size of an area in PDF points.
+// serves: only the members that telsaNo calls. It holds the size of an area in PDF points.
 namespace TSpdf.Kernel.Geom
 {
     public class Rectangle

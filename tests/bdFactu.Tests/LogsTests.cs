@@ -23,7 +23,7 @@ public class LogsTests
 
     /// <summary>
     /// A context opened with logs for FACTURAS writes, on each save, a snapshot of each saved
-    /// invoice with its lines (a DETALLESFACTURAS log related to it) that 005 reads back with
+    /// invoice with its lines (a DETALLESFACTURAS log related to it) that lanveDex reads back with
     /// DeserializarSinErrores; other tables are not logged there.
     /// </summary>
     [Fact]

@@ -4,7 +4,7 @@ Imports rennoNo8.Extensiones
 
 ''' <summary>
 ''' The DbContext extensions of rennoNo8 on the program's context (tscFactu on the database that
-''' LANVEDEX_CONEXION names, with the reference rows of 001's SQL).
+''' LANVEDEX_CONEXION names, with the reference rows of bdFactu's SQL).
 ''' </summary>
 Public Class TscFactuTests
 

@@ -136,7 +136,7 @@ public partial class tscFactu : ItsContexto
     /// <summary>
     /// Saves the pending changes. Each changed entity type's static GuardandoCambios hook runs
     /// first; with GeneraLogs, every saved row of the table named by Aplicacion gets a logs row
-    /// whose Log is the serialized row (its mapped columns), which 005 reads back; an invoice's
+    /// whose Log is the serialized row (its mapped columns), which lanveDex reads back; an invoice's
     /// lines (DETALLESFACTURAS), a cash movement's file (FICHEROS) and a received invoice's lines,
     /// receipts, supplier and file get a logs row related to it.
     /// </summary>
@@ -152,7 +152,7 @@ public partial class tscFactu : ItsContexto
             {
                 object id = c.Metadata.FindPrimaryKey().Properties[0].PropertyInfo.GetValue(c.Entity);
                 int idLog = db.logs.GeneraLog(this, c.Metadata.GetTableName(), Aplicacion, id is int i ? i : 0, null, c.State.ToString(), renveVik.Utilidades.Serializar(Copia(c.Entity)), SuperUsuario);
-                // 005 rebuilds an invoice's lines, a cash movement's file and a received invoice's lines, receipts,
+                // lanveDex rebuilds an invoice's lines, a cash movement's file and a received invoice's lines, receipts,
                 // supplier and file from the logs related to this one.
                 void Relacionado(string Tabla, string AplicacionRelacionada, int idRelacionado, object Objeto) =>
                     db.logs.GeneraLog(this, Tabla, AplicacionRelacionada, idRelacionado, idLog, c.State.ToString(), renveVik.Utilidades.Serializar(Objeto), SuperUsuario);

@@ -1,8 +1,8 @@
 namespace bdFactu.db
 {
     /// <summary>
-    /// Type of a cash movement, stored in movimientoscaja.Tipo. 005 names some members otherwise:
-    /// those names are aliases with the same value. 005 also stores 0 for customer
+    /// Type of a cash movement, stored in movimientoscaja.Tipo. lanveDex names some members otherwise:
+    /// those names are aliases with the same value. lanveDex also stores 0 for customer
     /// receipts, 2 for supplier payments, and leaves 8 and 9 out of bank reconciliation.
     /// </summary>
     public enum TipoMovimientoEnum

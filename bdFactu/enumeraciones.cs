@@ -70,7 +70,7 @@ namespace bdFactu.db
         }
 
         /// <summary>
-        /// idEnumeracion under the name 005 reads.
+        /// idEnumeracion under the name lanveDex reads.
         /// </summary>
         [NotMapped]
         public int ID => idEnumeracion;
