@@ -322,8 +322,8 @@ Public Class dxwInicio
 
             End If
 
-            Dim EstadoErr As Integer = 3
-            Dim EstadoErrE As Integer = 2
+            Dim EstadoErr As Integer = registrosverifactu.EstadoEnum.INCORRECTO
+            Dim EstadoErrE As Integer = registrosverifactu.EstadoEnum.ACEPTADO_CON_ERRORES
             ' Cargamos si tiene al menos 1 con error           
             Dim numerr = (From x In bd.registrosverifactu
                           Where (x.Estado = EstadoErr OrElse x.Estado = EstadoErrE) AndAlso x.idRegistroCorreccion Is Nothing

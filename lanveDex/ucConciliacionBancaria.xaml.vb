@@ -37,8 +37,8 @@ Public Class ucConciliacionBancaria
             concilia = New bdFactu.db.conciliacionesbancarias
             Me.DataContext = concilia
             concilia.FechaConciliacion = Now
-            Dim tipo = 1
-            ' This requires at least one active cash box with an IBAN and Tipo 1. First throws if
+            Dim tipo As Integer = bdFactu.db.cajas.TipoCajaEnum.BANCO
+            ' This requires at least one active cash box with an IBAN and Tipo BANCO. First throws if
             ' there is none, and the box is taken in description order.
             concilia.idCaja = (From x As bdFactu.db.cajas In cajas
                                Where x.IBAN IsNot Nothing AndAlso x.Tipo = tipo).First().idCaja
@@ -143,8 +143,8 @@ Public Class ucConciliacionBancaria
                                                                                           Include(Function(x) x.idFacturaRecibidaNavigation)
                                Where x.Fecha >= fechainicio2 _
                                AndAlso x.Fecha < fechafin2 _
-                               AndAlso x.Tipo <> 9 _
-                               AndAlso x.Tipo <> 8 _
+                               AndAlso x.Tipo <> TipoMovimientoEnum.CIERRE_CAJA _
+                               AndAlso x.Tipo <> TipoMovimientoEnum.REGULARIZACION_CAJA _
                                AndAlso x.idCajaNavigation.IBAN = caja).ToList
                 Dim extractos = (From x As bdFactu.db.movimientosbancarios In bd.movimientosbancarios.Include(Function(x) x.idConciliacionNavigation)
                                  Where x.idExtractoBancarioNavigation.idCajaNavigation.IBAN = caja _

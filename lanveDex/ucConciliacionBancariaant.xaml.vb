@@ -35,8 +35,8 @@ Public Class ucConciliacionBancariaant
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
 
 
-        ' Only cajas of the current company without FechaBaja and with Tipo 1 are offered.
-        Dim ds = From x In bd.cajas Where x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa AndAlso x.FechaBaja.HasValue = False AndAlso x.Tipo = 1 Order By x.Descripcion
+        ' Only cajas of the current company without FechaBaja and with Tipo BANCO are offered.
+        Dim ds = From x In bd.cajas Where x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa AndAlso x.FechaBaja.HasValue = False AndAlso x.Tipo = cajas.TipoCajaEnum.BANCO Order By x.Descripcion
         cbCajas.ItemsSource = ds.ToList
 
 

@@ -40,7 +40,7 @@ Partial Public Class ucFacturaEmitida
         ' First throws if the series does not exist. The loaded series drives the Tipo checks
         ' below.
         ra.idSerieFacturaNavigation = bd.seriesfacturas.First(Function(x) x.idSerieFactura = ra.idSerieFactura)
-        If ra.idSerieFacturaNavigation.Tipo = 2 Then
+        If ra.idSerieFacturaNavigation.Tipo = seriesfacturas.TipoSerieFacturaEnum.EMITIDA_POR_CLIENTE Then
             If ra.NumeroFactura.Trim.NothingAVacio = "" Then
                 mensajes.Add("ALMACENAR-NUMERO_FACTURA_OBLIGATORIO", "El nº de factura es obligatorio.")
             End If
@@ -56,7 +56,7 @@ Partial Public Class ucFacturaEmitida
         End If
 
         'Comprobaciones específicas
-        If ra.idSerieFacturaNavigation.Tipo <> 2 Then
+        If ra.idSerieFacturaNavigation.Tipo <> seriesfacturas.TipoSerieFacturaEnum.EMITIDA_POR_CLIENTE Then
             If Me.Estado = EstadosAplicacion.Nuevo Then
                 'InsertarFila, nueva factura
                 Dim Año As Integer = ra.FechaFactura.Year
@@ -92,9 +92,9 @@ Partial Public Class ucFacturaEmitida
             Dim cxFac = tscFactu.NuevoContexto("", True, False, True, "FACTURAS")
             If Me.Estado = EstadosAplicacion.Editado Then 'Solo si estamos EDITANDO, NO SI ESTAMOS INSERTANDO datos o borrando datos
                 Dim facanterior As facturas = cxFac.facturas.First(Function(x) x.idFactura = ra.idFactura)
-                ' Once the last Verifactu record exists and its Estado is not 3, base, VAT
+                ' Once the last Verifactu record exists and its Estado is not INCORRECTO, base, VAT
                 ' amounts, identity, name, date and number become read-only.
-                If facanterior.UltimoRegistroVerifactu IsNot Nothing AndAlso facanterior.UltimoRegistroVerifactu.Estado <> 3 Then
+                If facanterior.UltimoRegistroVerifactu IsNot Nothing AndAlso facanterior.UltimoRegistroVerifactu.Estado <> registrosverifactu.EstadoEnum.INCORRECTO Then
                     'Está enviado el último registro verifactu. Si se intenta modificar el registro, 
                     'verificar que no se modifiquen campos esenciales (base imponible, cuota iva, cliente nombre o socialm fecha, número de factura.
                     Dim Modificado As Boolean
@@ -122,7 +122,7 @@ Partial Public Class ucFacturaEmitida
                 End If
 
                 'No se ha modificado nada. Continuamos
-                If mensajes.Count = 0 AndAlso ra.UltimoRegistroVerifactu IsNot Nothing AndAlso (facanterior.UltimoRegistroVerifactu.Estado = 3 OrElse facanterior.UltimoRegistroVerifactu.Estado = 2) Then
+                If mensajes.Count = 0 AndAlso ra.UltimoRegistroVerifactu IsNot Nothing AndAlso (facanterior.UltimoRegistroVerifactu.Estado = registrosverifactu.EstadoEnum.INCORRECTO OrElse facanterior.UltimoRegistroVerifactu.Estado = registrosverifactu.EstadoEnum.ACEPTADO_CON_ERRORES) Then
                     'El estado del último registro es 3 o 2.
                     If DXMessageBox.Show("Desea generar un nuevo envío a Verifactu con los cambios realizados?", "Atención", MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
                         Dim hoy As Date = Today
@@ -131,8 +131,8 @@ Partial Public Class ucFacturaEmitida
                         {
                             .idFactura = ra.idFactura,
                             .FechaGeneracion = Now(),
-                            .Operacion = If(ra.UltimoRegistroVerifactu.Estado = 3, 2, 1),
-                            .Estado = 0
+                            .Operacion = If(ra.UltimoRegistroVerifactu.Estado = registrosverifactu.EstadoEnum.INCORRECTO, registrosverifactu.OperacionEnum.ALTA_POR_RECHAZO, registrosverifactu.OperacionEnum.SUBSANACION),
+                            .Estado = registrosverifactu.EstadoEnum.PENDIENTE_RESPUESTA
                         }
                         ' The first save assigns reg.idRegistro. The second stores it as the
                         ' correction link of the previous record.
@@ -199,7 +199,7 @@ Partial Public Class ucFacturaEmitida
         End If
 
         For Each fila In ra.movimientoscaja
-            fila.Tipo = 0
+            fila.Tipo = TipoMovimientoEnum.RECIBO_CLIENTE
             If Not fila.idUsuario.HasValue Then
                 fila.idUsuario = Utilidades.idUsuario
             End If

@@ -274,9 +274,9 @@ Partial Public Class ucFacturaEmitida
 
     Private Sub ucFacturaEmitida_AntesEliminar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, ByRef OmitirPreguntaContinuar As Boolean) Handles Me.AntesEliminar
 
-        ' Only invoices whose series has Tipo 2 can be deleted; any other value cancels the
+        ' Only invoices of a series issued by the customer can be deleted; any other value cancels the
         ' deletion.
-        If Me.ra.idSerieFacturaNavigation.Tipo <> 2 Then
+        If Me.ra.idSerieFacturaNavigation.Tipo <> seriesfacturas.TipoSerieFacturaEnum.EMITIDA_POR_CLIENTE Then
             DXMessageBox.Show("Las facturas que no son emitidas por los clientes no se pueden eliminar", "Atención")
             Cancelar = True
             Return

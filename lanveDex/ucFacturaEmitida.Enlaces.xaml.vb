@@ -119,8 +119,8 @@ Partial Public Class ucFacturaEmitida
 
         Select Case EstadoNuevo
             Case EstadosAplicacion.Editar
-                ' When editing, the number stays editable only for series whose Tipo is 2.
-                If Not ra.idSerieFacturaNavigation.Tipo = 2 Then
+                ' When editing, the number stays editable only for series issued by the customer.
+                If Not ra.idSerieFacturaNavigation.Tipo = seriesfacturas.TipoSerieFacturaEnum.EMITIDA_POR_CLIENTE Then
                     Call EstableceSoloLectura(lc, True)
                 End If
 

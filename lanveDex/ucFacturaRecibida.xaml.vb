@@ -307,8 +307,8 @@ Public Class ucFacturaRecibida
             Cancelar = True
         Else
             For Each m In ra.movimientoscaja
-                ' Every receipt of this invoice is saved with Tipo 2, overwriting any other value.
-                m.Tipo = 2
+                ' Every receipt of this invoice is saved as RECIBO_PROVEEDOR, overwriting any other value.
+                m.Tipo = TipoMovimientoEnum.RECIBO_PROVEEDOR
                 If m.idUsuario Is Nothing Then
                     m.idUsuario = bdFactu.db.Utilidades.idUsuario
                 End If

@@ -94,8 +94,8 @@ Public Class ucFacturasEmitidas
             Where(Function(x) x.idSerieFacturaNavigation.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
         If FechaInicio IsNot Nothing Then q = q.Where(Function(x) x.FechaFactura >= FechaInicio.Value)
         If FechaFin IsNot Nothing Then q = q.Where(Function(x) x.FechaFactura <= FechaFin.Value)
-        ' Same rule as the alert of dxwInicio: a record in state 2 or 3 that nothing corrects.
-        If SoloErrores Then q = q.Where(Function(x) x.registrosverifactu.Any(Function(r) (r.Estado = 2 OrElse r.Estado = 3) AndAlso r.idRegistroCorreccion Is Nothing))
+        ' Same rule as the alert of dxwInicio: a record ACEPTADO_CON_ERRORES or INCORRECTO that nothing corrects.
+        If SoloErrores Then q = q.Where(Function(x) x.registrosverifactu.Any(Function(r) (r.Estado = registrosverifactu.EstadoEnum.ACEPTADO_CON_ERRORES OrElse r.Estado = registrosverifactu.EstadoEnum.INCORRECTO) AndAlso r.idRegistroCorreccion Is Nothing))
         If TextoBusqueda <> "" Then
             Dim CamposExactos() As String = {"idFactura"}
             Dim CamposBusqueda() As String = {"idClienteNavigation.RazonSocial", "DocumentoIdentidad", "NumeroFactura"}

@@ -215,7 +215,7 @@ Public Class ucMovimientoCaja
 					' A supervised movement, one tied to a closing, or one with Tipo 9 also needs
 					' modify rights under AP.SUPERADMINISTRATIVOS. Other movements need only the
 					' ordinary permission.
-					If ra.FechaSupervision Is Nothing And ra.idMovimientoCierre Is Nothing And ra.Tipo <> 9 Then Exit Select
+					If ra.FechaSupervision Is Nothing And ra.idMovimientoCierre Is Nothing And ra.Tipo <> TipoMovimientoEnum.CierreCaja Then Exit Select
 					Dim Permisos = Comun.ObtienePermisos(bd, "AP.SUPERADMINISTRATIVOS", bdFactu.db.Utilidades.idUsuario)
 					If Permisos.Modificar = False Then EstableceSoloLectura(False)
 				End If

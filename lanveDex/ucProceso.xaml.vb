@@ -31,7 +31,7 @@ Partial Public Class ucProceso
     End Sub
 
 
-    Overrides Function EstableceDCPrincipal(Optional Background As Boolean = 0, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As renveVik.EstadosAplicacion
+    Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As renveVik.EstadosAplicacion
 
         Dim proceso As bdFactu.db.procesos
         Dim fich As bdFactu.db.ficheros
@@ -66,7 +66,7 @@ Partial Public Class ucProceso
 
     End Function
 
-    Overrides Sub EstableceDataContextSecundarios(Optional Background As Boolean = 0)
+    Overrides Sub EstableceDataContextSecundarios(Optional Background As Boolean = False)
         Dim tipos = (From enumeracion In bd.enumeraciones Where enumeracion.idGrupoEnumeracionNavigation.Grupo = "TIPPROC").ToList
         cbTipo.ItemsSource = tipos
 

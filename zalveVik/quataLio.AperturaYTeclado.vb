@@ -195,7 +195,7 @@ Partial Public MustInherit Class quataLio
                             Dim grid As tsGridControl = TryCast(ObjetoActual, tsGridControl)
                             ' Pending edits are committed before the focused row changes.
                             grid.View.CommitEditing()
-                            grid.View.FocusedRowHandle = -2147483647
+                            grid.View.FocusedRowHandle = DataControlBase.NewItemRowHandle
                             grid.CurrentColumn = grid.Columns(0)
                         End If
                     End If

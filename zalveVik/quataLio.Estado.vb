@@ -69,7 +69,7 @@ Partial Public MustInherit Class quataLio
 
         If Not BloqueoActivo Is Nothing Then
             If BloqueoActivo.ExistenOtrosBloqueos() Then
-                If Not BloqueoActivo.Tipobloqueo = 0 Then
+                If Not BloqueoActivo.Tipobloqueo = tsBloqueo.TipoBloqueoEnum.SIN_BLOQUEO Then
                     If ContenedorAplicacion.btGuardar.IsEnabled Then
                         ' The splash screen is closed before the message box is shown.
                         If DXSplashScreen.IsActive Then DXSplashScreen.Close()
