@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Builds every part in the solution and runs every test: starts MariaDB when it is not running,
 # creates a fresh test database from bdFactu's SQL, points the program at it (LANVEDEX_CONEXION),
-# runs dotnet test, then telsaNo's tests under Mono.
+# builds the solution and runs dotnet test, then telsaNo's tests under Mono.
 set -euo pipefail
 cd "$(dirname "$0")/.."
 
@@ -23,6 +23,7 @@ for f in bdFactu/sql/*.sql; do
 done
 export LANVEDEX_CONEXION="Server=127.0.0.1;Port=3306;Database=$DB;User=lanvedex;Password=lanvedex;"
 
+dotnet build lanveDex.slnx
 dotnet test lanveDex.slnx
 
 # telsaNo draws with System.Drawing (GDI+): net48, run under Mono with libgdiplus.
