@@ -20,7 +20,7 @@ Public Class dxwIVA
     End Sub
 
     Private Sub btCancelar_Click(sender As Object, e As RoutedEventArgs)
-        DialogResult = CType(False, Boolean?)
+        DialogResult = False
         Close()
     End Sub
 

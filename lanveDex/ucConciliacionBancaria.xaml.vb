@@ -432,7 +432,7 @@ Public Class ucConciliacionBancaria
     End Sub
 
     Private Sub ucConciliacionBancaria_Enlazar(Celda As EditGridCellData, Defecto As Boolean) Handles Me.Enlazar
-        Select Case CType(Celda.View, System.Windows.FrameworkElement).Name.ToLower
+        Select Case Celda.View.Name.ToLower
             Case "tvapuntes"
                 'Obtenemos la fila en la que está el foco
                 Dim mov As bdFactu.db.movimientoscaja = Me.gcApuntes.CurrentItem

@@ -79,7 +79,7 @@ Partial Public Class ucGrupoUsuarios
         End If
 
         ' ToList gives the grid a snapshot, so it only reflects the group's users as of this load.
-        gcusuarios.ItemsSource = CType(Ob, db.gruposusuarios).usuarios.ToList
+        gcusuarios.ItemsSource = Ob.usuarios.ToList
 
         Me.DataContext = Ob
 

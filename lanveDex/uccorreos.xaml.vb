@@ -40,8 +40,8 @@ Public Class ucCorreos
     End Sub
     Overrides Sub Cargado()
         ' This screen only lists mail, so saving and the status item are hidden.
-        CType(ContenedorAplicacion.btGuardar, BarItem).IsVisible = False
-        CType(ContenedorAplicacion.siEstado, BarItem).IsVisible = False
+        ContenedorAplicacion.btGuardar.IsVisible = False
+        ContenedorAplicacion.siEstado.IsVisible = False
         GridBusqueda = gcCorreos
     End Sub
 

@@ -229,7 +229,7 @@ Partial Public MustInherit Class quataLio
     Public Shared Function ActivaPestaña(Dg As DevExpress.Xpf.Docking.DocumentGroup, idPestaña As String) As Boolean
         ' The docking manager is taken from the first group seen and reused afterwards.
         If Comun.dm Is Nothing Then Comun.dm = LayoutItemsHelper.GetDockLayoutManager(Dg)
-        Dim items = CType(Dg, DevExpress.Xpf.Docking.LayoutGroup).Items.Where(Function(p) Equals(CType(p, FrameworkElement).Tag, idPestaña))
+        Dim items = Dg.Items.Where(Function(p) Equals(p.Tag, idPestaña))
         If items.Count > 0 Then
             Comun.dm.Activate(items(0))
         End If
@@ -257,7 +257,7 @@ Partial Public MustInherit Class quataLio
             If Comun.dm Is Nothing Then Comun.dm = LayoutItemsHelper.GetDockLayoutManager(GrupoDocumentos)
             ' Each screen is opened once per record id. If a panel already carries this Tag,
             ' it is activated instead of a second one being added.
-            Dim items = CType(GrupoDocumentos, DevExpress.Xpf.Docking.LayoutGroup).Items.Where(Function(p) CType(p.Tag IsNot Nothing AndAlso p.Tag = idRegistroAplicacionActual, Boolean))
+            Dim items = GrupoDocumentos.Items.Where(Function(p) CType(p.Tag IsNot Nothing AndAlso p.Tag = idRegistroAplicacionActual, Boolean))
 
             If items.Count = 0 Then
                 docpanel = New DocumentPanel
@@ -269,7 +269,7 @@ Partial Public MustInherit Class quataLio
                     GrupoDocumentos.ClosePageButtonShowMode = DevExpress.Xpf.Docking.ClosePageButtonShowMode.InAllTabPageHeaders
                 End If
 
-                CType(GrupoDocumentos, DevExpress.Xpf.Docking.LayoutGroup).Items.Add(docpanel)
+                GrupoDocumentos.Items.Add(docpanel)
                 Comun.dm.Activate(docpanel)
 
                 EstableceTitulo()

@@ -103,9 +103,9 @@ Partial Public MustInherit Class quataLio
                             Case renveVik.EstadosAplicacion.EN_MODIFICACION, renveVik.EstadosAplicacion.EN_EDICION
 
                                 If EstadoNuevo = renveVik.EstadosAplicacion.EN_MODIFICACION Then
-                                    DirectCast(.siEstado, BarItem).Content = "Operación Actual: Modificando " & Me.DescripcionRegistro
+                                    .siEstado.Content = "Operación Actual: Modificando " & Me.DescripcionRegistro
                                 Else
-                                    DirectCast(.siEstado, BarItem).Content = "Operación Actual: Mostrando " & Me.DescripcionRegistro
+                                    .siEstado.Content = "Operación Actual: Mostrando " & Me.DescripcionRegistro
                                 End If
 
                                 .btNuevo.IsEnabled = False
@@ -142,7 +142,7 @@ Partial Public MustInherit Class quataLio
                                     ' The delete-line menu item is found by its "MI_ELIMINA" tag
                                     ' and follows the grid's lock.
                                     If Not tsgcbd.ContextMenu Is Nothing Then
-                                        Dim Lista = DirectCast(tsgcbd.ContextMenu, ContextMenu).Items.Cast(Of Object).Select(Function(m) DirectCast(m, MenuItem)).Where(Function(m) m.Tag = "MI_ELIMINA")
+                                        Dim Lista = tsgcbd.ContextMenu.Items.Cast(Of Object).Select(Function(m) DirectCast(m, MenuItem)).Where(Function(m) m.Tag = "MI_ELIMINA")
                                         If Lista.Count > 0 Then
                                             Dim MI_ElminaLinea As MenuItem = Lista.First
                                             MI_ElminaLinea.IsEnabled = Not Bloquea
@@ -154,7 +154,7 @@ Partial Public MustInherit Class quataLio
 
                             Case renveVik.EstadosAplicacion.EN_AÑADIR
 
-                                DirectCast(.siEstado, BarItem).Content = "Operacion Actual: Añadiendo " & Me.DescripcionRegistro
+                                .siEstado.Content = "Operacion Actual: Añadiendo " & Me.DescripcionRegistro
 
                                 ' While adding, Save and Save-and-search are enabled whatever the
                                 ' Modificar permission is. New depends on Nuevos only, without the
@@ -187,7 +187,7 @@ Partial Public MustInherit Class quataLio
                                     End If
 
                                     If Not tsgcbd.ContextMenu Is Nothing Then
-                                        Dim Lista = DirectCast(tsgcbd.ContextMenu, ContextMenu).Items.Cast(Of Object).Select(Function(m) DirectCast(m, MenuItem)).Where(Function(m) m.Tag = "MI_ELIMINA")
+                                        Dim Lista = tsgcbd.ContextMenu.Items.Cast(Of Object).Select(Function(m) DirectCast(m, MenuItem)).Where(Function(m) m.Tag = "MI_ELIMINA")
                                         If Lista.Count > 0 Then
                                             Dim MI_ElminaLinea As MenuItem = Lista.First
                                             MI_ElminaLinea.IsEnabled = Not Bloquea

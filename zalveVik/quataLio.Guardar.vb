@@ -224,7 +224,7 @@ Partial Public MustInherit Class quataLio
         ' The editor type is compared exactly, so a subclass of these editors matches nothing
         ' and its pending value is not pushed.
         If tipo = GetType(DevExpress.Xpf.Editors.TextEdit) OrElse tipo = GetType(DevExpress.Xpf.Editors.PasswordBoxEdit) OrElse tipo = GetType(DevExpress.Xpf.Editors.ButtonEdit) OrElse tipo = GetType(DevExpress.Xpf.Editors.DateEdit) OrElse tipo = GetType(DevExpress.Xpf.Editors.ComboBoxEdit) OrElse tipo = GetType(DevExpress.Xpf.Grid.LookUp.LookUpEdit) Then
-            Dim bid = TryCast(CType(edit, System.Windows.FrameworkElement).GetBindingExpression(DevExpress.Xpf.Editors.BaseEdit.EditValueProperty), System.Windows.Data.BindingExpression)
+            Dim bid = TryCast(edit.GetBindingExpression(DevExpress.Xpf.Editors.BaseEdit.EditValueProperty), System.Windows.Data.BindingExpression)
 
             ' With WaitForValidValue the editor validates before the binding writes to the
             ' source. In every other mode the pending value is written first and validated
