@@ -24,7 +24,7 @@ Public Class Comando
         Try
             Dim pc As ParametroComando = parameter
             Dim cm As String = pc.ComandoAEjecutar
-            Dim cls As String = renveVik.Utilidades.Ttagi(cm, "CLASE").Replace("lanveDex.", "lanveDex.")
+            Dim cls As String = renveVik.Utilidades.Ttagi(cm, "CLASE")
             If cls <> "" Then
                 Dim t As Type
                 Dim rutaEns As String = renveVik.Utilidades.Ttagi(cm, "ENS")

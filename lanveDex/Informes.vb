@@ -73,8 +73,7 @@ Public Class Informes
             Catch ex As Exception
             End Try
             xrReport.DataSource = Datasource
-            Dim Pdf() As Byte = GuardaInformeEnPdf(xrReport)
-            Return Pdf
+            Return GuardaInformeEnPdf(xrReport)
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
         End Try

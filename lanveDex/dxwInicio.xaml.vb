@@ -344,10 +344,9 @@ Public Class dxwInicio
 
         Catch ex As Exception
             ' Mostramos el error
-            Dim ex1 = ex
             Dim sb As Storyboard = Me.FindResource("sbBlink")
             liAVF.Visibility = Visibility.Visible
-            tbAVF.Text = ex1.Message
+            tbAVF.Text = ex.Message
             Storyboard.SetTarget(sb, tbAVF)
             Me.BeginStoryboard(sb)
             lcMensajes.Visibility = Visibility.Visible

@@ -146,8 +146,7 @@ Public Class ucExtractosBancarios
         Loop
 
         If Extractos IsNot Nothing Then
-            Dim lExtractos = Extractos.ToList
-            Return lExtractos
+            Return Extractos.ToList
         Else
             Return Nothing
         End If

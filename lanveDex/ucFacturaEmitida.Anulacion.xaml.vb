@@ -159,8 +159,7 @@ Partial Public Class ucFacturaEmitida
 	End Sub
 
 	Public Overrides Function ObtienePermisos() As renveVik.Permisos
-		Dim perms As renveVik.Permisos = Comun.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", bdFactu.db.Utilidades.idUsuario)
-		Return perms
+		Return Comun.ObtienePermisos(bd, "AP.ADMINISTRATIVOS", bdFactu.db.Utilidades.idUsuario)
 	End Function
 
 	Private Sub ap_ValidarControl(sender As Object, e As DevExpress.Xpf.Editors.ValidationEventArgs, ByRef ev As ErrorValidacion, ByRef ValorOriginalCambiado As Object) Handles Me.ValidarControl

@@ -104,8 +104,7 @@ Public Class ucModelo347
 
                 ' Each group holds at least one invoice, so customer data comes from its first
                 ' invoice. Sums are rounded to cents away from zero, so 1234.565 becomes 1234.57.
-                Dim _x = (From x In _d Select New Mod347 With {.Año = año, .CIF = x.FirstOrDefault.idClienteNavigation.DocumentoIdentidad, .RazonSocial = x.FirstOrDefault.idClienteNavigation.RazonSocial, .BaseImponible = Math.Round(x.Sum(Function(y) y.TotalBaseImponible), 2, MidpointRounding.AwayFromZero), .IVA = Math.Round(x.Sum(Function(y) y.TotalIVA), 2, MidpointRounding.AwayFromZero), .TotalFacturado = Math.Round(x.Sum(Function(y) y.TotalFactura), 2, MidpointRounding.AwayFromZero)}).ToList
-                Return _x
+                Return (From x In _d Select New Mod347 With {.Año = año, .CIF = x.FirstOrDefault.idClienteNavigation.DocumentoIdentidad, .RazonSocial = x.FirstOrDefault.idClienteNavigation.RazonSocial, .BaseImponible = Math.Round(x.Sum(Function(y) y.TotalBaseImponible), 2, MidpointRounding.AwayFromZero), .IVA = Math.Round(x.Sum(Function(y) y.TotalIVA), 2, MidpointRounding.AwayFromZero), .TotalFacturado = Math.Round(x.Sum(Function(y) y.TotalFactura), 2, MidpointRounding.AwayFromZero)}).ToList
             Catch ex As Exception
                 If Not BackGround Then
                     Throw New Exception(ex.Message, ex)

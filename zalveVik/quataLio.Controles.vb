@@ -32,8 +32,7 @@ Partial Public MustInherit Class quataLio
                     child = CType(parent, DXTabControl).Items(i)
                 Else
                     If parent.GetType Is GetType(LayoutGroup) Then
-                        Dim a = CType(parent, LayoutGroup).Items(i)
-                        child = a
+                        child = CType(parent, LayoutGroup).Items(i)
                     Else
                         ' A parent with no visual children is examined as the child itself, so a
                         ' leaf passed in directly, such as a tab's content, still gets classified.

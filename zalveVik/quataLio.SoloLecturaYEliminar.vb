@@ -113,8 +113,7 @@ Partial Public MustInherit Class quataLio
 
 #Region "Binding"
     Public Shared Function Obtienebl(Of T)(Coleccion As ICollection(Of T)) As BindingList(Of T)
-        Dim bl As New BindingList(Of T)(Coleccion)
-        Return bl
+        Return New BindingList(Of T)(Coleccion)
     End Function
 #End Region
 

@@ -38,11 +38,7 @@ Public Class tsGridControl
     End Sub
     Public Function ObtieneNumeroColumnasAgrupadas() As Integer
 
-        Dim a = Me.Columns
-
-        Dim agrupadas = a.Where(Function(x) x.IsGrouped)
-
-        Return agrupadas.Count
+        Return Me.Columns.Where(Function(x) x.IsGrouped).Count
 
     End Function
 
@@ -76,8 +72,7 @@ Public Class tsGridControl
         Get
             ' Sorting puts rows back in list order, because Hashtable key order is not
             ' defined.
-            Dim ordered = Me.selection.Keys.Cast(Of Integer).OrderBy(Function(x) x)
-            Return ordered
+            Return Me.selection.Keys.Cast(Of Integer).OrderBy(Function(x) x)
         End Get
     End Property
     Protected Overrides Sub OnItemsSourceChanged(ByVal oldValue As Object, ByVal newValue As Object)

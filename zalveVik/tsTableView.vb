@@ -37,8 +37,7 @@ Public Class tsTableView
         Dim red As Byte = CByte(c.R * luminosity)
         Dim green As Byte = CByte(c.G * luminosity)
         Dim blue As Byte = CByte(c.B * luminosity)
-        Dim newBrush As SolidColorBrush = New SolidColorBrush(Color.FromArgb(alpha, red, green, blue))
-        Return newBrush
+        Return New SolidColorBrush(Color.FromArgb(alpha, red, green, blue))
     End Function
 
     Private Sub TableView_CustomRowAppearance(ByVal sender As Object, ByVal e As CustomRowAppearanceEventArgs)

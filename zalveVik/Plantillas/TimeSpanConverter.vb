@@ -40,8 +40,7 @@ Public Class DoubleToTimeSpanConverter
                 Dim nts As New TimeSpan(Math.Abs(CInt(strts.Split(":")(0))), CInt(strts.Split(":")(1)), 0)
                 Return -nts
             Else
-                Dim ts As New TimeSpan(CInt(strts.Split(":")(0)), CInt(strts.Split(":")(1)), 0)
-                Return ts
+                Return New TimeSpan(CInt(strts.Split(":")(0)), CInt(strts.Split(":")(1)), 0)
             End If
         Catch ex As Exception
             ' Missing colons and non-numeric parts end here. No value is written back to the
@@ -107,8 +106,7 @@ Public Class TimeSpanConverter
                 Dim nts As New TimeSpan(Math.Abs(CInt(strts.Split(":")(0))), CInt(strts.Split(":")(1)), 0)
                 Return -nts
             Else
-                Dim ts As New TimeSpan(CInt(strts.Split(":")(0)), CInt(strts.Split(":")(1)), 0)
-                Return ts
+                Return New TimeSpan(CInt(strts.Split(":")(0)), CInt(strts.Split(":")(1)), 0)
             End If
         Catch ex As Exception
             Return DependencyProperty.UnsetValue
