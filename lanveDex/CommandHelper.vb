@@ -29,12 +29,12 @@ Public Class Comando
                 Dim t As Type
                 Dim rutaEns As String = renveVik.Utilidades.Ttagi(cm, "ENS")
                 If rutaEns <> "" Then
-                    Dim ea As AppDomain = AppDomain.CurrentDomain
+                    Dim Dominio As AppDomain = AppDomain.CurrentDomain
                     Dim bytesEnsamblado() As Byte = File.ReadAllBytes(rutaEns)
-                    Dim a As Assembly = ea.Load(bytesEnsamblado)
+                    Dim Ensamblado As Assembly = Dominio.Load(bytesEnsamblado)
                     ' Type name matching ignores case and returns Nothing instead of throwing when
                     ' the class is not found.
-                    t = a.GetType(cls, False, True)
+                    t = Ensamblado.GetType(cls, False, True)
                     Try
                         t.GetMethod(renveVik.Utilidades.Ttagi(cm, "SUB")).Invoke(Nothing, Nothing)
                         ' Clearing t after a successful call stops the lookup below from running

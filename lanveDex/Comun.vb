@@ -17,14 +17,14 @@ Public Class Comun
     ''' Se utiliza para mantener la referencia a la ventana que actualmente esta iniciando usuario, por ejemplo
     ''' la ventan principal agendas y la de query.
     ''' </summary>
-    Public Shared Property dwi As DXWindow
+    Public Shared Property VentanaInicio As DXWindow
     Public Shared Property dg As DocumentGroup
 
     Friend Shared OtrosParametros As String = ""
 
     ''' <summary>
-    ''' Scales the window by the user's factor, capped at the size of dwi, so dwi must be set first.
-    ''' For example, with a factor of 1.25, an 800x600 window and a 1024x768 dwi, the result is
+    ''' Scales the window by the user's factor, capped at the size of VentanaInicio, so VentanaInicio must be set first.
+    ''' For example, with a factor of 1.25, an 800x600 window and a 1024x768 VentanaInicio, the result is
     ''' 1000x750. Tr is ByRef because when it isn't a ScaleTransform a new one is created, and the
     ''' caller must put it back on the element.
     ''' </summary>
@@ -33,8 +33,8 @@ Public Class Comun
 
         ' A missing factor or a factor of 0 leaves the window and the transform untouched.
         If Utilidades.UsuarioActual.Escala IsNot Nothing AndAlso Utilidades.UsuarioActual.Escala <> 0 Then
-            Ventana.Height = Math.Min(dwi.Height, Ventana.Height * Utilidades.UsuarioActual.Escala.Value)
-            Ventana.Width = Math.Min(dwi.Width, Ventana.Width * Utilidades.UsuarioActual.Escala.Value)
+            Ventana.Height = Math.Min(VentanaInicio.Height, Ventana.Height * Utilidades.UsuarioActual.Escala.Value)
+            Ventana.Width = Math.Min(VentanaInicio.Width, Ventana.Width * Utilidades.UsuarioActual.Escala.Value)
 
             s = TryCast(tr, ScaleTransform)
 
@@ -74,15 +74,15 @@ Public Class Comun
         Else
             ' A user's own authorisation takes precedence; the group is only consulted when the
             ' user has none for this code.
-            Dim auu = From a In bd.autorizacionesusuarios
+            Dim AutorizacionesUsuario = From a In bd.autorizacionesusuarios
                       Where a.idPermisoNavigation.CodigoPermiso = Codigo AndAlso a.idUsuario = Utilidades.idUsuario
-            If auu.Count = 0 Then
+            If AutorizacionesUsuario.Count = 0 Then
                 ' Throws if the user has no group.
                 Dim idGrupo As Integer = (From u In bd.usuarios Where u.idUsuario = Utilidades.idUsuario).First.idGrupo.Value
-                Dim auo = From g In bd.autorizacionesgrupos
+                Dim AutorizacionesGrupo = From g In bd.autorizacionesgrupos
                           Where g.idPermisoNavigation.CodigoPermiso = Codigo AndAlso g.idGrupo = idGrupo
                 ' With no user or group authorisation, every right is denied.
-                If auo.Count = 0 Then
+                If AutorizacionesGrupo.Count = 0 Then
                     Per.Consultar = False
                     Per.Eliminar = False
                     Per.Nuevos = False
@@ -93,22 +93,22 @@ Public Class Comun
                 Else
                     ' When several rows match, First takes any one of them, since there is no
                     ' ordering.
-                    Per.Consultar = auo.First.PermitirConsultas
-                    Per.Eliminar = auo.First.PermitirEliminaciones
-                    Per.Nuevos = auo.First.PermitirNuevos
-                    Per.Otros = auo.First.OtrosPermisos
-                    Per.Modificar = auo.First.PermitirModificaciones
-                    Per.Impresion = auo.First.PermitirImpresiones
-                    Per.Exportar = auo.First.PermitirExportar
+                    Per.Consultar = AutorizacionesGrupo.First.PermitirConsultas
+                    Per.Eliminar = AutorizacionesGrupo.First.PermitirEliminaciones
+                    Per.Nuevos = AutorizacionesGrupo.First.PermitirNuevos
+                    Per.Otros = AutorizacionesGrupo.First.OtrosPermisos
+                    Per.Modificar = AutorizacionesGrupo.First.PermitirModificaciones
+                    Per.Impresion = AutorizacionesGrupo.First.PermitirImpresiones
+                    Per.Exportar = AutorizacionesGrupo.First.PermitirExportar
                 End If
             Else
-                Per.Consultar = auu.First.PermitirConsultas
-                Per.Eliminar = auu.First.PermitirEliminaciones
-                Per.Nuevos = auu.First.PermitirNuevos
-                Per.Otros = auu.First.OtrosPermisos
-                Per.Modificar = auu.First.PermitirModificaciones
-                Per.Impresion = auu.First.PermitirImpresiones
-                Per.Exportar = auu.First.PermitirExportar
+                Per.Consultar = AutorizacionesUsuario.First.PermitirConsultas
+                Per.Eliminar = AutorizacionesUsuario.First.PermitirEliminaciones
+                Per.Nuevos = AutorizacionesUsuario.First.PermitirNuevos
+                Per.Otros = AutorizacionesUsuario.First.OtrosPermisos
+                Per.Modificar = AutorizacionesUsuario.First.PermitirModificaciones
+                Per.Impresion = AutorizacionesUsuario.First.PermitirImpresiones
+                Per.Exportar = AutorizacionesUsuario.First.PermitirExportar
             End If
         End If
 
@@ -143,13 +143,13 @@ Public Class Comun
                 Per.Impresion = False
                 Per.Exportar = False
             Else
-                Dim auu = From a In bd.autorizacionesusuarios
+                Dim AutorizacionesUsuario = From a In bd.autorizacionesusuarios
                           Where a.idPermisoNavigation.idPermiso = idPermiso AndAlso a.idUsuario = Utilidades.idUsuario
-                If auu.Count = 0 Then
+                If AutorizacionesUsuario.Count = 0 Then
                     Dim idGrupo As Integer = (From u In bd.usuarios Where u.idUsuario = Utilidades.idUsuario).First.idGrupo.Value
-                    Dim auo = From g In bd.autorizacionesgrupos
+                    Dim AutorizacionesGrupo = From g In bd.autorizacionesgrupos
                               Where g.idPermisoNavigation.idPermiso = idPermiso AndAlso g.idGrupo = idGrupo
-                    If auo.Count = 0 Then
+                    If AutorizacionesGrupo.Count = 0 Then
                         Per.Consultar = False
                         Per.Eliminar = False
                         Per.Nuevos = False
@@ -158,22 +158,22 @@ Public Class Comun
                         Per.Impresion = False
                         Per.Exportar = False
                     Else
-                        Per.Consultar = auo.First.PermitirConsultas
-                        Per.Eliminar = auo.First.PermitirEliminaciones
-                        Per.Nuevos = auo.First.PermitirNuevos
-                        Per.Otros = auo.First.OtrosPermisos
-                        Per.Modificar = auo.First.PermitirModificaciones
-                        Per.Impresion = auo.First.PermitirImpresiones
-                        Per.Exportar = auo.First.PermitirExportar
+                        Per.Consultar = AutorizacionesGrupo.First.PermitirConsultas
+                        Per.Eliminar = AutorizacionesGrupo.First.PermitirEliminaciones
+                        Per.Nuevos = AutorizacionesGrupo.First.PermitirNuevos
+                        Per.Otros = AutorizacionesGrupo.First.OtrosPermisos
+                        Per.Modificar = AutorizacionesGrupo.First.PermitirModificaciones
+                        Per.Impresion = AutorizacionesGrupo.First.PermitirImpresiones
+                        Per.Exportar = AutorizacionesGrupo.First.PermitirExportar
                     End If
                 Else
-                    Per.Consultar = auu.First.PermitirConsultas
-                    Per.Eliminar = auu.First.PermitirEliminaciones
-                    Per.Nuevos = auu.First.PermitirNuevos
-                    Per.Otros = auu.First.OtrosPermisos
-                    Per.Modificar = auu.First.PermitirModificaciones
-                    Per.Impresion = auu.First.PermitirImpresiones
-                    Per.Exportar = auu.First.PermitirExportar
+                    Per.Consultar = AutorizacionesUsuario.First.PermitirConsultas
+                    Per.Eliminar = AutorizacionesUsuario.First.PermitirEliminaciones
+                    Per.Nuevos = AutorizacionesUsuario.First.PermitirNuevos
+                    Per.Otros = AutorizacionesUsuario.First.OtrosPermisos
+                    Per.Modificar = AutorizacionesUsuario.First.PermitirModificaciones
+                    Per.Impresion = AutorizacionesUsuario.First.PermitirImpresiones
+                    Per.Exportar = AutorizacionesUsuario.First.PermitirExportar
                 End If
             End If
         End If

@@ -43,13 +43,13 @@ Public Class dxwAgregarNuevoMunicipio
                 Dim Provincia As db.provincias = bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = CodigoProvincia)
                 If Provincia Is Nothing Then Throw New Exception("El código postal no pertenece a ninguna provincia")
 
-                Dim ns As String = CType(Me.teMunicipio.EditValue, String)
+                Dim NombreMunicipio As String = CType(Me.teMunicipio.EditValue, String)
                 ' EditValue can be an empty string rather than Nothing, so the outer check alone
                 ' does not ensure a name.
-                If ns.NothingAVacio = "" Then Throw New Exception("El municipio es obligatorio")
+                If NombreMunicipio.NothingAVacio = "" Then Throw New Exception("El municipio es obligatorio")
 
                 ' On True the caller reads _CodigoMunicipio and the possibly edited _CodigoPostal.
-                _CodigoMunicipio = db.municipios.ObtieneCodigoMunicipioMasCoincidente(bd, _CodigoPostal, ns)
+                _CodigoMunicipio = db.municipios.ObtieneCodigoMunicipioMasCoincidente(bd, _CodigoPostal, NombreMunicipio)
 
                 Me.DialogResult = True
                 Me.Close()

@@ -29,7 +29,7 @@ Public Class dxwInicio
         Try
             Thread.CurrentThread.CurrentCulture = New CultureInfo("es-ES")
             Thread.CurrentThread.CurrentUICulture = New CultureInfo("es-ES")
-            Comun.dwi = Me
+            Comun.VentanaInicio = Me
             Comun.dg = grupodoc
             zalveVik.Configuracion.ModoBusquedaAND = True
             Configuracion.ComportamientoValidacion = DevExpress.Xpf.Editors.Validation.InvalidValueBehavior.AllowLeaveEditor

@@ -450,10 +450,10 @@ Public Class ucConciliacionBancaria
         End Select
     End Sub
     Private Sub ucConciliacionBancaria_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
-        Dim aw = CType(Me.DataContext, bdFactu.db.conciliacionesbancarias)
+        Dim Conciliacion = CType(Me.DataContext, bdFactu.db.conciliacionesbancarias)
         Dim err As New Hashtable
         'Comprobamos si coincide la suma de movimientos bancarios y apuntes
-        If Math.Round(aw.TotalMovimientosCaja, 2, MidpointRounding.AwayFromZero) <> Math.Round(aw.TotalMovimientosBancarios, 2, MidpointRounding.AwayFromZero) Then
+        If Math.Round(Conciliacion.TotalMovimientosCaja, 2, MidpointRounding.AwayFromZero) <> Math.Round(Conciliacion.TotalMovimientosBancarios, 2, MidpointRounding.AwayFromZero) Then
             If DXMessageBox.Show("La suma de los movimientos de caja no coincide con la de los extractos bancarios. ¿Desea continuar?", "Atención", System.Windows.MessageBoxButton.YesNo) = System.Windows.MessageBoxResult.No Then
                 err.Add("Almacenar-SUMA", "La suma de los movimientos de caja debe coincidir con la de los extractos bancarios")
             End If
@@ -471,9 +471,9 @@ Public Class ucConciliacionBancaria
         End If
     End Sub
     Private Sub ucConciliacionBancaria_DespuesGuardar(sender As Object, e As ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
-        Dim aw = CType(Me.DataContext, bdFactu.db.conciliacionesbancarias)
+        Dim Conciliacion = CType(Me.DataContext, bdFactu.db.conciliacionesbancarias)
         ' Keeping the saved id makes the next EstableceDCPrincipal reload this record instead of
         ' creating a new one.
-        Me._idConciliacion = aw.idConciliacion
+        Me._idConciliacion = Conciliacion.idConciliacion
     End Sub
 End Class

@@ -174,17 +174,17 @@ Public Class ucConciliacionBancariaant
     Private Sub ObtieneMovimientosCaja()
 
         Try
-            Dim sj = New List(Of Integer)
+            Dim idCajas = New List(Of Integer)
             If cbCajas.EditValue IsNot Nothing Then
                 ' The checked combo can hand back its selection as a List(Of Object), so each item
                 ' is converted to Integer.
                 If cbCajas.EditValue.GetType = GetType(List(Of Object)) Then
                     For Each item In DirectCast(cbCajas.EditValue, List(Of Object))
                         Dim ids = CInt(item)
-                        sj.Add(ids)
+                        idCajas.Add(ids)
                     Next
                 Else
-                    sj = TryCast(cbCajas.EditValue, List(Of Integer))
+                    idCajas = TryCast(cbCajas.EditValue, List(Of Integer))
                 End If
 
             End If
@@ -208,7 +208,7 @@ Public Class ucConciliacionBancariaant
 
 
             ' With no caja ticked the list is empty and no movements are shown.
-            gc.ItemsSource = d.Where(Function(x) sj.Contains(x.idCaja)).ToList
+            gc.ItemsSource = d.Where(Function(x) idCajas.Contains(x.idCaja)).ToList
             DataContext = gc.ItemsSource
             ' Rows already supervised must start ticked. Saving clears FechaSupervision on every
             ' unticked row, so without this they would lose their reconciliation.

@@ -254,42 +254,42 @@ Partial Public Class ucEntidad
                         End If
                     Case "iban"
                         If e.Value IsNot Nothing AndAlso e.Value <> "" Then
-                            Dim miv As String = e.Value
-                            Select Case miv
+                            Dim ValorIban As String = e.Value
+                            Select Case ValorIban
                                 Case "" 'El ibar no tiene por que estar informado
                                 Case Else
                                     'Comprobación
-                                    If miv.Length = 24 Then
+                                    If ValorIban.Length = 24 Then
                                         'Se comprueba el dígito de control bancario y los dígitos del IBAN
-                                        Dim DigitoControlIban As String = renveVik.Bancos.Genericas.CalcularDigitoControlBancario(miv.Substring(4, 4), miv.Substring(8, 4), miv.Substring(14, 10))
+                                        Dim DigitoControlIban As String = renveVik.Bancos.Genericas.CalcularDigitoControlBancario(ValorIban.Substring(4, 4), ValorIban.Substring(8, 4), ValorIban.Substring(14, 10))
                                         ' The 24-character form is read as ES + 2 check digits
                                         ' (0-3), bank (4-7), branch (8-11), account control digits
                                         ' (12-13) and account (14-23). The control digits
                                         ' recomputed from bank, branch and account must match
                                         ' positions 12-13.
-                                        If DigitoControlIban <> miv.Substring(12, 2) Then
+                                        If DigitoControlIban <> ValorIban.Substring(12, 2) Then
                                             Throw New Exception("El dígito de control bancario es erroneo.")
                                         End If
-                                        Dim IbanCalculado As String = renveVik.Bancos.Genericas.CalcularIBAN(miv.Substring(0, 2), miv.Substring(4, 4), miv.Substring(8, 4), miv.Substring(12, 2), miv.Substring(14, 10))
+                                        Dim IbanCalculado As String = renveVik.Bancos.Genericas.CalcularIBAN(ValorIban.Substring(0, 2), ValorIban.Substring(4, 4), ValorIban.Substring(8, 4), ValorIban.Substring(12, 2), ValorIban.Substring(14, 10))
                                         ' The IBAN is rebuilt from country, bank, branch, control
                                         ' digits and account, and only its check digits (positions
                                         ' 2-3) are compared with the ones typed.
-                                        If IbanCalculado.Substring(2, 2) <> miv.Substring(2, 2) Then
+                                        If IbanCalculado.Substring(2, 2) <> ValorIban.Substring(2, 2) Then
                                             Throw New Exception("Los digitos bancarios no son válidos.")
                                         End If
                                     Else
-                                        If miv.Length = 20 Then
+                                        If ValorIban.Length = 20 Then
                                             'Se sabe el digito bancario , se calcula el IBAN
-                                            Dim DigitoControl As String = renveVik.Bancos.Genericas.CalcularDigitoControlBancario(miv.Substring(0, 4), miv.Substring(4, 4), miv.Substring(10, 10))
+                                            Dim DigitoControl As String = renveVik.Bancos.Genericas.CalcularDigitoControlBancario(ValorIban.Substring(0, 4), ValorIban.Substring(4, 4), ValorIban.Substring(10, 10))
                                             'Tengo el digito de control me lo han suministrado?
-                                            If DigitoControl <> miv.Substring(8, 2) Then
+                                            If DigitoControl <> ValorIban.Substring(8, 2) Then
                                                 Throw New Exception("El dígito de control bancario es erroneo.")
                                             Else
                                                 ' A valid 20-character entry is replaced by the full
                                                 ' IBAN with country "ES". The stored value then
                                                 ' becomes 24 characters long and passes the first
                                                 ' branch the next time it is validated.
-                                                Dim Iban As String = renveVik.Bancos.Genericas.CalcularIBAN("ES", miv.Substring(0, 4), miv.Substring(4, 4), miv.Substring(8, 2), miv.Substring(10, 10))
+                                                Dim Iban As String = renveVik.Bancos.Genericas.CalcularIBAN("ES", ValorIban.Substring(0, 4), ValorIban.Substring(4, 4), ValorIban.Substring(8, 2), ValorIban.Substring(10, 10))
                                                 Registro.IBAN = Iban
                                                 ' Tells the caller that the bound value was
                                                 ' replaced, not just accepted.
@@ -527,7 +527,7 @@ Partial Public Class ucEntidad
                             ' Every email action needs a "DEFECTO" account for the current
                             ' company. First throws otherwise and the outer handler shows the
                             ' error.
-                            Dim uscfrom As cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
+                            Dim CuentaRemitente As cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
 
                             Dim dicAdjuntos As New Dictionary(Of String, Byte())
 
@@ -537,7 +537,7 @@ Partial Public Class ucEntidad
                             Next
                             DXSplashScreen.SetState("Comprimiendo Archivos, por favor espere ...")
                             Dim ficherozip As Byte() = zip.ComprimirArchivos(dicAdjuntos)
-                            correos.GeneraRegistroCorreon(bd, wenv._Asunto, wenv._Cuerpo, uscfrom, wenv._Destinatarios, wenv._CC, wenv._BCC, ficherozip, wenv._Adjunto, Registro.idEntidad, "ENTIDAD", Registro.idEntidad)
+                            correos.GeneraRegistroCorreon(bd, wenv._Asunto, wenv._Cuerpo, CuentaRemitente, wenv._Destinatarios, wenv._CC, wenv._BCC, ficherozip, wenv._Adjunto, Registro.idEntidad, "ENTIDAD", Registro.idEntidad)
 
                         End If
                     End If
@@ -591,7 +591,7 @@ Partial Public Class ucEntidad
 
                             If wenv.ShowDialog Then
 
-                                Dim uscfrom As cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
+                                Dim CuentaRemitente As cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
 
                                 gcFacturasEmitidas.ItemsSource = ListaFacturasSeleccionadas
 
@@ -602,7 +602,7 @@ Partial Public Class ucEntidad
 
                                 gcFacturasEmitidas.ItemsSource = Registro.facturas.OrderByDescending(Function(x) x.FechaFactura).ToList
 
-                                correos.GeneraRegistroCorreon(bd, wenv._Asunto, wenv._Cuerpo, uscfrom, wenv._Destinatarios, wenv._CC, wenv._BCC, Archivo, wenv._Adjunto, Registro.idEntidad, "ENTIDAD", Registro.idEntidad)
+                                correos.GeneraRegistroCorreon(bd, wenv._Asunto, wenv._Cuerpo, CuentaRemitente, wenv._Destinatarios, wenv._CC, wenv._BCC, Archivo, wenv._Adjunto, Registro.idEntidad, "ENTIDAD", Registro.idEntidad)
                             End If
                         Catch ex As Exception
                             Throw New Exception(ex.Message, ex)

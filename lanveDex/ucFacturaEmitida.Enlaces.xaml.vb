@@ -33,14 +33,14 @@ Partial Public Class ucFacturaEmitida
                 If ci IsNot Nothing Then
                     Dim l As New List(Of db.movimientoscaja)
 
-                    Dim gt As Boolean
+                    Dim Guardado As Boolean
 
                     ' Only while saving is possible, the receipt grid's pending edit is committed
                     ' and saved before printing. Otherwise the receipt prints as stored.
                     If ContenedorAplicacion.btGuardar.IsEnabled Then
                         tvRecibos.CommitEditing()
-                        gt = Not Guardar(Nothing, Nothing, False, True, 9)
-                        If gt Then
+                        Guardado = Not Guardar(Nothing, Nothing, False, True, 9)
+                        If Guardado Then
                             If ci.Fecha = Nothing Then
                                 ' An unset date gets the database's current time, and
                                 ' FechaCreacion is given the same value.
@@ -49,10 +49,10 @@ Partial Public Class ucFacturaEmitida
                             End If
                         End If
                     Else
-                        gt = True
+                        Guardado = True
                     End If
 
-                    If gt Then
+                    If Guardado Then
                         Dim cPlantilla As String = "RECIBO"
 
                         ' The "RECIBO" template is read without change tracking, and only its file

@@ -48,14 +48,14 @@ Partial Public Class ucFacturaEmitida
                 ' Loaded through this screen's own context so the navigation assigned to the
                 ' invoice belongs to the same context. The fields below are copied so the invoice
                 ' keeps its own customer data.
-                Dim e2 As entidades = bd.entidades.First(Function(x) x.idEntidad = dx.Entidad.idEntidad)
-                ra.idClienteNavigation = e2
-                ra.idCliente_Nulable = e2.idEntidad
-                ra.RazonSocial = e2.RazonSocial
-                ra.DocumentoIdentidad = e2.DocumentoIdentidad
-                ra.CodigoPostal = e2.CodigoPostal
-                ra.CodigoMunicipio = e2.CodigoMunicipio
-                ra.Direccion = e2.Direccion
+                Dim Cliente As entidades = bd.entidades.First(Function(x) x.idEntidad = dx.Entidad.idEntidad)
+                ra.idClienteNavigation = Cliente
+                ra.idCliente_Nulable = Cliente.idEntidad
+                ra.RazonSocial = Cliente.RazonSocial
+                ra.DocumentoIdentidad = Cliente.DocumentoIdentidad
+                ra.CodigoPostal = Cliente.CodigoPostal
+                ra.CodigoMunicipio = Cliente.CodigoMunicipio
+                ra.Direccion = Cliente.Direccion
             End If
         End If
     End Sub

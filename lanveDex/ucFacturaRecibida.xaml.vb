@@ -359,8 +359,8 @@ Public Class ucFacturaRecibida
     Private Sub RellenaDatosProducto(dea As detallesfacturasrecibidas)
 
 
-        Dim ea = (From x In lProductos Where x.idProducto = dea.idProducto).First
-        dea.Precio = ea.PrecioCosto
+        Dim producto = (From x In lProductos Where x.idProducto = dea.idProducto).First
+        dea.Precio = producto.PrecioCosto
         ' A quantity already typed is kept, and only a zero quantity becomes 1.
         If dea.Cantidad = 0 Then
             dea.Cantidad = 1
@@ -396,10 +396,10 @@ Public Class ucFacturaRecibida
         Dim idP = idPlantilla
         ' AsNoTracking keeps the template out of the context's change tracking.
         Dim p = (From x In bd.plantillas.AsNoTracking Where x.idPlantilla = idP).Select(Function(x) New With {.Fichero = x.idFicheroNavigation.Fichero, .Tipo = x.idGrupoNavigation.Codigo}).FirstOrDefault
-        Dim LtsS As New List(Of facturasrecibidas)
-        LtsS.Add(ra)
+        Dim ListaFacturas As New List(Of facturasrecibidas)
+        ListaFacturas.Add(ra)
 
-        Informes.ImprimirPlantilla(bd, p.Fichero, LtsS, ImpresoraDefecto, Copias)
+        Informes.ImprimirPlantilla(bd, p.Fichero, ListaFacturas, ImpresoraDefecto, Copias)
 
     End Sub
 

@@ -114,16 +114,16 @@ Public Class ucFiesta
     Private Sub ucFiesta_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
         Dim Fiesta As db.fiestas
         Dim Errores As New Hashtable
-        Dim bas As tscFactu
+        Dim bdComprobacion As tscFactu
 
         ' The duplicate check runs on a separate context from the one used for editing.
-        bas = tscFactu.NuevoContexto("", True, False, False, "")
+        bdComprobacion = tscFactu.NuevoContexto("", True, False, False, "")
 
         Fiesta = CType(Me.DataContext, db.fiestas)
 
         ' Any other row with the same date cancels the save. The record's own id is excluded, so
         ' re-saving an existing holiday with its date unchanged passes.
-        If bas.fiestas.Any(Function(x) x.Fecha = Fiesta.Fecha AndAlso x.idFiesta <> Fiesta.idFiesta) Then Errores.Add("ALMACENAR-FECHA_YA_EXISTENTE", "La fecha introducida ya estaba dada de alta")
+        If bdComprobacion.fiestas.Any(Function(x) x.Fecha = Fiesta.Fecha AndAlso x.idFiesta <> Fiesta.idFiesta) Then Errores.Add("ALMACENAR-FECHA_YA_EXISTENTE", "La fecha introducida ya estaba dada de alta")
 
         If Errores.Count > 0 Then
             MensajesError = Errores

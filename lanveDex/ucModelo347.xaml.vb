@@ -89,9 +89,9 @@ Public Class ucModelo347
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent().
     End Sub
     Public Function Obtiene347(ByRef DataContext As Object, ByVal BackGround As Boolean, año As Integer) As List(Of Mod347)
-        Dim _borrar As DateOnly = New DateOnly(año, 1, 1)
-        Dim _desde As DateOnly = New DateOnly(año, 12, 31)
-        Dim yy As Integer = 0
+        Dim FechaDesde As DateOnly = New DateOnly(año, 1, 1)
+        Dim FechaHasta As DateOnly = New DateOnly(año, 12, 31)
+        Dim Intentos As Integer = 0
         ' On the background path, up to four attempts are made before the error is rethrown. On
         ' the foreground path, the first failure is rethrown.
         While True
@@ -100,7 +100,7 @@ Public Class ucModelo347
                 ' Invoices are loaded with their customer and grouped in memory, from 1 January to
                 ' 31 December inclusive. A customer is kept only if the unrounded sum of
                 ' TotalFactura is above 3005.06, so a sum of exactly 3005.06 is left out.
-                Dim _d = bd.facturas.Include(Function(x) x.idClienteNavigation).Where(Function(x) x.FechaFactura >= _borrar AndAlso x.FechaFactura <= _desde).ToList.GroupBy(Function(x) x.idCliente).Where(Function(x) x.Sum(Function(y) y.TotalFactura) > 3005.06).ToList
+                Dim _d = bd.facturas.Include(Function(x) x.idClienteNavigation).Where(Function(x) x.FechaFactura >= FechaDesde AndAlso x.FechaFactura <= FechaHasta).ToList.GroupBy(Function(x) x.idCliente).Where(Function(x) x.Sum(Function(y) y.TotalFactura) > 3005.06).ToList
 
                 ' Each group holds at least one invoice, so customer data comes from its first
                 ' invoice. Sums are rounded to cents away from zero, so 1234.565 becomes 1234.57.
@@ -109,8 +109,8 @@ Public Class ucModelo347
                 If Not BackGround Then
                     Throw New Exception(ex.Message, ex)
                 Else
-                    yy += 1
-                    If yy > 3 Then
+                    Intentos += 1
+                    If Intentos > 3 Then
                         Throw New Exception(ex.Message, ex)
                     End If
                     Continue While
@@ -138,8 +138,8 @@ Public Class ucModelo347
             Select Case idAccion
                 Case 1  ' "ENVIA LISTADO A ASESORÍA"
                     Try
-                        Dim Remitente As String = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILASESORIA").ValorAlfabeticoLargo
-                        Dim _dxw As New dxwEnvioCorreo(Remitente, "", "", $"{Utilidades.EmpresaActual.RazonSocial} - Adjunto le remitimos listado Modelo 347", $"Distinguidos Sres., {vbCrLf}Adjunto le remitimos listado Modelo 347", "Modelo347.xlsx")
+                        Dim EmailAsesoria As String = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILASESORIA").ValorAlfabeticoLargo
+                        Dim _dxw As New dxwEnvioCorreo(EmailAsesoria, "", "", $"{Utilidades.EmpresaActual.RazonSocial} - Adjunto le remitimos listado Modelo 347", $"Distinguidos Sres., {vbCrLf}Adjunto le remitimos listado Modelo 347", "Modelo347.xlsx")
                         If _dxw.ShowDialog Then
                             Dim cc = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = Utilidades.EmpresaActual.idEmpresa)
                             gc.ItemsSource = Data

@@ -277,7 +277,7 @@ Partial Public Class ucMovimientosCaja
 
                 ' Keeps the full list so it can be restored afterwards. The grid is pointed at the
                 ' selected rows only while the spreadsheet is exported.
-                Dim tb = CType(gc.ItemsSource, List(Of bdFactu.db.movimientoscaja))
+                Dim ListaCompleta = CType(gc.ItemsSource, List(Of bdFactu.db.movimientoscaja))
 
                 Try
                     Dim l = gc.ElementosSeleccionados.Cast(Of bdFactu.db.movimientoscaja).ToList
@@ -286,8 +286,8 @@ Partial Public Class ucMovimientosCaja
                     ' below rethrows that error wrapped.
                     Dim Destinatarios As String = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILASESORIA").ValorAlfabeticoLargo
 
-                    Dim o As New dxwEnvioCorreo(Destinatarios, "", "", bdFactu.db.Utilidades.EmpresaActual.RazonSocial & " - Adjunto le remitimos listado de movimientos de caja", "Distinguidos Sres., " & vbNewLine & "Adjunto le remitimos listado de movimientos de caja", "MovimientosCaja.xlsx")
-                    If o.ShowDialog Then
+                    Dim VentanaCorreo As New dxwEnvioCorreo(Destinatarios, "", "", bdFactu.db.Utilidades.EmpresaActual.RazonSocial & " - Adjunto le remitimos listado de movimientos de caja", "Distinguidos Sres., " & vbNewLine & "Adjunto le remitimos listado de movimientos de caja", "MovimientosCaja.xlsx")
+                    If VentanaCorreo.ShowDialog Then
                         ' Uses the account coded DEFECTO of the current company. First throws if
                         ' that company has none.
                         Dim cc As bdFactu.db.cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
@@ -298,14 +298,14 @@ Partial Public Class ucMovimientosCaja
                         Dim m = New IO.MemoryStream
                         tv.ExportToXlsx(m)
                         Dim Adjunto As Byte() = m.ToArray
-                        bdFactu.db.correos.GeneraRegistroCorreon(bd, o._Asunto, o._Cuerpo, cc, o._Destinatarios, o._CC, o._BCC, Adjunto, o._Adjunto, Nothing, "MOVIMIENTOSCAJA", Nothing)
+                        bdFactu.db.correos.GeneraRegistroCorreon(bd, VentanaCorreo._Asunto, VentanaCorreo._Cuerpo, cc, VentanaCorreo._Destinatarios, VentanaCorreo._CC, VentanaCorreo._BCC, Adjunto, VentanaCorreo._Adjunto, Nothing, "MOVIMIENTOSCAJA", Nothing)
 
                     End If
                 Catch ex As System.Exception
                     Throw New Exception(ex.Message, ex)
                 Finally
                     ' Restores the full list whether the mail was sent, cancelled or failed.
-                    gc.ItemsSource = tb
+                    gc.ItemsSource = ListaCompleta
                 End Try
 
         End Select

@@ -66,10 +66,10 @@ Partial Public Class ucProcesos
     Private Sub btEjecutar_Click(sender As Object, e As RoutedEventArgs)
         Try
 
-            Dim inv As dxwInicio
+            Dim VentanaInicio As dxwInicio
             Dim d As bdFactu.db.procesos
 
-            inv = Window.GetWindow(Me)
+            VentanaInicio = Window.GetWindow(Me)
             d = gcProcesos.CurrentItem
 
             If d.Accion <> "" Then
@@ -77,39 +77,39 @@ Partial Public Class ucProcesos
                 Dim NombreRutina As String = renveVik.Utilidades.Ttagi(d.Accion, "CLASE")
                 ' A non-empty Accion without a CLASE tag does nothing.
                 If NombreRutina <> "" Then
-                    Dim fNameEns As String = renveVik.Utilidades.Ttagi(d.Accion, "ENS")
+                    Dim RutaEnsamblado As String = renveVik.Utilidades.Ttagi(d.Accion, "ENS")
 
-                    Dim prc As Type
+                    Dim TipoRutina As Type
 
-                    If fNameEns <> "" Then
-                        Dim t = AppDomain.CurrentDomain.Load(File.ReadAllBytes(fNameEns))
-                        prc = t.GetType(NombreRutina, False, True)
-                        ' Calls SUB with no arguments straight away. On success prc is cleared so
+                    If RutaEnsamblado <> "" Then
+                        Dim t = AppDomain.CurrentDomain.Load(File.ReadAllBytes(RutaEnsamblado))
+                        TipoRutina = t.GetType(NombreRutina, False, True)
+                        ' Calls SUB with no arguments straight away. On success TipoRutina is cleared so
                         ' the call below is skipped; if it throws, the error is ignored and the
                         ' call below is made again with the usual arguments.
                         Try
-                            prc.GetMethod(renveVik.Utilidades.Ttagi(d.Accion, "SUB")).Invoke(Nothing, Nothing)
-                            prc = Nothing
+                            TipoRutina.GetMethod(renveVik.Utilidades.Ttagi(d.Accion, "SUB")).Invoke(Nothing, Nothing)
+                            TipoRutina = Nothing
                         Catch ex As Exception
 
                         End Try
                     Else
                         ' Without ENS, the class is looked up among the application's own types.
-                        prc = renveVik.Utilidades.FindType(NombreRutina)
+                        TipoRutina = renveVik.Utilidades.FindType(NombreRutina)
                     End If
 
                     Dim Funcion As String = renveVik.Utilidades.Ttagi(d.Accion, "SUB")
                     Dim Parametro As String = renveVik.Utilidades.Ttagi(d.Accion, "PAR")
-                    If prc IsNot Nothing Then
+                    If TipoRutina IsNot Nothing Then
                         ' Argument order depends on the method's signature: none, (window,
                         ' Accion), or (PAR, window, Accion) when PAR is set.
-                        If prc.GetMethod(Funcion).GetParameters.Count = 0 Then
-                            prc.GetMethod(Funcion).Invoke(Nothing, Nothing)
+                        If TipoRutina.GetMethod(Funcion).GetParameters.Count = 0 Then
+                            TipoRutina.GetMethod(Funcion).Invoke(Nothing, Nothing)
                         Else
                             If Parametro = "" Then
-                                prc.GetMethod(Funcion).Invoke(Nothing, {inv, d.Accion})
+                                TipoRutina.GetMethod(Funcion).Invoke(Nothing, {VentanaInicio, d.Accion})
                             Else
-                                prc.GetMethod(Funcion).Invoke(Nothing, {Parametro, inv, d.Accion})
+                                TipoRutina.GetMethod(Funcion).Invoke(Nothing, {Parametro, VentanaInicio, d.Accion})
                             End If
                         End If
                     End If

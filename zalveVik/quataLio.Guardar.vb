@@ -438,10 +438,10 @@ Partial Public MustInherit Class quataLio
 
             ' The whole inner-exception chain is flattened into one message. For example,
             ' outer "A" with inner "B" and innermost "C" gives "A -- B -- C".
-            Dim sex = ex.InnerException
-            While sex IsNot Nothing
-                mensajeerror &= " -- " & sex.Message
-                sex = sex.InnerException
+            Dim ExcepcionInterna = ex.InnerException
+            While ExcepcionInterna IsNot Nothing
+                mensajeerror &= " -- " & ExcepcionInterna.Message
+                ExcepcionInterna = ExcepcionInterna.InnerException
             End While
 
             ErroresValidacion.AgregaError(New ErrorValidacion("Almacenar-" & "Excepcion", _ContenedorAplicacion, mensajeerror, Nothing, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical), Nothing)

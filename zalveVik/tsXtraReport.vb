@@ -17,10 +17,10 @@ Public Class tsXtraReport
 
    
     Public Shared Sub ExportarAPDF(Plantilla As Byte(), Datos As Object, FicheroPDF As String)
-        Dim infB = Encoding.UTF8.GetString(Plantilla)
+        Dim TextoPlantilla = Encoding.UTF8.GetString(Plantilla)
         Dim xr As DevExpress.XtraReports.UI.XtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
-            writer.Write(infB)
+            writer.Write(TextoPlantilla)
             writer.Flush()
             writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
@@ -46,10 +46,10 @@ Public Class tsXtraReport
 
     End Sub
     Public Shared Sub ExportarAxls(Plantilla As Byte(), Datos As Object, Ficheroxls As String)
-        Dim infB = Encoding.UTF8.GetString(Plantilla)
+        Dim TextoPlantilla = Encoding.UTF8.GetString(Plantilla)
         Dim xr As DevExpress.XtraReports.UI.XtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
-            writer.Write(infB)
+            writer.Write(TextoPlantilla)
             writer.Flush()
             writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
@@ -71,10 +71,10 @@ Public Class tsXtraReport
 
     End Sub
     Public Shared Sub ExportarAxlsx(Plantilla As Byte(), Datos As Object, Ficheroxlsx As String)
-        Dim infB = Encoding.UTF8.GetString(Plantilla)
+        Dim TextoPlantilla = Encoding.UTF8.GetString(Plantilla)
         Dim xr As DevExpress.XtraReports.UI.XtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
-            writer.Write(infB)
+            writer.Write(TextoPlantilla)
             writer.Flush()
             writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
@@ -96,10 +96,10 @@ Public Class tsXtraReport
 
     End Sub
     Public Shared Sub ExportarAcsv(Plantilla As Byte(), Datos As Object, Ficherocsv As String)
-        Dim infB = Encoding.UTF8.GetString(Plantilla)
+        Dim TextoPlantilla = Encoding.UTF8.GetString(Plantilla)
         Dim xr As DevExpress.XtraReports.UI.XtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
-            writer.Write(infB)
+            writer.Write(TextoPlantilla)
             writer.Flush()
             writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)
@@ -125,10 +125,10 @@ Public Class tsXtraReport
     ''' and must dispose.
     ''' </summary>
     Public Shared Function ExportarAPDF(Plantilla As Byte(), Datos As Object) As IO.MemoryStream
-        Dim infB = Encoding.UTF8.GetString(Plantilla)
+        Dim TextoPlantilla = Encoding.UTF8.GetString(Plantilla)
         Dim xr As DevExpress.XtraReports.UI.XtraReport
         Using writer As StreamWriter = New StreamWriter(New MemoryStream())
-            writer.Write(infB)
+            writer.Write(TextoPlantilla)
             writer.Flush()
             writer.BaseStream.Position = 0
             xr = DevExpress.XtraReports.UI.XtraReport.FromStream(writer.BaseStream, True)

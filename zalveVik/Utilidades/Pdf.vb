@@ -12,11 +12,11 @@ Public Class Pdf
     Public Shared Sub DocumentoApdf(ByVal DocumentoOrigen As String, TipoDocumentoOrigen As DocumentFormat, PdfDestino As String)
         Try
             Dim r As New RichEditDocumentServer
-            Dim f1 = New FileStream(DocumentoOrigen, FileMode.Open, FileAccess.Read)
-            Dim f2 = New FileStream(PdfDestino, FileMode.Create, FileAccess.ReadWrite)
-            DocumentoApdf(f1, TipoDocumentoOrigen, f2)
-            f2.Close()
-            f1.Close()
+            Dim FlujoOrigen = New FileStream(DocumentoOrigen, FileMode.Open, FileAccess.Read)
+            Dim FlujoDestino = New FileStream(PdfDestino, FileMode.Create, FileAccess.ReadWrite)
+            DocumentoApdf(FlujoOrigen, TipoDocumentoOrigen, FlujoDestino)
+            FlujoDestino.Close()
+            FlujoOrigen.Close()
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
         End Try
