@@ -127,7 +127,7 @@ Public Class ucConciliacionBancaria
                 If Not DXSplashScreen.IsActive Then DXSplashScreen.Show(Of SplashScreenJalberen)(owner:=Nothing)
                 DXSplashScreen.SetState("Obteniendo Extractos Bancarios y Movimientos de caja, por favor espere ...")
 
-                Dim caja = (From x As bdFactu.db.cajas In Me.bd.cajas
+                Dim IbanCaja = (From x As bdFactu.db.cajas In Me.bd.cajas
                             Where x.idCaja = ra.idCaja).First.IBAN
                 Dim fechainicio = ra.FechaInicio
                 ' One day is added to get an exclusive upper bound, so entries dated on FechaFin
@@ -145,9 +145,9 @@ Public Class ucConciliacionBancaria
                                AndAlso x.Fecha < fechafin2 _
                                AndAlso x.Tipo <> TipoMovimientoEnum.CIERRE_CAJA _
                                AndAlso x.Tipo <> TipoMovimientoEnum.REGULARIZACION_CAJA _
-                               AndAlso x.idCajaNavigation.IBAN = caja).ToList
+                               AndAlso x.idCajaNavigation.IBAN = IbanCaja).ToList
                 Dim extractos = (From x As bdFactu.db.movimientosbancarios In bd.movimientosbancarios.Include(Function(x) x.idConciliacionNavigation)
-                                 Where x.idExtractoBancarioNavigation.idCajaNavigation.IBAN = caja _
+                                 Where x.idExtractoBancarioNavigation.idCajaNavigation.IBAN = IbanCaja _
                                      AndAlso x.FechaOperacion >= fechainicio _
                                      AndAlso x.FechaOperacion < fechafin
                                  ).ToList

@@ -12,26 +12,26 @@ Public Class ucExtractoBancario
 
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
         Dim resultado As EstadosAplicacion
-        Dim db As bdFactu.db.extractosbancarios
+        Dim Extracto As bdFactu.db.extractosbancarios
         ' Loads the saved statement only when the screen is not in the new state and an id is
         ' known; FuerzaNuevo always starts an empty one.
         If Not (Estado <> EstadosAplicacion.Nuevo AndAlso _idExtracto.HasValue = True) Or FuerzaNuevo = True Then
-            db = New bdFactu.db.extractosbancarios
-            DataContext = db
+            Extracto = New bdFactu.db.extractosbancarios
+            DataContext = Extracto
             ' Clears the id so a forced new record does not keep pointing at the previous
             ' statement.
             _idExtracto = Nothing
             ' First throws if the current user is missing from usuarios.
-            db.idUsuarioNavigation = bd.usuarios.First(Function(x) x.idUsuario = bdFactu.db.Utilidades.idUsuario)
+            Extracto.idUsuarioNavigation = bd.usuarios.First(Function(x) x.idUsuario = bdFactu.db.Utilidades.idUsuario)
             resultado = EstadosAplicacion.Nuevo
         Else
             ' First throws if the statement no longer exists.
-            db = bd.extractosbancarios.First(Function(x) x.idExtracto = _idExtracto.Value)
+            Extracto = bd.extractosbancarios.First(Function(x) x.idExtracto = _idExtracto.Value)
             resultado = EstadosAplicacion.Modificar
         End If
 
-        DataContext = db
-        gcMovimientos.ItemsSource = db.movimientosbancarios
+        DataContext = Extracto
+        gcMovimientos.ItemsSource = Extracto.movimientosbancarios
 
         Return resultado
     End Function
@@ -51,8 +51,8 @@ Public Class ucExtractoBancario
     Public Overrides ReadOnly Property idRegistroAplicacionActual As String
         Get
             If Estado = EstadosAplicacion.Nuevo Then Return "ExtractoBancario.Nuevo"
-            Dim db As bdFactu.db.extractosbancarios = DataContext
-            Return "ExtractoBancario." & db.idExtracto.ToString
+            Dim Extracto As bdFactu.db.extractosbancarios = DataContext
+            Return "ExtractoBancario." & Extracto.idExtracto.ToString
         End Get
     End Property
 
@@ -76,10 +76,10 @@ Public Class ucExtractoBancario
 
     Public Overrides Sub EstableceTitulo()
         If Estado = EstadosAplicacion.Modificar Then
-            Dim db As bdFactu.db.extractosbancarios
-            db = DataContext
-            docpanel.Caption = "Extracto Bancario " & db.idExtracto.ToString
-            docpanel.Tag = "Extracto Bancario." & db.idExtracto.ToString
+            Dim Extracto As bdFactu.db.extractosbancarios
+            Extracto = DataContext
+            docpanel.Caption = "Extracto Bancario " & Extracto.idExtracto.ToString
+            docpanel.Tag = "Extracto Bancario." & Extracto.idExtracto.ToString
         Else
             docpanel.Caption = "Movimiento Bancario Nuevo"
             docpanel.Tag = "Movimiento Bancario.Nuevo"
@@ -99,10 +99,10 @@ Public Class ucExtractoBancario
 
 
     Private Sub ucExtractoBancario_DespuesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, OpcionGuardado As Integer) Handles Me.DespuesGuardar
-        Dim db As bdFactu.db.extractosbancarios
-        db = DataContext
+        Dim Extracto As bdFactu.db.extractosbancarios
+        Extracto = DataContext
         ' Keeps the saved id so the next EstableceDCPrincipal reloads this statement instead of
         ' starting a new one.
-        _idExtracto = db.idExtracto
+        _idExtracto = Extracto.idExtracto
     End Sub
 End Class

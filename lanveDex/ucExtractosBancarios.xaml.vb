@@ -191,7 +191,7 @@ Public Class ucExtractosBancarios
                             Dim linea As String = TextReader.ReadLine()
                             Lineas = 1
                             Dim ImporteMovimientos As Double = 0
-                            Dim oCaja As String = ""
+                            Dim CodigoEntidad As String = ""
                             While linea IsNot Nothing
                                 If linea.Trim <> "" Then
                                     ' The first two characters give the record type: 11 is the
@@ -211,7 +211,7 @@ Public Class ucExtractosBancarios
                                             ' The entity code is kept for the following lines. It
                                             ' decides which field layout the 22 and 23 records
                                             ' use, and "0182" has its own layout.
-                                            oCaja = linea.Substring(2, 4).Trim.PadLeft(4, "0")      ' CGC
+                                            CodigoEntidad = linea.Substring(2, 4).Trim.PadLeft(4, "0")      ' CGC
                                             Dim ido As String = linea.Substring(6, 4).Trim.PadLeft(4, "0")            ' Oficina Cuenta
                                             Dim cta As String = linea.Substring(10, 10).Trim.PadLeft(10, "0")          ' Numero Cuenta
                                             Dim fi As String = linea.Substring(20, 6)                   ' Fecha Primer Apunte
@@ -232,8 +232,8 @@ Public Class ucExtractosBancarios
                                             ' header's entity, office and account fields. The
                                             ' result must match the stored IBAN text exactly for
                                             ' the account to be found.
-                                            Dim DC As String = Genericas.CalcularDigitoControlBancario(CInt(oCaja), CInt(ido), CDbl(cta))
-                                            IBAN = Genericas.CalcularIBAN("ES", oCaja, ido, DC, cta)
+                                            Dim DC As String = Genericas.CalcularDigitoControlBancario(CInt(CodigoEntidad), CInt(ido), CDbl(cta))
+                                            IBAN = Genericas.CalcularIBAN("ES", CodigoEntidad, ido, DC, cta)
 
                                             ' The account is looked up in bd, but the extract is
                                             ' added to bdNuevo. That is why only the numeric
@@ -271,7 +271,7 @@ Public Class ucExtractosBancarios
 
                                         Case "22"
                                             linea = linea.PadRight(80, " ")
-                                            Select Case oCaja
+                                            Select Case CodigoEntidad
                                                 Case "0182"
                                                     Dim CGC As String = linea.Substring(2, 4)
                                                     Dim i710 As String = linea.Substring(6, 4)
@@ -338,7 +338,7 @@ Public Class ucExtractosBancarios
                                             End Select
 
                                         Case "23"
-                                            Select Case oCaja
+                                            Select Case CodigoEntidad
                                                 Case "0182"
                                                     Dim CodigoInterno As String = linea.Substring(2, 2)
                                                     Dim Literal1 As String = linea.Substring(4, 38).Trim

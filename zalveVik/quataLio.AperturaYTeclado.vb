@@ -356,16 +356,16 @@ Partial Public MustInherit Class quataLio
 
                 If DelegadoDiseño IsNot Nothing AndAlso Lineas.Count > 0 Then
                     Try
-                        Dim BD As Byte() = Nothing
+                        Dim DiseñoGuardado As Byte() = Nothing
                         ' The layout is captured before any saved layout is applied, so the
                         ' screen's own layout can still be recovered later.
                         DiseñoOriginal = _ContenedorAplicacion.ObtieneDiseñoActual
-                        BD = DelegadoDiseño(Contexto, OperacionDiseñoEnum.Consulta, Me.GetType().ToString(), "", True, Nothing)
-                        If BD IsNot Nothing Then
+                        DiseñoGuardado = DelegadoDiseño(Contexto, OperacionDiseñoEnum.Consulta, Me.GetType().ToString(), "", True, Nothing)
+                        If DiseñoGuardado IsNot Nothing Then
                             Dim DR As New DiseñoRejillas
                             ' The saved layout is the serialized DiseñoRejillas stored as
                             ' UTF-16 text bytes.
-                            DR = deserializar(Encoding.Unicode.GetString(BD), DR.GetType)
+                            DR = deserializar(Encoding.Unicode.GetString(DiseñoGuardado), DR.GetType)
                             Dim num = 0
                             For Each g In Lineas
                                 num += 1

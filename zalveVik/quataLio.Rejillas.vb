@@ -90,11 +90,11 @@ Partial Public MustInherit Class quataLio
             ' its existing ContextMenu.
             Dim cmn As New ContextMenu
             If tsgc.PropiedadesTSGC.PermitirEliminar = True Then
-                Dim MI_AddNew As New MenuItem
-                MI_AddNew.Tag = "MI_ELIMINA"
-                MI_AddNew.Header = "Elimina " + tsgc.PropiedadesTSGC.Descripcion
-                AddHandler MI_AddNew.Click, AddressOf _EliminaLinea
-                cmn.Items.Add(MI_AddNew)
+                Dim MI_EliminaLinea As New MenuItem
+                MI_EliminaLinea.Tag = "MI_ELIMINA"
+                MI_EliminaLinea.Header = "Elimina " + tsgc.PropiedadesTSGC.Descripcion
+                AddHandler MI_EliminaLinea.Click, AddressOf _EliminaLinea
+                cmn.Items.Add(MI_EliminaLinea)
                 tsgc.ContextMenu = cmn
                 ' The Opened handler is attached once: here when deleting is allowed, or in the
                 ' export branch only when it is not.

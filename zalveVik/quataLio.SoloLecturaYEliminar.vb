@@ -130,24 +130,24 @@ Partial Public MustInherit Class quataLio
     ''' </summary>
     Public Sub LanzaEjecutaAccion(sender As Object, e As ItemClickEventArgs, idAccion As Integer)
         Try
-            Dim txtEdit As BaseEdit = Nothing
+            Dim EditorActivo As BaseEdit = Nothing
             Try
-                ' A failed lookup is ignored and leaves txtEdit as Nothing, so the editor step is
+                ' A failed lookup is ignored and leaves EditorActivo as Nothing, so the editor step is
                 ' skipped.
-                txtEdit = LayoutHelper.FindParentObject(Of BaseEdit)(Keyboard.FocusedElement)
+                EditorActivo = LayoutHelper.FindParentObject(Of BaseEdit)(Keyboard.FocusedElement)
             Catch ex As Exception
             End Try
             ErroresValidacion.LimpiarErrores(True)
             'Aquí se lanza la validación de los objetos dependiendo del evento
-            If txtEdit IsNot Nothing Then
-                Select Case txtEdit.GetType()
+            If EditorActivo IsNot Nothing Then
+                Select Case EditorActivo.GetType()
                     ' Only these exact editor types are validated. CheckEdit and others are left
                     ' untouched.
                     Case GetType(TextEdit), GetType(PasswordBoxEdit), GetType(ButtonEdit), GetType(DateEdit), GetType(ComboBoxEdit), GetType(LookUpEdit)
-                        Dim be As System.Windows.Data.BindingExpression = txtEdit.GetBindingExpression(BaseEdit.EditValueProperty)
+                        Dim be As System.Windows.Data.BindingExpression = EditorActivo.GetBindingExpression(BaseEdit.EditValueProperty)
                         If Configuracion.ComportamientoValidacion = DevExpress.Xpf.Editors.Validation.InvalidValueBehavior.AllowLeaveEditor Then
                             'Validamos para crear los errores en el objeto, pero no guardamos
-                            txtEdit.DoValidate()
+                            EditorActivo.DoValidate()
                             If be IsNot Nothing AndAlso be.IsDirty Then
                                 be.UpdateSource()
                             End If
@@ -156,7 +156,7 @@ Partial Public MustInherit Class quataLio
                             If be IsNot Nothing AndAlso be.IsDirty Then
                                 be.UpdateSource()
                             End If
-                            txtEdit.DoValidate()
+                            EditorActivo.DoValidate()
                         End If
                     Case GetType(CheckEdit)
                 End Select
@@ -189,20 +189,20 @@ Partial Public MustInherit Class quataLio
     ''' </summary>
     Public Sub LanzaImprimirPlantilla(sender As Object, e As ItemClickEventArgs, idPlantilla As Integer, Previsualizar As Boolean)
         Try
-            Dim txtEdit As BaseEdit = Nothing
+            Dim EditorActivo As BaseEdit = Nothing
             Try
-                txtEdit = LayoutHelper.FindParentObject(Of BaseEdit)(Keyboard.FocusedElement)
+                EditorActivo = LayoutHelper.FindParentObject(Of BaseEdit)(Keyboard.FocusedElement)
             Catch ex As Exception
             End Try
             ErroresValidacion.LimpiarErrores(True)
             'Aquí se lanza la validación de los objetos dependiendo del evento
-            If txtEdit IsNot Nothing Then
-                Select Case txtEdit.GetType()
+            If EditorActivo IsNot Nothing Then
+                Select Case EditorActivo.GetType()
                     Case GetType(TextEdit), GetType(PasswordBoxEdit), GetType(ButtonEdit), GetType(DateEdit), GetType(ComboBoxEdit), GetType(LookUpEdit)
-                        Dim be As System.Windows.Data.BindingExpression = txtEdit.GetBindingExpression(BaseEdit.EditValueProperty)
+                        Dim be As System.Windows.Data.BindingExpression = EditorActivo.GetBindingExpression(BaseEdit.EditValueProperty)
                         If Configuracion.ComportamientoValidacion = DevExpress.Xpf.Editors.Validation.InvalidValueBehavior.AllowLeaveEditor Then
                             'Validamos para crear los errores en el objeto, pero no guardamos
-                            txtEdit.DoValidate()
+                            EditorActivo.DoValidate()
                             If be IsNot Nothing AndAlso be.IsDirty Then
                                 be.UpdateSource()
                             End If
@@ -211,7 +211,7 @@ Partial Public MustInherit Class quataLio
                             If be IsNot Nothing AndAlso be.IsDirty Then
                                 be.UpdateSource()
                             End If
-                            txtEdit.DoValidate()
+                            EditorActivo.DoValidate()
                         End If
                     Case GetType(CheckEdit)
                 End Select
@@ -248,8 +248,8 @@ Partial Public MustInherit Class quataLio
         ' leaveOpen is True so that disposing the archive does not close ms, which is still read
         ' after that.
         Dim archive As New System.IO.Compression.ZipArchive(ms, System.IO.Compression.ZipArchiveMode.Create, True)
-        Dim readmeItem As System.IO.Compression.ZipArchiveEntry = archive.CreateEntry(NombreFicheroInterno)
-        Dim stream As System.IO.Stream = readmeItem.Open()
+        Dim EntradaZip As System.IO.Compression.ZipArchiveEntry = archive.CreateEntry(NombreFicheroInterno)
+        Dim stream As System.IO.Stream = EntradaZip.Open()
         Dim writer As New System.IO.BinaryWriter(stream)
         writer.Write(System.Text.Encoding.UTF8.GetBytes(Cadena))
         writer.Close()
@@ -348,17 +348,17 @@ Partial Public MustInherit Class quataLio
 #Region "Eliminar"
     Public Async Sub Eliminar(sender As Object, e As ItemClickEventArgs)
         Try
-            Dim Params As Hashtable = Nothing
+            Dim MensajesError As Hashtable = Nothing
             Dim SaltarDatosConfirmacion As Boolean = False
-            Dim SaltarValidacionesNavegacion As Boolean
-            RaiseEvent AntesEliminar(sender, e, SaltarValidacionesNavegacion, Params, SaltarDatosConfirmacion)
+            Dim CancelarEliminacion As Boolean
+            RaiseEvent AntesEliminar(sender, e, CancelarEliminacion, MensajesError, SaltarDatosConfirmacion)
             ' Any critical error blocks deletion, except those whose id starts with "almacenar-"
-            ' in any case. Those are the errors added from Params at the end of this method, so
+            ' in any case. Those are the errors added from MensajesError at the end of this method, so
             ' they do not stop a later delete.
             If ErroresValidacion.Errores.Count > 0 AndAlso ErroresValidacion.Errores.Where(Function(ev) ev.Tipo = DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical And Not ev.id.ToLower.StartsWith("almacenar-")).Count > 0 Then
-                SaltarValidacionesNavegacion = True
+                CancelarEliminacion = True
             End If
-            If Not SaltarValidacionesNavegacion And GridSeleccion IsNot Nothing Then
+            If Not CancelarEliminacion And GridSeleccion IsNot Nothing Then
                 If GridSeleccion.ElementosSeleccionados?.Any AndAlso _ContenedorAplicacion.btSeleccionar.IsChecked Then
                     If SaltarDatosConfirmacion OrElse DXMessageBox.Show("¿Está seguro de querer eliminar los registros seleccionados?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                         ErroresValidacion.LimpiarErrores("Almacenar-")
@@ -387,7 +387,7 @@ Partial Public MustInherit Class quataLio
                 End If
             Else
                 ' A single record is deleted only when the screen state is Lecturaok.
-                If Not SaltarValidacionesNavegacion AndAlso Estado = EstadosAplicacion.Lecturaok Then
+                If Not CancelarEliminacion AndAlso Estado = EstadosAplicacion.Lecturaok Then
                     If SaltarDatosConfirmacion OrElse DXMessageBox.Show("¿Está seguro de querer eliminar el registro?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                         If Not SaltarDatosConfirmacion Then
                             Contexto.EliminaObjeto(DataContext)
@@ -432,8 +432,8 @@ Partial Public MustInherit Class quataLio
             End If
             ' This runs whether or not anything was deleted. Each entry becomes a critical error
             ' with the id "Almacenar-" plus its key.
-            If Params IsNot Nothing Then
-                For Each ph In Params
+            If MensajesError IsNot Nothing Then
+                For Each ph In MensajesError
                     ErroresValidacion.AgregaError(New ErrorValidacion("Almacenar-" & ph.Key, ContenedorAplicacion, ph.Value, Nothing, DXErrorProvider.ErrorType.Critical), Nothing)
                 Next
             End If

@@ -445,8 +445,8 @@ Public Class tsGridControl
         If Not Me.ContextMenu Is Nothing AndAlso Me.ContextMenu.HasItems Then
             ' The first context menu item is treated as the new-record entry and must be a
             ' MenuItem.
-            Dim _NuevoRegistro As MenuItem = Me.ContextMenu.Items(0)
-            _NuevoRegistro.IsEnabled = Not SoloLectura
+            Dim PrimerElementoMenu As MenuItem = Me.ContextMenu.Items(0)
+            PrimerElementoMenu.IsEnabled = Not SoloLectura
         End If
 
 

@@ -331,20 +331,20 @@ Public Class Varias
 
 	Public Shared Sub IEnumerableAExcel(Of t)(Datos As IEnumerable(Of t), Fichero As String)
 
-		Dim bbdd As New ClosedXML.Excel.XLWorkbook
+		Dim LibroExcel As New ClosedXML.Excel.XLWorkbook
 		Dim datatable As DataTable = Datos.CopyToDataTable()
-		bbdd.AddWorksheet(datatable)
-		bbdd.SaveAs(Fichero)
+		LibroExcel.AddWorksheet(datatable)
+		LibroExcel.SaveAs(Fichero)
 
 	End Sub
 
 
 	Public Shared Sub IEnumerableAExcel(Of t)(Datos As List(Of t), Fichero As String)
 
-		Dim bbdd As New ClosedXML.Excel.XLWorkbook
+		Dim LibroExcel As New ClosedXML.Excel.XLWorkbook
 		Dim datatable As DataTable = Datos.CopyToDataTable()
-		bbdd.AddWorksheet(datatable)
-		bbdd.SaveAs(Fichero)
+		LibroExcel.AddWorksheet(datatable)
+		LibroExcel.SaveAs(Fichero)
 
 	End Sub
 
@@ -354,12 +354,12 @@ Public Class Varias
 	''' </summary>
 	Public Shared Function IEnumerableAExcel(Of t)(Datos As List(Of t)) As Byte()
 
-		Dim bbdd As New ClosedXML.Excel.XLWorkbook
+		Dim LibroExcel As New ClosedXML.Excel.XLWorkbook
 		Dim datatable As DataTable = Datos.CopyToDataTable()
-		bbdd.AddWorksheet(datatable)
+		LibroExcel.AddWorksheet(datatable)
 
 		Dim stream = New MemoryStream()
-		bbdd.SaveAs(stream)
+		LibroExcel.SaveAs(stream)
 		stream.Position = 0
 		Return stream.ToArray
 
@@ -367,19 +367,19 @@ Public Class Varias
 
 	Public Shared Function ListaIEnumerableAExcel(Of t)(Datos As List(Of List(Of t)), NombreTablas As List(Of String)) As Byte()
 
-		Dim bbdd As New ClosedXML.Excel.XLWorkbook
+		Dim LibroExcel As New ClosedXML.Excel.XLWorkbook
 
 		For n As Integer = 0 To Datos.Count - 1 Step (1)
 
 			Dim Tabla = Datos(n)
 			Dim datatable As DataTable = Tabla.CopyToDataTable()
 			' NombreTablas must have at least Datos.Count entries, index-aligned with Datos.
-			bbdd.AddWorksheet(datatable, NombreTablas(n))
+			LibroExcel.AddWorksheet(datatable, NombreTablas(n))
 
 		Next
 
 		Dim stream = New MemoryStream()
-		bbdd.SaveAs(stream)
+		LibroExcel.SaveAs(stream)
 		stream.Position = 0
 		Return stream.ToArray
 
