@@ -305,12 +305,12 @@ Public Class Comun
                 msg = msg & vbCrLf & "StackTrace: " & txt
             End If
             ' First throws if this mail account is missing; the catch below reports that.
-            Dim cc As cuentascorreo = (From c In bd.cuentascorreo Where c.Codigo = "M3SOFT").First
+            Dim CuentaCorreo As cuentascorreo = (From c In bd.cuentascorreo Where c.Codigo = "M3SOFT").First
 
             If FicheroImagen Is Nothing Then
-                db.correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, cc, "soporte@soporte.example", "", "", Nothing, "", Nothing, "ERRORES", Nothing)
+                db.correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, CuentaCorreo, "soporte@soporte.example", "", "", Nothing, "", Nothing, "ERRORES", Nothing)
             Else
-                db.correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, cc, "soporte@soporte.example", "", "", FicheroImagen, "captura.jpg", Nothing, "ERRORES", Nothing)
+                db.correos.GeneraRegistroCorreon(bd, "Mensaje Automático. Error en " & Rutina, msg, CuentaCorreo, "soporte@soporte.example", "", "", FicheroImagen, "captura.jpg", Nothing, "ERRORES", Nothing)
 
             End If
         Catch ex3 As Exception

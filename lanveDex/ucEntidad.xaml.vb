@@ -58,8 +58,8 @@ Partial Public Class ucEntidad
                 ' shows them too.
                 If bd.logs.Any(Function(x) x.idRelacionado = RegistroLog.idLog AndAlso x.Aplicacion = "OBRAS") Then
                     Dim RegistroLogRelacionado As bdFactu.db.logs = bd.logs.First(Function(x) x.idRelacionado = RegistroLog.idLog AndAlso x.Aplicacion = "OBRAS")
-                    Dim ra_older = renveVik.Utilidades.DeserializarSinErrores(RegistroLogRelacionado.Log, GetType(System.Collections.Generic.List(Of eventos)))
-                    For Each ev In ra_older
+                    Dim EventosRelacionados = renveVik.Utilidades.DeserializarSinErrores(RegistroLogRelacionado.Log, GetType(System.Collections.Generic.List(Of eventos)))
+                    For Each ev In EventosRelacionados
                         ra.eventos.Add(ev)
                     Next
                 End If
@@ -334,13 +334,12 @@ Partial Public Class ucEntidad
         Dim NombreCampo As String = Celda.Column.FieldName.ToLower
         Select Case NombreCampo
             Case "idlog"
-                Dim RegistroCorreo As logs = DirectCast(gcLogs.CurrentItem, logs)
-                Dim modu As Integer = RegistroCorreo.idLog
+                Dim RegistroLog As logs = DirectCast(gcLogs.CurrentItem, logs)
 
                 ' Opens a second screen showing the logged snapshot of this entity rather than the
                 ' current record.
                 Dim w As New ucEntidad
-                w.idLog = RegistroCorreo.idLog
+                w.idLog = RegistroLog.idLog
                 AbrirAP(w, OtrosParametros)
             Case "contineficheroadjunto"
                 Dim RegistroCorreo As correos = DirectCast(gcCorreos.CurrentItem, correos)

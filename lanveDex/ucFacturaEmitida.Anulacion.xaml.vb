@@ -21,44 +21,44 @@ Partial Public Class ucFacturaEmitida
 						' A separate context from the screen's bd, so edits not yet saved on
 						' screen are not committed with the voiding.
 						Dim bd As bdFactu.tscFactu = bdFactu.tscFactu.NuevoContexto("", True, False, True, "FACTURAS")
-						Dim fac As facturas = bd.facturas.First(Function(x) x.idFactura = ra.idFactura)
+						Dim Rectificativa As facturas = bd.facturas.First(Function(x) x.idFactura = ra.idFactura)
 						Dim idFactura As Integer = ra.idFactura
 						NumeroFactura = ra.NumeroFactura
 						' Detaching lets the loaded row be reused as a new invoice; while tracked,
 						' these edits would update the original instead.
-						bd.Entry(fac).State = EntityState.Detached
+						bd.Entry(Rectificativa).State = EntityState.Detached
 						' The details are cleared so Add does not insert the original lines. They
 						' are copied below once the new id exists.
-						fac.detallesfacturas = Nothing
-						fac.BaseImponible1 *= -1
-						fac.BaseImponible2 *= -1
-						fac.BaseImponible3 *= -1
-						fac.TotalBaseImponible *= -1
-						fac.CuotaIVA1 *= -1
-						fac.CuotaIVA2 *= -1
-						fac.CuotaIVA3 *= -1
-						fac.TotalIVA *= -1
-						fac.ImportePagado = 0
-						fac.TotalFactura *= -1
-						fac.FechaPago = Nothing
-						fac.Observaciones = $"Anulación factura nº {ra.NumeroFactura.ToString()}"
-						fac.FechaFactura = DateOnly.FromDateTime(Date.Today)
-						fac.FechaEmision = Nothing
+						Rectificativa.detallesfacturas = Nothing
+						Rectificativa.BaseImponible1 *= -1
+						Rectificativa.BaseImponible2 *= -1
+						Rectificativa.BaseImponible3 *= -1
+						Rectificativa.TotalBaseImponible *= -1
+						Rectificativa.CuotaIVA1 *= -1
+						Rectificativa.CuotaIVA2 *= -1
+						Rectificativa.CuotaIVA3 *= -1
+						Rectificativa.TotalIVA *= -1
+						Rectificativa.ImportePagado = 0
+						Rectificativa.TotalFactura *= -1
+						Rectificativa.FechaPago = Nothing
+						Rectificativa.Observaciones = $"Anulación factura nº {ra.NumeroFactura.ToString()}"
+						Rectificativa.FechaFactura = DateOnly.FromDateTime(Date.Today)
+						Rectificativa.FechaEmision = Nothing
 						' A zero key makes Add insert a new row, and the database assigns the id.
-						fac.idFactura = 0
-						fac.idFacturaRectificativa = Nothing
+						Rectificativa.idFactura = 0
+						Rectificativa.idFacturaRectificativa = Nothing
 						' The original's series must have a rectifying series; otherwise .Value
 						' throws before anything is saved.
 						Dim fs As seriesfacturas = bd.seriesfacturas.First(Function(x) x.idSerieFactura = ra.idSerieFacturaNavigation.idSerieRectificativa.Value)
-						fac.idSerieFactura = fs.idSerieFactura
+						Rectificativa.idSerieFactura = fs.idSerieFactura
 						' The number is taken in the rectifying series for today's date, set just
 						' above.
-						fac.NumeroFactura = seriesfacturas.ObtieneNumeroFactura(fs.Serie, fac.FechaFactura)
-						fac.FechaEmision = Now()
-						bd.Add(fac)
+						Rectificativa.NumeroFactura = seriesfacturas.ObtieneNumeroFactura(fs.Serie, Rectificativa.FechaFactura)
+						Rectificativa.FechaEmision = Now()
+						bd.Add(Rectificativa)
 
 
-						' This first save is needed so fac.idFactura holds the generated key
+						' This first save is needed so Rectificativa.idFactura holds the generated key
 						' before the copied lines point to it.
 						bd.SaveChanges()
 
@@ -67,7 +67,7 @@ Partial Public Class ucFacturaEmitida
 						' total of 121 becomes -121.
 						Dim ldet As List(Of detallesfacturas) = bd.detallesfacturas.Where(Function(x) x.idFactura = idFactura).AsNoTracking.ToList
 						For Each ldf As detallesfacturas In ldet
-							ldf.idFactura = fac.idFactura
+							ldf.idFactura = Rectificativa.idFactura
 							ldf.Cantidad *= -1
 							ldf.idDetalle = 0
 							bd.detallesfacturas.Add(ldf)
@@ -75,15 +75,15 @@ Partial Public Class ucFacturaEmitida
 
 						bd.SaveChanges()
 
-						' The original is loaded again because fac, once detached, now holds the
+						' The original is loaded again because Rectificativa, once detached, now holds the
 						' corrective invoice.
-						Dim rac As facturas = bd.facturas.First(Function(x) x.idFactura = ra.idFactura)
+						Dim Original As facturas = bd.facturas.First(Function(x) x.idFactura = ra.idFactura)
 
-						rac.Observaciones = $"Factura anulada en factura nº {fac.NumeroFactura}"
-						rac.idFacturaRectificativa = fac.idFactura
+						Original.Observaciones = $"Factura anulada en factura nº {Rectificativa.NumeroFactura}"
+						Original.idFacturaRectificativa = Rectificativa.idFactura
 						bd.SaveChanges()
 						RefrescaUC(False, False)
-						AbrirAP(New ucFacturaEmitida(fac.idFactura, Nothing), OtrosParametros)
+						AbrirAP(New ucFacturaEmitida(Rectificativa.idFactura, Nothing), OtrosParametros)
 					Catch ex As Exception
 						Dim mError As Exception = ex
 					End Try
@@ -139,14 +139,14 @@ Partial Public Class ucFacturaEmitida
 
 	Public Overrides Sub EstableceTitulo()
 		If idLog.HasValue Then
-			Dim ap As facturas = DirectCast(DataContext, facturas)
-			docpanel.Caption = "R.C. Factura de Cliente " & ap.NumeroFactura
-			Me.docpanel.Tag = "R.C. Factura Emitida." & ap.NumeroFactura
+			Dim Factura As facturas = DirectCast(DataContext, facturas)
+			docpanel.Caption = "R.C. Factura de Cliente " & Factura.NumeroFactura
+			Me.docpanel.Tag = "R.C. Factura Emitida." & Factura.NumeroFactura
 		Else
 			If Estado = renveVik.EstadosAplicacion.ESTADO_MODIFICAR Then
-				Dim ap As facturas = DirectCast(DataContext, facturas)
-				docpanel.Caption = "Factura de Cliente " & ap.NumeroFactura
-				Me.docpanel.Tag = "Factura Emitida." & ap.NumeroFactura
+				Dim Factura As facturas = DirectCast(DataContext, facturas)
+				docpanel.Caption = "Factura de Cliente " & Factura.NumeroFactura
+				Me.docpanel.Tag = "Factura Emitida." & Factura.NumeroFactura
 
 			Else
 

@@ -52,7 +52,7 @@ Partial Public Class ucFacturaEmitida
     ''' _idFactura. Then fills the editors' lists and the grids from it.
     ''' </summary>
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As renveVik.EstadosAplicacion
-        Dim e As renveVik.EstadosAplicacion
+        Dim EstadoResultante As renveVik.EstadosAplicacion
         ' The percentage applied to a line is ValorNumerico1 (see tvDetalle_CellValueChanged).
         ivas = (From x In bd.enumeraciones Where x.idGrupoEnumeracionNavigation.Grupo = "PIVA" Order By x.ValorNumerico2).ToList
         If idLog IsNot Nothing Then
@@ -67,7 +67,7 @@ Partial Public Class ucFacturaEmitida
                 End If
                 ra.idClienteNavigation = bd.entidades.FirstOrDefault(Function(x) x.idEntidad = ra.idCliente)
                 ra.idSerieFacturaNavigation = bd.seriesfacturas.FirstOrDefault(Function(x) x.idSerieFactura = ra.idSerieFactura)
-                e = renveVik.EstadosAplicacion.Detalle
+                EstadoResultante = renveVik.EstadosAplicacion.Detalle
             Catch ex As Exception
                 Throw New Exception($"No ha sido posible mostrar el registro del cambio (id {idLog.Value}).", ex)
             End Try
@@ -91,14 +91,14 @@ Partial Public Class ucFacturaEmitida
                 _idFacturaCopia = Nothing
             End If
             _idFactura = Nothing
-            e = renveVik.EstadosAplicacion.Nuevo
+            EstadoResultante = renveVik.EstadosAplicacion.Nuevo
         Else
             ra = bd.facturas.Include(Function(x) x.detallesfacturas).ThenInclude(Function(x) x.idProductoNavigation).
                 Include(Function(x) x.movimientoscaja).Include(Function(x) x.documentosfacturas).ThenInclude(Function(x) x.idFicheroNavigation).
                 Include(Function(x) x.registrosverifactu).Include(Function(x) x.InverseidFacturaRectificativaNavigation).
                 Include(Function(x) x.idClienteNavigation).Include(Function(x) x.idSerieFacturaNavigation).Include(Function(x) x.CodigoMunicipioNavigation).
                 First(Function(x) x.idFactura = _idFactura)
-            e = renveVik.EstadosAplicacion.Editar
+            EstadoResultante = renveVik.EstadosAplicacion.Editar
         End If
         cbIva.ItemsSource = ivas
         cbSerie.ItemsSource = bd.seriesfacturas.Where(Function(x) x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa AndAlso (x.FechaBaja Is Nothing OrElse x.idSerieFactura = ra.idSerieFactura)).OrderBy(Function(x) x.Serie).ToList
@@ -117,7 +117,7 @@ Partial Public Class ucFacturaEmitida
         ContenedorAplicacion.cbAcciones.ItemsSource = acc
         ContenedorAplicacion.beAcciones.EditValue = acc.First.idAccion
         DataContext = ra
-        Return e
+        Return EstadoResultante
     End Function
 
     ''' <summary>

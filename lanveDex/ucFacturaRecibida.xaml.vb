@@ -54,7 +54,7 @@ Public Class ucFacturaRecibida
         End Try
     End Sub
     Public Overrides Function EstableceDCPrincipal(Optional Background As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
-        Dim e As EstadosAplicacion
+        Dim EstadoResultante As EstadosAplicacion
         ' The IVA types are loaded here because EstableceDataContextSecundarios and the detail
         ' handlers use this list. The percentage applied to a line is ValorNumerico1 (see
         ' tvDetalle_CellValueChanged), not the sort key.
@@ -93,7 +93,7 @@ Public Class ucFacturaRecibida
                     Dim f As ficheros = renveVik.Utilidades.DeserializarSinErrores(loc.Log, GetType(ficheros))
                     ra.idFicheroNavigation = f
                 End If
-                e = EstadosAplicacion.Detalle
+                EstadoResultante = EstadosAplicacion.Detalle
             Catch ex As Exception
                 ' Any failure while rebuilding the snapshot is reported with the log id, wrapping
                 ' the original exception.
@@ -107,11 +107,11 @@ Public Class ucFacturaRecibida
                 ra.FechaFactura = DateOnly.FromDateTime(Today)
                 _idFactura = Nothing
                 ra.FechaRegistro = DateOnly.FromDateTime(Today)
-                e = EstadosAplicacion.Nuevo
+                EstadoResultante = EstadosAplicacion.Nuevo
                 Me.lgDatosProveedor.DataContext = ra.idProveedorNavigation
             Else
                 ra = (From x In bd.facturasrecibidas Where x.idFactura = _idFactura).First
-                e = EstadosAplicacion.Detalle
+                EstadoResultante = EstadosAplicacion.Detalle
                 Me.lgDatosProveedor.DataContext = ra.idProveedorNavigation
             End If
         End If
@@ -129,7 +129,7 @@ Public Class ucFacturaRecibida
         Me.gcDocumentos.ItemsSource = ra.documentosfacturasrecibidas
         Me.gcLogs.ItemsSource = (From x In bd.logs Where x.id = ra.idFactura AndAlso x.Aplicacion = "FACTURASRECIBIDAS").ToList
         Me.DataContext = ra
-        Return e
+        Return EstadoResultante
     End Function
     Public Overrides Function ObtieneBD() As ItsContexto
         ' Each instance of the screen gets its own context, and bd is used by every query here.
@@ -645,8 +645,8 @@ Public Class ucFacturaRecibida
                     Dim b() As Byte = System.IO.File.ReadAllBytes(ofd.FileName)
                     Dim idEnumTipo As Integer = (From x In bd.enumeraciones Where x.Codigo = "TIPFIC.EXPENT").First.idEnumeracion
                     If r.idFicheroNavigation Is Nothing Then
-                        Dim idf As New ficheros
-                        r.idFicheroNavigation = idf
+                        Dim NuevoFichero As New ficheros
+                        r.idFicheroNavigation = NuevoFichero
                     End If
                     r.idFicheroNavigation.NombreFichero = System.IO.Path.GetFileName(ofd.FileName)
                     r.idFicheroNavigation.Fichero = b

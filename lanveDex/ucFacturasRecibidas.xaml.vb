@@ -277,7 +277,7 @@ again:
 
                             ' Requires a DEFECTO mail account for the current company, otherwise
                             ' it throws before any export.
-                            Dim cc As cuentascorreo = (From x In bd.cuentascorreo Where x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa).First
+                            Dim CuentaCorreo As cuentascorreo = (From x In bd.cuentascorreo Where x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa).First
 
                             ' Same swap as the Excel export: the attachment must hold only the
                             ' selected invoices. The full list is restored in Finally.
@@ -289,7 +289,7 @@ again:
                             tv.ExportToXlsx(ms)
                             Dim xSalida() As Byte = ms.ToArray
 
-                            correos.GeneraRegistroCorreon(bd, dwec._Asunto, dwec._Cuerpo, cc, dwec._Destinatarios, dwec._CC, dwec._BCC, xSalida, dwec._Adjunto, Nothing, "FACTURASRECIBIDAS", Nothing)
+                            correos.GeneraRegistroCorreon(bd, dwec._Asunto, dwec._Cuerpo, CuentaCorreo, dwec._Destinatarios, dwec._CC, dwec._BCC, xSalida, dwec._Adjunto, Nothing, "FACTURASRECIBIDAS", Nothing)
 
                             ' Invoices are stamped only after the mail record is generated. While
                             ' "Solo pendientes" is checked, they drop out of the next search.

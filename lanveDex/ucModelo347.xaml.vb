@@ -123,8 +123,8 @@ Public Class ucModelo347
         Dim _cif As String = CType(gc.CurrentItem, Mod347).CIF
         ' The entity is found by document number, not by id. First throws if none matches and
         ' opens the first one if several share it.
-        Dim e As Integer = bd.entidades.First(Function(x) x.DocumentoIdentidad = _cif).idEntidad
-        FuncionesDinamicas.AbrirAP(New ucEntidad(e), OtrosParametros)
+        Dim idEntidad As Integer = bd.entidades.First(Function(x) x.DocumentoIdentidad = _cif).idEntidad
+        FuncionesDinamicas.AbrirAP(New ucEntidad(idEntidad), OtrosParametros)
 
     End Sub
 
@@ -141,7 +141,7 @@ Public Class ucModelo347
                         Dim EmailAsesoria As String = bd.enumeraciones.First(Function(x) x.Codigo = "CONF.EMAILASESORIA").ValorAlfabeticoLargo
                         Dim _dxw As New dxwEnvioCorreo(EmailAsesoria, "", "", $"{Utilidades.EmpresaActual.RazonSocial} - Adjunto le remitimos listado Modelo 347", $"Distinguidos Sres., {vbCrLf}Adjunto le remitimos listado Modelo 347", "Modelo347.xlsx")
                         If _dxw.ShowDialog Then
-                            Dim cc = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = Utilidades.EmpresaActual.idEmpresa)
+                            Dim CuentaCorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = Utilidades.EmpresaActual.idEmpresa)
                             gc.ItemsSource = Data
                             Dim Ms As New MemoryStream()
                             ' The spreadsheet is exported from the table view, so it holds the
@@ -149,7 +149,7 @@ Public Class ucModelo347
                             tv.ExportToXlsx(Ms)
                             Dim BytesExcel = Ms.ToArray()
 
-                            bdFactu.db.correos.GeneraRegistroCorreon(bd, _dxw._Asunto, _dxw._Cuerpo, cc, _dxw._Destinatarios, _dxw._CC, _dxw._BCC, BytesExcel, _dxw._Adjunto, Nothing, "MODELO347", Nothing)
+                            bdFactu.db.correos.GeneraRegistroCorreon(bd, _dxw._Asunto, _dxw._Cuerpo, CuentaCorreo, _dxw._Destinatarios, _dxw._CC, _dxw._BCC, BytesExcel, _dxw._Adjunto, Nothing, "MODELO347", Nothing)
                         End If
                     Catch ex As Exception
                         Throw New Exception(ex.Message, ex)
@@ -163,7 +163,7 @@ Public Class ucModelo347
                         Exit Sub
                     End If
                     Dim Destinatarios = ""
-                    Dim cc = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = Utilidades.EmpresaActual.idEmpresa)
+                    Dim CuentaCorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = Utilidades.EmpresaActual.idEmpresa)
                     Dim EmailsNoValidos As String = ""
                     Dim Correctos As Integer = 0
                     If DXMessageBox.Show($"Atención se van a enviar {clientes.Count().ToString} correos. ¿Desea Continuar?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
@@ -187,7 +187,7 @@ Public Class ucModelo347
                                 Dim Datos = IEnumerableAExcel(_d)
                                 ' The account's sender goes in the blind-copy field, so the
                                 ' company receives every mail sent.
-                                bdFactu.db.correos.GeneraRegistroCorreon(bd, Asunto, Cuerpo, cc, _entidad.Email, _entidad.Email2, cc.Remitente, Datos, $"Facturas-{cliente.Año.ToString()}.xlsx", _entidad.idEntidad, "ENTIDAD", _entidad.idEntidad)
+                                bdFactu.db.correos.GeneraRegistroCorreon(bd, Asunto, Cuerpo, CuentaCorreo, _entidad.Email, _entidad.Email2, CuentaCorreo.Remitente, Datos, $"Facturas-{cliente.Año.ToString()}.xlsx", _entidad.idEntidad, "ENTIDAD", _entidad.idEntidad)
                             End If
                         Next
                         If DXSplashScreen.IsActive Then

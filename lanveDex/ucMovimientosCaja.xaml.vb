@@ -290,7 +290,7 @@ Partial Public Class ucMovimientosCaja
                     If VentanaCorreo.ShowDialog Then
                         ' Uses the account coded DEFECTO of the current company. First throws if
                         ' that company has none.
-                        Dim cc As bdFactu.db.cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
+                        Dim CuentaCorreo As bdFactu.db.cuentascorreo = bd.cuentascorreo.First(Function(x) x.Codigo = "DEFECTO" AndAlso x.idEmpresa = bdFactu.db.Utilidades.EmpresaActual.idEmpresa)
                         ' ExportToXlsx writes what the view currently shows. Swapping the source
                         ' here makes the attachment hold only the selected movements, with the
                         ' grid's current columns.
@@ -298,7 +298,7 @@ Partial Public Class ucMovimientosCaja
                         Dim m = New IO.MemoryStream
                         tv.ExportToXlsx(m)
                         Dim Adjunto As Byte() = m.ToArray
-                        bdFactu.db.correos.GeneraRegistroCorreon(bd, VentanaCorreo._Asunto, VentanaCorreo._Cuerpo, cc, VentanaCorreo._Destinatarios, VentanaCorreo._CC, VentanaCorreo._BCC, Adjunto, VentanaCorreo._Adjunto, Nothing, "MOVIMIENTOSCAJA", Nothing)
+                        bdFactu.db.correos.GeneraRegistroCorreon(bd, VentanaCorreo._Asunto, VentanaCorreo._Cuerpo, CuentaCorreo, VentanaCorreo._Destinatarios, VentanaCorreo._CC, VentanaCorreo._BCC, Adjunto, VentanaCorreo._Adjunto, Nothing, "MOVIMIENTOSCAJA", Nothing)
 
                     End If
                 Catch ex As System.Exception

@@ -166,9 +166,9 @@ Public Class ucProducto
 
     Public Overrides Sub EstableceTitulo()
         If idLog.HasValue Then
-            Dim customerinfo As db.productos = CType(DataContext, db.productos)
+            Dim Producto As db.productos = CType(DataContext, db.productos)
             ' A change-log view is titled by id and sets no Tag.
-            docpanel.Caption = "R.C. Producto " & customerinfo.idProducto
+            docpanel.Caption = "R.C. Producto " & Producto.idProducto
         ElseIf Estado = EstadosAplicacion.SoloLectura Then
             docpanel.Caption = "Producto " & ra.Descripcion
             docpanel.Tag = "producto." & ra.idProducto.ToString

@@ -106,18 +106,18 @@ Public Class ucUsuario
 
     Public Overrides Function EstableceDCPrincipal(Optional ByVal Background As Boolean = False, Optional ByVal FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As renveVik.EstadosAplicacion
 
-        Dim usuarios As db.usuarios
-        Dim Estado = EstadosAplicacion.NUEVO
+        Dim Usuario As db.usuarios
+        Dim EstadoInicial = EstadosAplicacion.NUEVO
         If FuerzaNuevo OrElse Not _idUsuario.HasValue Then
-            usuarios = New db.usuarios
+            Usuario = New db.usuarios
         Else
-            usuarios = bd.usuarios.Select(Function(p) p).First(Function(p) p.idUsuario = _idUsuario.Value)
+            Usuario = bd.usuarios.Select(Function(p) p).First(Function(p) p.idUsuario = _idUsuario.Value)
 
-            Estado = EstadosAplicacion.EDICION
+            EstadoInicial = EstadosAplicacion.EDICION
         End If
 
-        DataContext = usuarios
-        Return Estado
+        DataContext = Usuario
+        Return EstadoInicial
 
     End Function
 

@@ -92,12 +92,12 @@ Public Class ucCorreos
         Dim X As correos = gcCorreos.CurrentItem
         Select Case Celda.Column.FieldName.ToLower
             Case "ficheroadjunto"
-                Dim Movimiento As correos = gcCorreos.CurrentItem
-                Dim Fichero() As Byte = Movimiento.idFicheroAdjuntoNavigation.Fichero
+                Dim Correo As correos = gcCorreos.CurrentItem
+                Dim Fichero() As Byte = Correo.idFicheroAdjuntoNavigation.Fichero
                 Dim fDestino As String
                 ' Keeping the original extension lets EjecutaFichero open the temporary copy with
                 ' the matching application.
-                fDestino = ObtieneFicheroAleatorio(IO.Path.GetExtension(Movimiento.idFicheroAdjuntoNavigation.NombreFichero))
+                fDestino = ObtieneFicheroAleatorio(IO.Path.GetExtension(Correo.idFicheroAdjuntoNavigation.NombreFichero))
                 IO.File.WriteAllBytes(fDestino, Fichero)
                 EjecutaFichero(fDestino)
 
