@@ -32,7 +32,7 @@ Public Class Informes
             Try
                 ' First throws when the template has no "Fecha" parameter. The exception is
                 ' swallowed so such templates still render.
-                Dim pa = (From FechaEmision As DevExpress.XtraReports.Parameters.Parameter In xrReport.Parameters Where FechaEmision.Name = "Fecha").First
+                Dim pa = (From Parametro As DevExpress.XtraReports.Parameters.Parameter In xrReport.Parameters Where Parametro.Name = "Fecha").First
                 pa.Value = Fecha
                 pa.Visible = False
             Catch ex As Exception
@@ -66,7 +66,7 @@ Public Class Informes
                 xrReport = DevExpress.XtraReports.UI.XtraReport.FromStream(Writer.BaseStream, True)
             End Using
             Try
-                Dim pa = (From FechaEmision As DevExpress.XtraReports.Parameters.Parameter In xrReport.Parameters Where FechaEmision.Name = "Fecha").First
+                Dim pa = (From Parametro As DevExpress.XtraReports.Parameters.Parameter In xrReport.Parameters Where Parametro.Name = "Fecha").First
                 ' Uses the database server's current date rather than the local clock.
                 pa.Value = bd.AhoraMySql()
                 pa.Visible = False

@@ -69,10 +69,10 @@ Public Class dxwAgregarNuevoMunicipio
         Dim s As String = CType(teCodigoPostal.EditValue, String)
 
         If s IsNot Nothing AndAlso s.Length = 5 Then
-            Dim provincia As String = s.Substring(0, 2)
-            Dim Provincia2 As db.provincias = bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = provincia)
-            If Provincia2 IsNot Nothing Then
-                cbProvincia.EditValue = Provincia2.Nombre
+            Dim CodigoProvincia As String = s.Substring(0, 2)
+            Dim Provincia As db.provincias = bd.provincias.FirstOrDefault(Function(x) x.CodigoProvincia = CodigoProvincia)
+            If Provincia IsNot Nothing Then
+                cbProvincia.EditValue = Provincia.Nombre
             Else
                 cbProvincia.EditValue = ""
             End If

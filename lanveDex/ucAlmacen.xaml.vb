@@ -227,8 +227,8 @@ Public Class ucAlmacen
         ' added through the dialog.
         If ErroresValidacion.Errores.Any(Function(x) x.id = "validando-CodigoPostal") Then
             Dim codigo As String = beCodigoPostal.EditText.ToString
-            Dim ncps = bd.codigospostales.Any(Function(x) x.CodigoPostal = codigo)
-            If ncps Then
+            Dim ExisteCodigo = bd.codigospostales.Any(Function(x) x.CodigoPostal = codigo)
+            If ExisteCodigo Then
                 ErroresValidacion.EliminaError("validando-CodigoPostal")
             End If
 

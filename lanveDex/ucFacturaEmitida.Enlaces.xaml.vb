@@ -148,16 +148,16 @@ Partial Public Class ucFacturaEmitida
                 Call tvDetalle.AddNewRow(False)
             End If
 
-            Dim ld As db.detallesfacturas = gcDetalle.CurrentItem
+            Dim Detalle As db.detallesfacturas = gcDetalle.CurrentItem
             ' The dialog was given lProductos, so its idProducto is looked up in that same list.
-            Dim lp = lProductos.First(Function(X) X.idProducto = dp.idProducto)
+            Dim Producto = lProductos.First(Function(X) X.idProducto = dp.idProducto)
 
-            ld.idProducto = lp.idProducto
+            Detalle.idProducto = Producto.idProducto
 
             ' The active editor gets the new value too, so PostEditor does not write the old
             ' editor value back over idProducto.
             If tvDetalle.ActiveEditor IsNot Nothing Then
-                tvDetalle.ActiveEditor.EditValue = lp.idProducto
+                tvDetalle.ActiveEditor.EditValue = Producto.idProducto
             End If
 
             Call tvDetalle.PostEditor()
