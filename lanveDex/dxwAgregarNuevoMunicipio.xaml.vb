@@ -7,7 +7,7 @@ Public Class dxwAgregarNuevoMunicipio
     Friend _CodigoMunicipio As String
     Dim bd As tscFactu
 
-    Private Sub dxwAgregarNuevoCodigoPostal_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwAgregarNuevoMunicipio_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         teCodigoPostal.Focus()
     End Sub
 

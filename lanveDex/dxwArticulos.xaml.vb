@@ -37,7 +37,7 @@ Public Class dxwArticulos
         Me.Close()
     End Sub
 
-    Private Sub dxwproductos_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwArticulos_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             ' Any failure here is shown, and the splash screen still closes in Finally.
             gcArticulos.ItemsSource = _LArticulos.Where(Function(x) x.idProducto = _idProducto).OrderBy(Function(x) x.CodigoArticulo).ToList

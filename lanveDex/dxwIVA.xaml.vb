@@ -24,7 +24,7 @@ Public Class dxwIVA
         Close()
     End Sub
 
-    Private Sub dxwproductos_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwIVA_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             '    'cargo datos
             gciva.ItemsSource = _bd.enumeraciones.Where(Function(x) x.idGrupoEnumeracionNavigation.Grupo = "PIVA").OrderByDescending(Function(X) X.ValorNumerico1).ToList()

@@ -235,7 +235,7 @@ Public Class ucAlmacen
         End If
     End Sub
 
-    Private Sub ucAlmacen_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As System.Collections.Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucAlmacen_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As System.Collections.Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
         ' This is set on every save, so an edited warehouse is also moved to the current company.
         ra.idEmpresa = Utilidades.EmpresaActual.idEmpresa
     End Sub

@@ -134,14 +134,14 @@ Public Class ucConciliacionBancariaant
             Dim rwh = gc.GetRowHandleByVisibleIndex(t)
             If gc.IsGroupRowHandle(rwh) = False Then
 
-                EstableceConciliacion(rwh, ahora)
+                EstableceSupervision(rwh, ahora)
             Else
 
                 ' Only direct children are walked; group handles among them are skipped by
-                ' EstableceConciliacion.
+                ' EstableceSupervision.
                 For tg = 0 To gc.GetChildRowCount(rwh) - 1
                     Dim rw = gc.GetChildRowHandle(rwh, tg)
-                    EstableceConciliacion(rw, ahora)
+                    EstableceSupervision(rw, ahora)
                 Next
 
             End If
@@ -149,7 +149,7 @@ Public Class ucConciliacionBancariaant
         Next
 
     End Sub
-    Private Sub EstableceConciliacion(rw As Integer, ahora As Date)
+    Private Sub EstableceSupervision(rw As Integer, ahora As Date)
 
         If gc.IsGroupRowHandle(rw) = False Then
 

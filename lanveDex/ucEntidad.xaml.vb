@@ -731,7 +731,7 @@ Partial Public Class ucEntidad
         End If
     End Sub
 
-    Private Sub ucEntidad_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucEntidad_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
         Dim htmensajeserror As New Hashtable
         ' The entity must be a client, a supplier or both.
         If Not ra.EsCliente AndAlso Not ra.EsProveedor Then

@@ -111,7 +111,7 @@ Public Class ucFiesta
 
     End Sub
 
-    Private Sub ucFiesta_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucFiesta_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
         Dim Fiesta As db.fiestas
         Dim Errores As New Hashtable
         Dim bdComprobacion As tscFactu

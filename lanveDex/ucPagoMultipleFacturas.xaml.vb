@@ -179,7 +179,7 @@ Public Class ucPagoMultipleFacturas
     End Sub
 
 
-    Private Sub tvMovimientos_CellValueChanging(sender As Object, e As CellValueChangedEventArgs) Handles tv.CellValueChanging
+    Private Sub tv_CellValueChanging(sender As Object, e As CellValueChangedEventArgs) Handles tv.CellValueChanging
         ' CellValueChanging fires before the tick reaches Marca_TMP. Committing first lets the
         ' total see the new state.
         tv.CommitEditing()

@@ -70,7 +70,7 @@ Public Class ucProducto
         Return Resultado
     End Function
 
-    Private Sub ucAlbaranEntrega_TeclaFuncionPulsada(sender As Object, e As KeyEventArgs) Handles Me.TeclaFuncionPulsada
+    Private Sub ucProducto_TeclaFuncionPulsada(sender As Object, e As KeyEventArgs) Handles Me.TeclaFuncionPulsada
         Select Case e.Key
             Case Key.F12
             Case Key.F11
@@ -208,7 +208,7 @@ Public Class ucProducto
     Private Sub ucProducto_EjecutarAccion(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, idAccion As Integer) Handles Me.EjecutarAccion
 
     End Sub
-    Private Sub ucProducto_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucProducto_AntesGuardar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
         ' The current company is stamped on every save and overwrites any value already set.
         ra.idEmpresa = db.Utilidades.EmpresaActual.idEmpresa
     End Sub

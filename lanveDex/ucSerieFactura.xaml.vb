@@ -82,7 +82,7 @@ Public Class ucSerieFactura
         InitializeComponent()
         _idSerie = idSerie
     End Sub
-    Private Sub ucSerie_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles MyBase.AntesGuardar
+    Private Sub ucSerie_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles MyBase.AntesGuardar
         Dim mensajes As New Hashtable
         If Estado = EstadosAplicacion.Editando Then
             ' Excluding the series' own id lets an unchanged code be saved again. Only series of

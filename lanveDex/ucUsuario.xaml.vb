@@ -64,7 +64,7 @@ Public Class ucUsuario
         Tipo_ucControlBusqueda = GetType(ucUsuarios)
     End Sub
 
-    Private Sub ucUsuario_AntesGuardar(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, EliminacionManual As Integer) Handles Me.AntesGuardar
+    Private Sub ucUsuario_AntesGuardar(ByVal sender As Object, ByVal e As DevExpress.Xpf.Bars.ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
 
         Dim c = CType(DataContext, db.usuarios)
 

@@ -151,7 +151,7 @@ Public Class ucCorreos
         ObtieneCorreosAsync(bd, False)
     End Sub
 
-    Private Sub ucalbaranes_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub ucCorreos_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         teBusqueda.SelectAll()
     End Sub
 

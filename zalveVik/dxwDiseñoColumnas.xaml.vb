@@ -12,7 +12,7 @@ Public Class dxwDiseñoColumnas
     Private _ld As List(Of DiseñoGuardado)
     Private _DelegadoEliminarDiseño As EliminarDiseño
 
-    Private Sub dxwAgregar_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub dxwDiseñoColumnas_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try
             teDescripcion.EditValue = _Descripcion
             cbTodosUsuarios.IsChecked = _TodosLosUsuarios
@@ -59,14 +59,14 @@ Public Class dxwDiseñoColumnas
 
         Dim RowContextMenu As ContextMenu = New ContextMenu()
 
-        Dim EliminarListadoSeleccionados As New MenuItem()
-        EliminarListadoSeleccionados.Tag = "MI_ELIMINAR_DISEÑO"
-        EliminarListadoSeleccionados.Header = "Eliminar Diseño"
+        Dim MI_EliminarDiseño As New MenuItem()
+        MI_EliminarDiseño.Tag = "MI_ELIMINAR_DISEÑO"
+        MI_EliminarDiseño.Header = "Eliminar Diseño"
 
 
-        AddHandler EliminarListadoSeleccionados.Click, AddressOf _EliminarDiseño
+        AddHandler MI_EliminarDiseño.Click, AddressOf _EliminarDiseño
 
-        RowContextMenu.Items.Add(EliminarListadoSeleccionados)
+        RowContextMenu.Items.Add(MI_EliminarDiseño)
 
         gc.ContextMenu = RowContextMenu
 
@@ -74,7 +74,7 @@ Public Class dxwDiseñoColumnas
 
 
     Private Sub btAceptar_Click(sender As Object, e As RoutedEventArgs)
-        Dim sobreescribir As Boolean
+        Dim NoSobreescribir As Boolean
 
         Try
             If _Abrir Then
@@ -96,8 +96,8 @@ Public Class dxwDiseñoColumnas
                 ' The same name in the same scope asks before replacing it. Answering Yes reuses
                 ' that layout's id.
                 If ListaDiseños.Any(Function(x) x.Descripcion = _Descripcion And x.TodosLosUsuarios = cbTodosUsuarios.IsChecked.Value) Then
-                    sobreescribir = (DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea sobreescribir el diseño de " & _Descripcion & "?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No)
-                    If Not sobreescribir Then
+                    NoSobreescribir = (DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea sobreescribir el diseño de " & _Descripcion & "?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No)
+                    If Not NoSobreescribir Then
                         _IdDiseño = ListaDiseños.First(Function(x) x.Descripcion = _Descripcion And x.TodosLosUsuarios = cbTodosUsuarios.IsChecked.Value).idDiseño
                     End If
                 Else
@@ -105,15 +105,15 @@ Public Class dxwDiseñoColumnas
                     ' it to the chosen scope.
                     If cbTodosUsuarios.IsChecked.Value Then
                         If ListaDiseños.Any(Function(x) x.Descripcion = _Descripcion) Then
-                            sobreescribir = (DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea sobreescribir el diseño de " & _Descripcion & " y establecerlo como público para todos los usuarios?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No)
-                            If Not sobreescribir Then
+                            NoSobreescribir = (DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea sobreescribir el diseño de " & _Descripcion & " y establecerlo como público para todos los usuarios?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No)
+                            If Not NoSobreescribir Then
                                 _IdDiseño = ListaDiseños.First(Function(x) x.Descripcion = _Descripcion).idDiseño
                             End If
                         End If
                     Else
                         If ListaDiseños.Any(Function(x) x.Descripcion = _Descripcion) Then
-                            sobreescribir = (DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea sobreescribir el diseño de " & _Descripcion & " y establecerlo como privado para este usuario?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No)
-                            If Not sobreescribir Then
+                            NoSobreescribir = (DevExpress.Xpf.Core.DXMessageBox.Show("¿Desea sobreescribir el diseño de " & _Descripcion & " y establecerlo como privado para este usuario?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.No)
+                            If Not NoSobreescribir Then
                                 _IdDiseño = ListaDiseños.First(Function(x) x.Descripcion = _Descripcion).idDiseño
                             End If
                         End If
@@ -124,9 +124,9 @@ Public Class dxwDiseñoColumnas
                 _TodosLosUsuarios = cbTodosUsuarios.IsChecked.Value
             End If
 
-            ' sobreescribir is True only when the user answered No. The dialog then stays open so
+            ' NoSobreescribir is True only when the user answered No. The dialog then stays open so
             ' another name can be chosen.
-            If Not sobreescribir Then
+            If Not NoSobreescribir Then
                 DialogResult = True
                 Close()
             End If

@@ -20,10 +20,10 @@ Partial Public MustInherit Class quataLio
     Public Delegate Sub AntesEliminarEventHandler(ByVal sender As Object, ByVal e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, ByRef OmitirPreguntaContinuar As Boolean)
 
     ''' <summary>
-    ''' Cancelar and MensajesError are ByRef outputs read back by the caller. EliminacionManual is
+    ''' Cancelar and MensajesError are ByRef outputs read back by the caller. OpcionGuardado is
     ''' passed by value, so a handler's change to it never reaches the caller.
     ''' </summary>
-    Public Delegate Sub AntesGuardarEventHandler(ByVal sender As Object, ByVal e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, ByVal EliminacionManual As Integer)
+    Public Delegate Sub AntesGuardarEventHandler(ByVal sender As Object, ByVal e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, ByVal OpcionGuardado As Integer)
 
     Public Delegate Sub Ayuda(ByVal Codigo As String)
 

@@ -2,7 +2,7 @@ Imports System.Windows
 
 Public Class tsInputBox
     Public Property Valor
-    Private Sub dxwAgregar_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+    Private Sub tsInputBox_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
     End Sub
 
