@@ -568,8 +568,8 @@ namespace bdFactu.db
                 // again. First throws InvalidOperationException when the table has no rows. With
                 // several rows, no ordering fixes which one is taken.
                 if (string.IsNullOrEmpty(_CIFEmpresa)) {
-                    var x = tscFactu.NuevoContexto();
-                    _CIFEmpresa = x.empresas.First().CIF;
+                    var bd = tscFactu.NuevoContexto();
+                    _CIFEmpresa = bd.empresas.First().CIF;
                 }
                 return _CIFEmpresa;
             }

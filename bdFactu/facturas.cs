@@ -838,14 +838,14 @@ public class facturas : INotifyPropertyChanged
     {
         get
         {
-            DateTime ff = FechaFactura.ToDateTime();
+            DateTime fechaFactura = FechaFactura.ToDateTime();
 
             // Picks the configuration row in effect on the invoice date: the one with the latest
             // Fecha1 that is not after that date. Rows without Fecha1 are ignored. QRVisible
             // repeats this exact query, so change both together or the QR visibility and its link
             // can disagree.
             enumeraciones? e = enumeraciones.LConfsi
-                .Where(x => x.Fecha1 != null && x.Fecha1.Value <= ff)
+                .Where(x => x.Fecha1 != null && x.Fecha1.Value <= fechaFactura)
                 .OrderByDescending(x => x.Fecha1!.Value)
                 .FirstOrDefault();
 
@@ -880,10 +880,10 @@ public class facturas : INotifyPropertyChanged
     {
         get
         {
-            DateTime ff = FechaFactura.ToDateTime();
+            DateTime fechaFactura = FechaFactura.ToDateTime();
 
             enumeraciones? e = enumeraciones.LConfsi
-                .Where(x => x.Fecha1 != null && x.Fecha1.Value <= ff)
+                .Where(x => x.Fecha1 != null && x.Fecha1.Value <= fechaFactura)
                 .OrderByDescending(x => x.Fecha1!.Value)
                 .FirstOrDefault();
 

@@ -146,7 +146,7 @@ Namespace SEPA1914xml
                       }
 
                     ' Comenzamos a recorrer los recibos del acreedor
-                    Dim DirectDebitTransactionInformation91 As New List(Of SEPA_1914XML.DirectDebitTransactionInformation9)
+                    Dim Transacciones As New List(Of SEPA_1914XML.DirectDebitTransactionInformation9)
                     ' A local declared inside a loop without an initializer is not reset on each
                     ' pass. The counter keeps running across all creditors, so instruction numbers
                     ' do not restart per creditor.
@@ -248,9 +248,9 @@ Namespace SEPA1914xml
                         .Ustrd = tmpRmt
                        }
 
-                        DirectDebitTransactionInformation91.Add(DrctDbtTxInf1)
+                        Transacciones.Add(DrctDbtTxInf1)
                     Next
-                    PmtInf.DrctDbtTxInf = DirectDebitTransactionInformation91.ToArray
+                    PmtInf.DrctDbtTxInf = Transacciones.ToArray
 
                     PmtInfs.Add(PmtInf)
                 Next
