@@ -24,7 +24,7 @@ done
 export LANVEDEX_CONEXION="Server=127.0.0.1;Port=3306;Database=$DB;User=lanvedex;Password=lanvedex;"
 
 dotnet build lanveDex.slnx
-dotnet test lanveDex.slnx
+dotnet test lanveDex.slnx --no-build
 
 # telsaNo draws with System.Drawing (GDI+): net48, run under Mono with libgdiplus.
 dotnet build tests/telsaNo.Tests/telsaNo.Tests.csproj
