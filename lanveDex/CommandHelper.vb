@@ -40,7 +40,8 @@ Public Class Comando
                         ' Clearing t after a successful call stops the lookup below from running
                         ' the method a second time.
                         t = Nothing
-                    Catch ex As Exception
+                    Catch ex As TargetParameterCountException
+                        ' Methods that take parameters are called by the lookup below.
                     End Try
                 Else
                     t = renveVik.Utilidades.FindType(cls)
