@@ -191,7 +191,7 @@ Public Class dxwInicio
                     End If
                 Catch ex As Exception
                     If DXSplashScreen.IsActive Then DXSplashScreen.Close()
-                    dfi.Close()
+                    If dfi IsNot Nothing Then dfi.Close()
                     DXMessageBox.Show(ex.Message, "Atención", MessageBoxButton.OK)
                 Finally
                     If DXSplashScreen.IsActive Then DXSplashScreen.Close()
@@ -274,13 +274,13 @@ Public Class dxwInicio
 
             Me.Dispatcher.InvokeAsync(Sub() EstableceAlerta(), System.Windows.Threading.DispatcherPriority.Background)
 
-            Return New Task(Of Boolean)(Function() As Boolean
+            Return Task.Run(Function() As Boolean
                                             '' Aquí realizamos las tareas                              
                                             Return True
                                         End Function)
         Catch ex As Exception
 
-            Return New Task(Of Boolean)(Function() As Boolean
+            Return Task.Run(Function() As Boolean
                                             '' Aquí realizamos las tareas                              
                                             Return False
                                         End Function)
@@ -357,7 +357,7 @@ Public Class dxwInicio
 
         If Not tbAVF.Text.Contains("Fras. Con Errores") Then
 
-            DXMessageBox.Show(tbAVF.Text + vbCrLf + conf.ValorAlfabeticoLargo + vbCrLf,
+            DXMessageBox.Show(tbAVF.Text + vbCrLf + conf?.ValorAlfabeticoLargo + vbCrLf,
                               "Alerta servicio Verifactu", MessageBoxButton.OK, MessageBoxImage.Warning)
         Else
             ' Ofrecemos ir a errores
