@@ -321,7 +321,7 @@ Public Class ucConciliacionBancaria
 
                     'Tenemos ya los apuntes y movimientos agrupados por importe. Vamos a proceder a su emparejamiento perfecto.
                     For Each clave In apuntesdiaporimporte3
-                        Dim pareja = movimientosdiaporimporte3.FirstOrDefault(Function(x) x.Count = clave.Count AndAlso x.Sum(Function(y) y.Importe) = clave.Sum(Function(z) z.Importe))
+                        Dim pareja = movimientosdiaporimporte3.FirstOrDefault(Function(x) x.Count = 1 AndAlso clave.Count > 1 AndAlso x.Sum(Function(y) y.Importe) = clave.Sum(Function(z) z.Importe))
                         If pareja IsNot Nothing Then
                             cont += clave.Count
                             For Each z In pareja
@@ -438,15 +438,19 @@ Public Class ucConciliacionBancaria
                 Dim mov As bdFactu.db.movimientoscaja = Me.gcApuntes.CurrentItem
                 ' The row must be linked to a reconciliation, otherwise the navigation is Nothing.
                 ' That reconciliation opens in a new panel.
-                Dim idConciliacion As Integer = mov.idConciliacionNavigation.idConciliacion
-                FuncionesDinamicas.AbrirAP(New ucConciliacionBancaria(idConciliacion), Me.OtrosParametros)
+                If mov IsNot Nothing AndAlso mov.idConciliacionNavigation IsNot Nothing Then
+                    Dim idConciliacion As Integer = mov.idConciliacionNavigation.idConciliacion
+                    FuncionesDinamicas.AbrirAP(New ucConciliacionBancaria(idConciliacion), Me.OtrosParametros)
+                End If
             Case Else
                 'Hemos pulsado el botón de editar en los extractos de movimientos
                 Dim mov As bdFactu.db.movimientosbancarios = Me.gcMovimientos.CurrentItem
                 ' Same requirement as the cash grid: the bank line must already belong to a
                 ' reconciliation.
-                Dim idConciliacion As Integer = mov.idConciliacionNavigation.idConciliacion
-                FuncionesDinamicas.AbrirAP(New ucConciliacionBancaria(idConciliacion), Me.OtrosParametros)
+                If mov IsNot Nothing AndAlso mov.idConciliacionNavigation IsNot Nothing Then
+                    Dim idConciliacion As Integer = mov.idConciliacionNavigation.idConciliacion
+                    FuncionesDinamicas.AbrirAP(New ucConciliacionBancaria(idConciliacion), Me.OtrosParametros)
+                End If
         End Select
     End Sub
     Private Sub ucConciliacionBancaria_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles Me.AntesGuardar
