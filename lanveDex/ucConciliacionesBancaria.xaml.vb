@@ -69,8 +69,8 @@ Public Class ucConciliacionesBancarias
     Public Function ObtieneConciliaciones(ByRef DataContext As Object, BackGround As Boolean, TextoBusqueda As String, FechaInicio As DateOnly?, FechaFin As DateOnly?) As List(Of db.conciliacionesbancarias)
         Dim lr As IQueryable(Of db.conciliacionesbancarias)
 
-        ' A failure while building the query is retried. After the fourth failure the method
-        ' returns Nothing instead of a list.
+        ' A failure while building the query is retried. After the fourth failure the exception
+        ' is passed on to the caller.
         Dim Reintentos As Integer = 0
         Do While True
             Try
@@ -107,8 +107,7 @@ Public Class ucConciliacionesBancarias
             Catch ex As Exception
                 Reintentos += 1
                 If Reintentos > 3 Then
-                    lr = Nothing
-                    Exit Do
+                    Throw
                 End If
             End Try
 
