@@ -429,7 +429,7 @@ Partial Public Class ucEntidad
                 Sistema.EjecutaFichero(Fichero)
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -695,28 +695,29 @@ Partial Public Class ucEntidad
         ' The grid export leaves the stream positioned at its end, so it is rewound before
         ' loading.
         ms.Position = 0
-        Dim wb As New Workbook
-        wb.LoadDocument(ms, Formato)
-        ' CSV cannot hold pictures or formatting, so it is saved back unchanged.
-        If Formato <> DevExpress.Spreadsheet.DocumentFormat.Csv Then
-            ' Six rows are inserted: rows 1-4 hold the merged logo area A1:C4, row 5 holds the
-            ' IBAN, and row 6 stays empty above the exported grid.
-            wb.Worksheets(0).Rows.Insert(0, 6)
+        Using wb As New Workbook
+            wb.LoadDocument(ms, Formato)
+            ' CSV cannot hold pictures or formatting, so it is saved back unchanged.
+            If Formato <> DevExpress.Spreadsheet.DocumentFormat.Csv Then
+                ' Six rows are inserted: rows 1-4 hold the merged logo area A1:C4, row 5 holds the
+                ' IBAN, and row 6 stays empty above the exported grid.
+                wb.Worksheets(0).Rows.Insert(0, 6)
 
-            wb.Worksheets(0).MergeCells(wb.Worksheets(0).Range("A1:C4"))
-            ' The logo comes from the "LOGO" configuration file. First throws if it is missing.
-            Dim Logo As New MemoryStream(bd.ficherosconfiguracion.First(Function(x) x.Codigo = "LOGO").Configuracion)
-            Dim LogoImageSource As DevExpress.Spreadsheet.SpreadsheetImageSource = SpreadsheetImageSource.FromStream(Logo)
-            wb.Worksheets(0).Pictures.AddPicture(LogoImageSource, wb.Worksheets(0).Range("A1:C4"), True)
-            wb.Worksheets(0).Cells("A5").Value = "IBAN: "
-            wb.Worksheets(0).Cells("A5").FillColor = System.Drawing.Color.LightGray
-            wb.Worksheets(0).Cells("A5").Font.Bold = True
-            ' The IBAN shown is that of the first cash account with no end date and a non-empty
-            ' IBAN.
-            wb.Worksheets(0).Cells("B5").Value = bd.cajas.FirstOrDefault(Function(x) x.FechaBaja.HasValue = False AndAlso x.IBAN IsNot Nothing AndAlso x.IBAN <> "").IBAN
-            wb.Worksheets(0).Cells("B5").Font.Color = System.Drawing.Color.Orange
-        End If
-        InsertaLogoEnXLSX = wb.SaveDocument(Formato)
+                wb.Worksheets(0).MergeCells(wb.Worksheets(0).Range("A1:C4"))
+                ' The logo comes from the "LOGO" configuration file. First throws if it is missing.
+                Dim Logo As New MemoryStream(bd.ficherosconfiguracion.First(Function(x) x.Codigo = "LOGO").Configuracion)
+                Dim LogoImageSource As DevExpress.Spreadsheet.SpreadsheetImageSource = SpreadsheetImageSource.FromStream(Logo)
+                wb.Worksheets(0).Pictures.AddPicture(LogoImageSource, wb.Worksheets(0).Range("A1:C4"), True)
+                wb.Worksheets(0).Cells("A5").Value = "IBAN: "
+                wb.Worksheets(0).Cells("A5").FillColor = System.Drawing.Color.LightGray
+                wb.Worksheets(0).Cells("A5").Font.Bold = True
+                ' The IBAN shown is that of the first cash account with no end date and a non-empty
+                ' IBAN.
+                wb.Worksheets(0).Cells("B5").Value = If(bd.cajas.FirstOrDefault(Function(x) x.FechaBaja.HasValue = False AndAlso x.IBAN IsNot Nothing AndAlso x.IBAN <> "")?.IBAN, "")
+                wb.Worksheets(0).Cells("B5").Font.Color = System.Drawing.Color.Orange
+            End If
+            InsertaLogoEnXLSX = wb.SaveDocument(Formato)
+        End Using
     End Function
 
     Private Sub ucEntidad_CampoActualizado(ByVal sender As Object, ByVal e As System.Windows.Data.DataTransferEventArgs) Handles Me.CampoActualizado
