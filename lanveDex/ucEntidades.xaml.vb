@@ -113,16 +113,15 @@ Public Class ucEntidades
             Dim Intentos As Integer = 0
             Do
                 Try
-                    ' Up to four attempts are made; after the fourth failure the result is
-                    ' Nothing, not an empty list. Only entities with a non-empty
+                    ' Up to four attempts are made; after the fourth failure the exception is
+                    ' passed on to the caller. Only entities with a non-empty
                     ' DocumentoIdentidad are listed.
                     Resultado = bd.entidades.Where(Function(x) x.DocumentoIdentidad IsNot Nothing AndAlso x.DocumentoIdentidad <> "").OrderBy(Function(x) x.RazonSocial).Include(Function(x) x.CodigoMunicipioNavigation.CodigoProvinciaNavigation).ToList
                     Exit Do
                 Catch ex As Exception
                     Intentos += 1
                     If Intentos > 3 Then
-                        Resultado = Nothing
-                        Exit Do
+                        Throw
                     End If
                 End Try
             Loop
