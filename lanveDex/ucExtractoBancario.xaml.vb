@@ -81,8 +81,8 @@ Public Class ucExtractoBancario
             docpanel.Caption = "Extracto Bancario " & Extracto.idExtracto.ToString
             docpanel.Tag = "Extracto Bancario." & Extracto.idExtracto.ToString
         Else
-            docpanel.Caption = "Movimiento Bancario Nuevo"
-            docpanel.Tag = "Movimiento Bancario.Nuevo"
+            docpanel.Caption = "Extracto Bancario Nuevo"
+            docpanel.Tag = "Extracto Bancario.Nuevo"
         End If
     End Sub
     Public Overrides Function ObtienePermisos() As Permisos
