@@ -31,8 +31,8 @@ Partial Public Class ucFacturaEmitida
 
                 Case "idcliente_nulable"
                     ' The navigation is reloaded so the screen shows the newly chosen client;
-                    ' First throws if the id has no matching entity.
-                    ra.idClienteNavigation = bd.entidades.First(Function(x) x.idEntidad = Me.ra.idCliente)
+                    ' it is left empty if the id has no matching entity.
+                    ra.idClienteNavigation = bd.entidades.FirstOrDefault(Function(x) x.idEntidad = Me.ra.idCliente)
 
                     'llo añado porque podria darse el caso de que una serie no tenga asignado el numero de factura
                     'el objetivo es obtener el valos del numero asignado automaticamente y mostrarlo en la factura
@@ -187,7 +187,7 @@ Partial Public Class ucFacturaEmitida
                 Sistema.EjecutaFichero(sFicheroTemporal)
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
 
 
