@@ -352,7 +352,7 @@ Public Class ucFacturaRecibida
                     dea.PorcentajeIVA = (From x In ivas Where x.idEnumeracion = idTipo).First.ValorNumerico1
             End Select
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
@@ -565,7 +565,8 @@ Public Class ucFacturaRecibida
                 Case "cuotaiva1", "cuotaiva2", "cuotaiva3", "irpf"
                     CalculaTotalesFinales(ra)
                 Case "idproveedor_nulable"
-                    ra.idProveedorNavigation = (From x In bd.entidades Where x.idEntidad = ra.idProveedor).First
+                    ' Left empty when the supplier is cleared and no entity matches.
+                    ra.idProveedorNavigation = (From x In bd.entidades Where x.idEntidad = ra.idProveedor).FirstOrDefault
                 Case Else
 
             End Select
@@ -623,7 +624,7 @@ Public Class ucFacturaRecibida
                 Sistema.EjecutaFichero(f)
             End If
         Catch ex As Exception
-
+            DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 
