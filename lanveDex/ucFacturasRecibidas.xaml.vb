@@ -127,7 +127,7 @@ Public Class ucFacturasRecibidas
         Dim lis As List(Of facturasrecibidas) = New List(Of facturasrecibidas)
         Dim intentos As Integer = 0
 ' A failed query is retried up to three more times, for four attempts in all. After that the error
-' is swallowed and an empty list is returned.
+' is rethrown to the caller.
 again:
         Try
 
@@ -163,7 +163,7 @@ again:
         Catch e As Exception
             intentos += 1
             If intentos > 3 Then
-                q = Nothing
+                Throw
             Else
                 GoTo again
             End If
