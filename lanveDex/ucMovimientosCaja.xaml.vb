@@ -123,11 +123,13 @@ Partial Public Class ucMovimientosCaja
                 Dim idEntidad As Integer
                 If r.idFactura IsNot Nothing Then
                     idEntidad = r.idFacturaNavigation.idCliente
-                Else
-                    ' When there is no issued invoice, the movement is taken as linked to a
-                    ' received invoice. Both navigations come from the Include calls of the
+                ElseIf r.idFacturaRecibidaNavigation IsNot Nothing Then
+                    ' When there is no issued invoice, the received invoice is used if the
+                    ' movement has one. Both navigations come from the Include calls of the
                     ' search.
                     idEntidad = r.idFacturaRecibidaNavigation.idProveedor
+                Else
+                    Exit Sub
                 End If
                 FuncionesDinamicas.AbrirAP(New ucEntidad(idEntidad), OtrosParametros)
 
@@ -189,9 +191,9 @@ Partial Public Class ucMovimientosCaja
                     q = bd.movimientoscaja.Include(Function(x) x.idFacturaNavigation.idClienteNavigation).Include(Function(x) x.idFacturaRecibidaNavigation.idProveedorNavigation).Include(Function(x) x.idCajaNavigation).Include(Function(x) x.idUsuarioNavigation).OrderByDescending(Function(x) x.Fecha)
                 End If
 
-                Dim fechaInicio As Date? = teFechaInicio.EditValue
+                Dim fechaInicio As Date? = Dispatcher.Invoke(Function() teFechaInicio.EditValue)
                 If fechaInicio IsNot Nothing Then q = q.Where(Function(x) x.Fecha >= fechaInicio.Value)
-                Dim fechaFin As Date? = teFechaFin.EditValue
+                Dim fechaFin As Date? = Dispatcher.Invoke(Function() teFechaFin.EditValue)
                 If fechaFin IsNot Nothing Then
                     ' Adding one day and comparing with a strict "less than" keeps the whole end
                     ' day. An end of 10 March becomes Fecha < 11 March 00:00, so a movement at 10
@@ -201,7 +203,8 @@ Partial Public Class ucMovimientosCaja
                 End If
                 ' Unchecked, only movements not yet included in a closing are listed. The checkbox
                 ' starts checked, so by default all movements are listed.
-                If Not cbIncluirTodos.IsChecked Then
+                Dim incluirTodos As Boolean? = Dispatcher.Invoke(Function() cbIncluirTodos.IsChecked)
+                If Not incluirTodos Then
                     q = q.Where(Function(x) x.idMovimientoCierre Is Nothing)
                 End If
                 ' This last sort decides the order the grid shows. The earlier descending sort by
@@ -212,8 +215,7 @@ Partial Public Class ucMovimientosCaja
             Catch ex As Exception
                 Iterador += 1
                 If Iterador > 3 Then
-                    q = Nothing
-                    Exit While
+                    Throw
                 End If
             End Try
         End While
