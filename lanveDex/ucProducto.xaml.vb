@@ -93,8 +93,8 @@ Public Class ucProducto
         ' Stock rows for this product are merged with one zero-unit row for each active warehouse
         ' that has none, so the grid shows every active warehouse.
         Dim ListaStock As List(Of db.stocks) = bd.stocks.Where(Function(x) x.idProducto = ra.idProducto).ToList
-        Dim ListaAlmacenes As List(Of db.almacenes) = bd.almacenes.Where(Function(x) x.FechaBaja.HasValue = False).ToList
-        For Each almacen In ListaAlmacenes
+        Dim ListaAlmacenes As List(Of db.almacenes) = bd.almacenes.ToList
+        For Each almacen In ListaAlmacenes.Where(Function(x) x.FechaBaja.HasValue = False)
             If Not ListaStock.Any(Function(x) x.idAlmacen = almacen.idAlmacen) Then
                 Dim stok = New db.stocks With {
                     .idProductoNavigation = ra,
