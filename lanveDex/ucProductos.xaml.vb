@@ -97,8 +97,8 @@ Public Class ucProductos
         End If
         q = qInicial
 
-        ' Up to four attempts are made; after the fourth exception the loop ends and Nothing is
-        ' returned, which then becomes the grid's source.
+        ' Up to four attempts are made; after the fourth exception it is passed on to the
+        ' caller, which shows the error.
         Dim i As Integer = 0
         Do
             Try
@@ -117,8 +117,7 @@ Public Class ucProductos
             Catch ex As Exception
                 i += 1
                 If i > 3 Then
-                    l = Nothing
-                    Exit Do
+                    Throw
                 End If
                 Continue Do
             End Try
