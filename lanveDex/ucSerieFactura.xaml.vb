@@ -84,7 +84,7 @@ Public Class ucSerieFactura
     End Sub
     Private Sub ucSerie_AntesGuardar(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable, OpcionGuardado As Integer) Handles MyBase.AntesGuardar
         Dim mensajes As New Hashtable
-        If Estado = EstadosAplicacion.Editando Then
+        If Estado = EstadosAplicacion.Editando OrElse Estado = EstadosAplicacion.Nuevo Then
             ' Excluding the series' own id lets an unchanged code be saved again. Only series of
             ' the current company count as duplicates.
             If bd.seriesfacturas.Any(Function(x) x.idSerieFactura <> Me.ra.idSerieFactura AndAlso x.idEmpresa = db.Utilidades.EmpresaActual.idEmpresa AndAlso x.Serie = Me.ra.Serie) Then
