@@ -35,6 +35,7 @@ Partial Public Class ucProceso
 
         Dim proceso As bdFactu.db.procesos
         Dim fich As bdFactu.db.ficheros
+        teRutina.EditValue = Nothing
         If FuerzaNuevo OrElse Not _idProceso.HasValue Then
             proceso = New bdFactu.db.procesos
             fich = New bdFactu.db.ficheros
