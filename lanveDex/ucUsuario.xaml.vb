@@ -78,7 +78,7 @@ Public Class ucUsuario
 
         Dim repeticion = TryCast(pbeRepeticion.EditValue, String)
 
-        If contraseña <> "" OrElse repeticion <> "" Then
+        If contraseña <> "" OrElse repeticion <> "" OrElse mens.Count > 0 Then
 
             If contraseña <> repeticion AndAlso Not mens.ContainsKey("ALMACENAR-CONTRASEÑA_OBLIGATORIA") Then mens.Add("ALMACENAR-CONTRASEÑA_OBLIGATORIA", "La contraseña no coincide con la repetición")
 
