@@ -108,8 +108,8 @@ Public Class ucCorreos
         Dim TotalM = New List(Of db.correos)
         Dim DCCorreos As IQueryable(Of correos)
         Dim intentos As Integer = 0
-        ' Up to four attempts are made. After the fourth failure the exception is swallowed and
-        ' the empty list is returned, so callers cannot tell a failure from no matches.
+        ' Up to four attempts are made. After the fourth failure the exception is passed on to
+        ' the caller, so a failure is not mistaken for no matches.
         Do
             Try
                 If TextoBusqueda <> "" Then
@@ -129,8 +129,8 @@ Public Class ucCorreos
                     ' Moving the end date one day forward and comparing with < makes the whole end
                     ' day inclusive. For example, Hasta = 10 March 00:00 becomes < 11 March 00:00,
                     ' so an e-mail at 10 March 23:59 is included.
-                    FechaFin = FechaFin.Value.AddDays(1)
-                    DCCorreos = DCCorreos.Where(Function(x) x.FechaCreacion < FechaFin.Value)
+                    Dim FechaFinExclusiva As DateTime = FechaFin.Value.AddDays(1)
+                    DCCorreos = DCCorreos.Where(Function(x) x.FechaCreacion < FechaFinExclusiva)
                 End If
                 TotalM = DCCorreos.Include(Function(x) x.idUsuarioNavigation) _
                     .OrderByDescending(Function(x) x.FechaCreacion) _
@@ -139,8 +139,7 @@ Public Class ucCorreos
             Catch ex As Exception
                 intentos += 1
                 If intentos > 3 Then
-                    DCCorreos = Nothing
-                    Exit Do
+                    Throw
                 End If
             End Try
         Loop
