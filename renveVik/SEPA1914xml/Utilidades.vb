@@ -37,7 +37,7 @@ Namespace SEPA1914xml
                 ' Referencia fichero
                 SEPA_XML.CstmrDrctDbtInitn.GrpHdr.MsgId = Datos.ReferenciaIdentificativa.ToString
                 ' Fecha creación del fichero
-                SEPA_XML.CstmrDrctDbtInitn.GrpHdr.CreDtTm = CDate(Datos.FechaCargo.Year.ToString & "-" & Datos.FechaCargo.Month.ToString.PadLeft(2, "0"c) & "-" & Datos.FechaCargo.Day.ToString.PadLeft(2, "0"c))
+                SEPA_XML.CstmrDrctDbtInitn.GrpHdr.CreDtTm = Now
                 ' Without this flag the header CtrlSum is not written. Its value is only filled in
                 ' after all creditors have been processed.
                 SEPA_XML.CstmrDrctDbtInitn.GrpHdr.CtrlSumSpecified = True
@@ -69,17 +69,17 @@ Namespace SEPA1914xml
                     Dim PmtInf As New SEPA_1914XML.PaymentInstructionInformation4
 
                     ' Referencia del grupo
-                    PmtInf.PmtInfId = renveVik.Bancos.Genericas.CalcularIdentificadorSEPA(Datos.Presentador.NIF, "ES", "000") & "-" & Datos.ReferenciaIdentificativa.ToString
+                    PmtInf.PmtInfId = renveVik.Bancos.Genericas.CalcularIdentificadorSEPA(Acreedor.NIF, "ES", Acreedor.Sufijo) & "-" & Datos.ReferenciaIdentificativa.ToString
                     ' Forma de pago
                     PmtInf.PmtMtd = SEPA_1914XML.PaymentMethod2Code.DD
                     ' Asks the bank to book each creditor's group as one batch entry rather than
                     ' one entry per receipt.
                     PmtInf.BtchBookg = True
                     PmtInf.NbOfTxs = Acreedor.DatosRecibo.Count
-                    ' Rounded away from zero to 2 decimals, e.g. 10.125 becomes 10.13. The header
+                    ' Each amount is rounded away from zero to 2 decimals as in InstdAmt, e.g. 10.125 becomes 10.13. The header
                     ' totals below add up these group values, so the header equals the sum of the
                     ' group CtrlSums.
-                    PmtInf.CtrlSum = Math.Round(Acreedor.DatosRecibo.Sum(Function(x) x.Importe), 2, MidpointRounding.AwayFromZero)
+                    PmtInf.CtrlSum = Acreedor.DatosRecibo.Sum(Function(x) Math.Round(x.Importe, 2, MidpointRounding.AwayFromZero))
                     TotalRecibos += Acreedor.DatosRecibo.Count
                     TotalFichero += PmtInf.CtrlSum
 
@@ -160,7 +160,7 @@ Namespace SEPA1914xml
                         ' e.g. counter 7 gives "-0007". PadLeft never truncates, so 12345 stays 5
                         ' digits.
                         Dim tmpTrans As SEPA_1914XML.PaymentIdentification1 = New SEPA_1914XML.PaymentIdentification1 With {
-                            .InstrId = Now.ToString("yyyyMMddhhmmss") & "-" & Referencia.ToString.PadLeft(4, "0"c),
+                            .InstrId = Now.ToString("yyyyMMddHHmmss") & "-" & Referencia.ToString.PadLeft(4, "0"c),
                             .EndToEndId = DatosRecibo.CodigoReferencia
                         }
                         DrctDbtTxInf1.PmtId = tmpTrans
