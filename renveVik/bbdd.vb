@@ -44,6 +44,7 @@ Public Class bbdd
         Catch ex As Exception
             '*** Si ocurrió algún problema, lo mostramos por consola
             Console.WriteLine("Error: " & ex.Message)
+            Throw
         Finally
             If dbConnection.State = ConnectionState.Open Then dbConnection.Close()
 
@@ -89,6 +90,8 @@ Public Class bbdd
                         tipoString = "F"
                         tamC = 20
 
+                    Case GetType(Byte())
+                        Continue For
                     Case Else
                         tipoString = "N"
                         tamC = 20
@@ -96,7 +99,7 @@ Public Class bbdd
                 End Select
 
 
-                If tamC > 1024 Then
+                If tamC > 1024 OrElse tamC < 0 Then
                     '*** Si la representación del campo excede de un registro.
                     '*** no lo convertiremos.
                 Else
@@ -116,6 +119,7 @@ Public Class bbdd
                     Dim tipo As Type = col.DataType
                     Select Case tipo
                         Case GetType(System.String)
+                            If col.MaxLength > 1024 OrElse col.MaxLength < 0 Then Continue For
                             If fila.Item(col) IsNot DBNull.Value Then
                                 filaString = filaString & fila.Item(col).ToString().PadRight(col.MaxLength, " ")
                             Else
@@ -197,6 +201,8 @@ Public Class bbdd
                         tipoString = "F"
                         tamC = 20
 
+                    Case GetType(Byte())
+                        Continue For
                     Case Else
                         tipoString = "N"
                         tamC = 20
@@ -204,7 +210,7 @@ Public Class bbdd
                 End Select
 
 
-                If tamC > 1024 Then
+                If tamC > 1024 OrElse tamC < 0 Then
                     '*** Si la representación del campo excede de un registro.
                     '*** no lo convertiremos.
                 Else
@@ -224,6 +230,7 @@ Public Class bbdd
                     Dim tipo As Type = col.DataType
                     Select Case tipo
                         Case GetType(System.String)
+                            If col.MaxLength > 1024 OrElse col.MaxLength < 0 Then Continue For
                             If fila.Item(col) IsNot DBNull.Value Then
                                 filaString = filaString & fila.Item(col).ToString().PadRight(col.MaxLength, " ")
                             Else
