@@ -54,7 +54,7 @@ Public Class InformesGenerico
                         Hasta = Integer.Parse(Rango.Split("-")(1))
                         ' Equal bounds are allowed and give a single row. "2-10" gives nine rows,
                         ' 2 to 10 inclusive.
-                        If Desde > Hasta Then Throw New Exception("Rango Incorrecto")
+                        If Desde < 1 OrElse Desde > Hasta Then Throw New Exception("Rango Incorrecto")
                     End If
                     Exit Do
                 Catch ex As Exception
