@@ -16,19 +16,19 @@ Public Class Docx
     ''' </summary>
     Public Shared Sub Combinar(ByVal Plantilla As Stream, ByVal Datos As DataTable, Destino As Stream, PrimerRegistro As Integer, UltimoRegistro As Integer, Formato As DocumentFormat)
         Try
-            Dim r As New RichEditDocumentServer
-            r.LoadDocument(Plantilla, Formato)
-            Dim options As MailMergeOptions = r.CreateMailMergeOptions()
-            options.FirstRecordIndex = PrimerRegistro
-            options.LastRecordIndex = UltimoRegistro
-            ' Each merged record starts a new section of the output document.
-            options.MergeMode = MergeMode.NewSection
-            r.Options.MailMerge.DataSource = Datos
-            r.Options.MailMerge.ViewMergedData = True
-            r.Options.Export.Html.EmbedImages = True
-            r.Options.MailMerge.ActiveRecord = 0
-            r.MailMerge(options, Destino, Formato)
-            r.Dispose()
+            Using r As New RichEditDocumentServer
+                r.LoadDocument(Plantilla, Formato)
+                Dim options As MailMergeOptions = r.CreateMailMergeOptions()
+                options.FirstRecordIndex = PrimerRegistro
+                options.LastRecordIndex = UltimoRegistro
+                ' Each merged record starts a new section of the output document.
+                options.MergeMode = MergeMode.NewSection
+                r.Options.MailMerge.DataSource = Datos
+                r.Options.MailMerge.ViewMergedData = True
+                r.Options.Export.Html.EmbedImages = True
+                r.Options.MailMerge.ActiveRecord = 0
+                r.MailMerge(options, Destino, Formato)
+            End Using
 
             ' Blocks until a full collection and all pending finalizers finish. This runs on every
             ' call.
@@ -49,15 +49,15 @@ Public Class Docx
     Public Shared Sub ExportarApdf(ByVal FicheroOrigen As String, FicheroDestino As String)
         Try
 
-            Dim r As New RichEditDocumentServer
-            ' The input is always read as OpenXml, whatever the file extension. FileMode.Create
-            ' below overwrites an existing destination file.
-            r.LoadDocument(FicheroOrigen, DocumentFormat.OpenXml)
-            r.Options.Export.Html.EmbedImages = True
-            Dim Destino As FileStream = New FileStream(FicheroDestino, FileMode.Create, FileAccess.Write)
-            r.ExportToPdf(Destino)
-            Destino.Close()
-            r.Dispose()
+            Using r As New RichEditDocumentServer
+                ' The input is always read as OpenXml, whatever the file extension. FileMode.Create
+                ' below overwrites an existing destination file.
+                r.LoadDocument(FicheroOrigen, DocumentFormat.OpenXml)
+                r.Options.Export.Html.EmbedImages = True
+                Using Destino As FileStream = New FileStream(FicheroDestino, FileMode.Create, FileAccess.Write)
+                    r.ExportToPdf(Destino)
+                End Using
+            End Using
         Catch ex As Exception
 
             Throw New Exception(ex.Message, ex)
@@ -69,13 +69,13 @@ Public Class Docx
     ''' </summary>
     Public Shared Sub ExportarApdf(ByVal Documento As Stream, Destino As Stream)
         Try
-            Dim r As New RichEditDocumentServer
-            r.LoadDocument(Documento, DocumentFormat.OpenXml)
-            r.Options.Export.Html.EmbedImages = True
-            Dim opciones = New PdfExportOptions()
-            opciones.Compressed = True
-            r.ExportToPdf(Destino, opciones)
-            r.Dispose()
+            Using r As New RichEditDocumentServer
+                r.LoadDocument(Documento, DocumentFormat.OpenXml)
+                r.Options.Export.Html.EmbedImages = True
+                Dim opciones = New PdfExportOptions()
+                opciones.Compressed = True
+                r.ExportToPdf(Destino, opciones)
+            End Using
 
             GC.Collect()
             GC.WaitForPendingFinalizers()
