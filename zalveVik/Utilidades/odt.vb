@@ -14,13 +14,13 @@ Public Class odt
         ' The input is always read as OpenDocument, whatever the extension. FicheroDestino is
         ' created or overwritten.
         Try
-            Dim r As New RichEditDocumentServer
-            r.LoadDocument(FicheroOrigen, DocumentFormat.OpenDocument)
-            r.Options.Export.Html.EmbedImages = True
-            Dim Destino As FileStream = New FileStream(FicheroDestino, FileMode.Create, FileAccess.Write)
-            r.ExportToPdf(Destino)
-            Destino.Close()
-            r.Dispose()
+            Using r As New RichEditDocumentServer
+                r.LoadDocument(FicheroOrigen, DocumentFormat.OpenDocument)
+                r.Options.Export.Html.EmbedImages = True
+                Using Destino As FileStream = New FileStream(FicheroDestino, FileMode.Create, FileAccess.Write)
+                    r.ExportToPdf(Destino)
+                End Using
+            End Using
 
             GC.Collect()
             GC.WaitForPendingFinalizers()
@@ -39,11 +39,11 @@ Public Class odt
         ' Builds the whole PDF in memory with default export options, unlike the compressed stream
         ' overloads.
         Try
-            Dim r As New RichEditDocumentServer
-            r.LoadDocument(FicheroOrigen, DocumentFormat.OpenDocument)
             Dim Destino As MemoryStream = New MemoryStream
-            r.ExportToPdf(Destino)
-            r.Dispose()
+            Using r As New RichEditDocumentServer
+                r.LoadDocument(FicheroOrigen, DocumentFormat.OpenDocument)
+                r.ExportToPdf(Destino)
+            End Using
 
             GC.Collect()
             GC.WaitForPendingFinalizers()
@@ -59,13 +59,13 @@ Public Class odt
     ''' </summary>
     Public Shared Sub ExportarApdf(ByVal Documento As Stream, Destino As Stream)
         Try
-            Dim r As New RichEditDocumentServer
-            r.LoadDocument(Documento, DocumentFormat.OpenDocument)
-            r.Options.Export.Html.EmbedImages = True
-            Dim opciones = New PdfExportOptions()
-            opciones.Compressed = True
-            r.ExportToPdf(Destino, opciones)
-            r.Dispose()
+            Using r As New RichEditDocumentServer
+                r.LoadDocument(Documento, DocumentFormat.OpenDocument)
+                r.Options.Export.Html.EmbedImages = True
+                Dim opciones = New PdfExportOptions()
+                opciones.Compressed = True
+                r.ExportToPdf(Destino, opciones)
+            End Using
 
             GC.Collect()
             GC.WaitForPendingFinalizers()
@@ -80,14 +80,14 @@ Public Class odt
         ' The PDF is held twice in memory, once in the MemoryStream buffer and once in the
         ' returned copy. This matters for large documents.
         Try
-            Dim r As New RichEditDocumentServer
-            r.LoadDocument(Documento, DocumentFormat.OpenDocument)
-            r.Options.Export.Html.EmbedImages = True
-            Dim opciones = New PdfExportOptions()
-            opciones.Compressed = True
             Dim Destino As New MemoryStream
-            r.ExportToPdf(Destino, opciones)
-            r.Dispose()
+            Using r As New RichEditDocumentServer
+                r.LoadDocument(Documento, DocumentFormat.OpenDocument)
+                r.Options.Export.Html.EmbedImages = True
+                Dim opciones = New PdfExportOptions()
+                opciones.Compressed = True
+                r.ExportToPdf(Destino, opciones)
+            End Using
 
             GC.Collect()
             GC.WaitForPendingFinalizers()
