@@ -19,16 +19,16 @@ Public Class Varias
 
 	Public Shared Sub EstableceSoloLecturaRecursivo(Objeto As Object, SoloLectura As Boolean)
 
-		' Objeto is late-bound and must expose Children. Cases compare exact runtime types, so a
-		' type derived from Control, LayoutGroup or Grid matches no case and is left as it is.
+		' Objeto is late-bound and must expose Children. Cases test with TypeOf, so types derived
+		' from Control, LayoutGroup or Grid also match; any other child is left as it is.
 		For Each hijo As Object In Objeto.Children
-			Select Case hijo.GetType
-				Case GetType(System.Windows.Controls.Control)
+			Select Case True
+				Case TypeOf hijo Is System.Windows.Controls.Control
 					' Read-only is applied by disabling the control.
 					hijo.isEnabled = Not SoloLectura
-				Case GetType(LayoutGroup)
+				Case TypeOf hijo Is LayoutGroup
 					EstableceSoloLecturaRecursivo(hijo, SoloLectura)
-				Case GetType(Grid)
+				Case TypeOf hijo Is Grid
 					EstableceSoloLecturaRecursivo(hijo, SoloLectura)
 			End Select
 		Next
@@ -41,7 +41,9 @@ Public Class Varias
 		Dim memStream As MemoryStream = New MemoryStream(byteArray)
 		Dim imagen As BitmapImage = New BitmapImage()
 
+		imagen.BeginInit()
 		imagen.StreamSource = memStream
+		imagen.EndInit()
 
 		Return imagen
 
@@ -51,7 +53,9 @@ Public Class Varias
 
 		Dim imagen As BitmapImage = New BitmapImage()
 
+		imagen.BeginInit()
 		imagen.StreamSource = st
+		imagen.EndInit()
 
 		Return imagen
 
@@ -126,10 +130,12 @@ Public Class Varias
 				Next
 
 				' Strips the leading " and " (two spaces plus the operator, 5 chars for "and").
-				' With no words in the search text, expCampo is empty and Substring throws.
-				expCampo = "(" & expCampo.Substring(2 + TipoBusqueda.Length) & ")"
+				' With no words in the search text, expCampo is empty and the group is skipped.
+				If expCampo <> "" Then
+					expCampo = "(" & expCampo.Substring(2 + TipoBusqueda.Length) & ")"
 
-				expBusqueda += " OrElse " & expCampo
+					expBusqueda += " OrElse " & expCampo
+				End If
 
 			Next
 
@@ -235,7 +241,7 @@ Public Class Varias
 				Dim textoNum As String
 				textoNum = texto.Replace(",", ".")
 
-				If CamposBusquedaDoubles.Count > 0 AndAlso Double.TryParse(textoNum, Nothing) Then
+				If CamposBusquedaDoubles.Count > 0 AndAlso Double.TryParse(textoNum, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, Nothing) Then
 					For Each campo In CamposBusquedaDoubles
 
 						expBusqueda += " orelse " & campo & "=@" & numParametro.ToString
@@ -265,9 +271,11 @@ Public Class Varias
 					numParametro += 1
 				Next
 
-				expCampo = "(" & expCampo.Substring(2 + TipoBusqueda.Length) & ")"
+				If expCampo <> "" Then
+					expCampo = "(" & expCampo.Substring(2 + TipoBusqueda.Length) & ")"
 
-				expBusqueda += " orelse " & expCampo
+					expBusqueda += " orelse " & expCampo
+				End If
 
 			Next
 
