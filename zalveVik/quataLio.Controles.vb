@@ -24,6 +24,7 @@ Partial Public MustInherit Class quataLio
             Dim Elementos As Integer = VisualTreeHelper.GetChildrenCount(parent)
             If parent.GetType Is GetType(DXTabControl) Then Elementos = CType(parent, DXTabControl).Items.Count
             If parent.GetType Is GetType(LayoutGroup) Then Elementos = CType(parent, LayoutGroup).Items.Count
+            If Elementos = 0 AndAlso (parent.GetType Is GetType(DXTabControl) OrElse parent.GetType Is GetType(LayoutGroup)) Then Return
             ' Math.Max keeps one pass when Elementos is 0, which is what lets that pass look at
             ' the parent itself.
             For i = 0 To Math.Max(0, Elementos - 1)
