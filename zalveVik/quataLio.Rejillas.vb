@@ -177,10 +177,10 @@ Partial Public MustInherit Class quataLio
                             End If
                             If CompruebaUnico(sender.parent, Chequeo) = True Then
                                 If CompruebaObligatorio(sender.parent, Chequeo) = False Then
-                                    e.IsValid = True
+                                    e.IsValid = False
                                 End If
                             Else
-                                e.IsValid = True
+                                e.IsValid = False
                             End If
                         End If
                     End If
@@ -322,7 +322,7 @@ Partial Public MustInherit Class quataLio
                                 ' This scans list indexes from 0 until GetRowByListIndex returns
                                 ' Nothing, skipping the row being saved. The first equal value
                                 ' stops the save.
-                                Do
+                                Do While ValorBuscar IsNot Nothing
                                     If tsgc.GetRowHandleByListIndex(i) <> e.RowHandle Then
                                         Fila = tsgc.GetRowByListIndex(i)
                                         If Fila IsNot Nothing Then
@@ -395,6 +395,7 @@ Partial Public MustInherit Class quataLio
                     ' Rows are deleted by handle after their objects left Contexto. A row that
                     ' fails to delete is skipped.
                     For Each i As Integer In tsgc.GetSelectedRowHandles
+                        ErroresValidacion.LimpiarErrores("TSGC-" + tsgc.PropiedadesTS.NumeroObjeto.ToString() + ":" + i.ToString() + ":")
                         Try
                             tv.DeleteRow(i)
                         Catch ex As Exception
@@ -403,6 +404,7 @@ Partial Public MustInherit Class quataLio
                     Next i
                     tsgc.UnselectAll()
                     tsgc.EndDataUpdate()
+                    If ErroresValidacion.Count > 0 Then ErroresValidacion.RellenaErrores()
                 Else
                     Try
                         ' Errors for the focused row are cleared before its handle is gone. The
@@ -421,6 +423,8 @@ Partial Public MustInherit Class quataLio
             End If
         Catch ex As Exception
             Console.WriteLine(ex.Message)
+            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
+            DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
 End Class
