@@ -184,8 +184,8 @@ Partial Public MustInherit Class quataLio
     End Sub
 
     ''' <summary>
-    ''' This mirrors LanzaEjecutaAccion, but any exception is only written to the debug output and
-    ''' the user sees nothing.
+    ''' This mirrors LanzaEjecutaAccion, including how an exception is passed to the delegate and
+    ''' shown to the user.
     ''' </summary>
     Public Sub LanzaImprimirPlantilla(sender As Object, e As ItemClickEventArgs, idPlantilla As Integer, Previsualizar As Boolean)
         Try
@@ -229,9 +229,11 @@ Partial Public MustInherit Class quataLio
                 RaiseEvent ImprimirPlantilla(sender, e, idPlantilla, Previsualizar)
             End If
         Catch ex As Exception
-            ' The exception is not passed to DelegadoErrorNoControlado and no message box is
-            ' shown.
+            If DelegadoErrorNoControlado IsNot Nothing Then
+                DelegadoErrorNoControlado.Invoke(Me, ex)
+            End If
             Debug.Write(ex.Message)
+            DXMessageBox.Show("Error en LanzaImprimirPlantilla " & ex.Message, "Error")
         End Try
     End Sub
 
