@@ -155,7 +155,7 @@ Public Class tsGridControl
             For Each column As GridColumn In myGrid.Columns
                 ' Display text is compared, not the raw value, so formatted numbers and dates
                 ' match as shown.
-                Dim cellValue As String = RemoveDiacriticsCustom(myGrid.GetCellDisplayText(myGrid.GetRowHandleByListIndex(e.ListSourceRowIndex), column).ToLowerInvariant())
+                Dim cellValue As String = RemoveDiacriticsCustom(If(column.ActualEditSettings.GetDisplayText(myGrid.GetCellValueByListIndex(e.ListSourceRowIndex, column.FieldName), True), "").ToLowerInvariant())
                 If column.Visible Then
                     For Each token As String In searchTokens
                         If cellValue.Contains(token) Then
@@ -235,10 +235,10 @@ Public Class tsGridControl
     Protected Overrides Sub ApplyFilter(checkFilterEnabled As Boolean, Optional skipIfFilterEquals As Boolean = False)
         If Me.ConSeleccion = True Then
 
-            If CType(Me.View, TableView).ShowCheckBoxSelectorColumn Then
+            If TypeOf Me.View Is TableView AndAlso CType(Me.View, TableView).ShowCheckBoxSelectorColumn Then
                 ' The filter runs inside the lock so the selection changes it causes do not
                 ' overwrite stored states. The stored rows are then reselected. This path
-                ' needs View to be a TableView whenever ConSeleccion is True.
+                ' applies only when View is a TableView.
                 Me.updateLocker.DoLockedAction(Sub()
                                                    MyBase.ApplyFilter(checkFilterEnabled, skipIfFilterEquals)
 

@@ -251,6 +251,7 @@ namespace DevExpress.Xpf.Editors.Settings
         public string DisplayFormat { get; set; }
         public bool AllowNullInput { get; set; } = true;
         public HorizontalAlignment HorizontalContentAlignment { get; set; }
+        public string GetDisplayText(object editValue, bool applyFormatting) => Convert.ToString(editValue);
     }
 
     public class TextEditSettings : BaseEditSettings

@@ -374,6 +374,11 @@ namespace DevExpress.Xpf.Grid
             var (owner, property) = Field(GetRow(rowHandle), fieldName);
             return property?.GetValue(owner);
         }
+        public object GetCellValueByListIndex(int listSourceRowIndex, string fieldName)
+        {
+            var (owner, property) = Field(GetRowByListIndex(listSourceRowIndex), fieldName);
+            return property?.GetValue(owner);
+        }
         public string GetCellDisplayText(int rowHandle, GridColumn column) => Convert.ToString(GetCellValue(rowHandle, column));
         public string GetCellDisplayText(int rowHandle, string fieldName) => Convert.ToString(GetCellValue(rowHandle, fieldName));
         public void SetCellValue(int rowHandle, GridColumn column, object value) => SetCellValue(rowHandle, column?.FieldName, value);
@@ -477,6 +482,7 @@ namespace DevExpress.Xpf.Grid
         public static readonly DependencyProperty AllowEditingProperty = DependencyProperty.Register("AllowEditing", typeof(DefaultBoolean), typeof(ColumnBase), new PropertyMetadata(DefaultBoolean.Default));
         public DefaultBoolean AllowEditing { get => (DefaultBoolean)GetValue(AllowEditingProperty); set => SetValue(AllowEditingProperty, value); }
         public BaseEditSettings EditSettings { get; set; }
+        public BaseEditSettings ActualEditSettings => EditSettings ?? new TextEditSettings();
         public DataTemplate CellTemplate { get; set; }
         public FilterPopupMode FilterPopupMode { get; set; }
         public ColumnFilterMode ColumnFilterMode { get; set; }
