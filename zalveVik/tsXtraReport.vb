@@ -43,6 +43,7 @@ Public Class tsXtraReport
         xr.CreateDocument()
 
         xr.ExportToPdf(FicheroPDF)
+        xr.Dispose()
 
     End Sub
     Public Shared Sub ExportarAxls(Plantilla As Byte(), Datos As Object, Ficheroxls As String)
@@ -68,6 +69,7 @@ Public Class tsXtraReport
         xr.CreateDocument()
 
         xr.ExportToXls(Ficheroxls)
+        xr.Dispose()
 
     End Sub
     Public Shared Sub ExportarAxlsx(Plantilla As Byte(), Datos As Object, Ficheroxlsx As String)
@@ -93,6 +95,7 @@ Public Class tsXtraReport
         xr.CreateDocument()
 
         xr.ExportToXlsx(Ficheroxlsx)
+        xr.Dispose()
 
     End Sub
     Public Shared Sub ExportarAcsv(Plantilla As Byte(), Datos As Object, Ficherocsv As String)
@@ -118,6 +121,7 @@ Public Class tsXtraReport
         xr.CreateDocument()
 
         xr.ExportToCsv(Ficherocsv)
+        xr.Dispose()
 
     End Sub
     ''' <summary>
@@ -148,6 +152,7 @@ Public Class tsXtraReport
 
         Dim oStream = New IO.MemoryStream
         xr.ExportToPdf(oStream)
+        xr.Dispose()
 
         Return oStream
     End Function
