@@ -169,9 +169,9 @@ Public Class IRS
 
 
             If ArchivoGuardar.ShowDialog Then
-                Dim FS As New FileStream(ArchivoGuardar.FileName, FileMode.Create)
-                Xr.SaveLayoutToXml(FS)
-                FS.Close()
+                Using FS As New FileStream(ArchivoGuardar.FileName, FileMode.Create)
+                    Xr.SaveLayoutToXml(FS)
+                End Using
             End If
             Return ""
         Else
