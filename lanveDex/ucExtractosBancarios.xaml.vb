@@ -104,8 +104,8 @@ Public Class ucExtractosBancarios
 
         Dim Extractos As IQueryable(Of db.extractosbancarios)
         Dim Contador As Integer = 0
-        ' This builds the query, retrying up to four times (Contador > 3 stops it), and returns
-        ' Nothing when every attempt fails.
+        ' This builds the query, retrying up to four times (Contador > 3 stops it), and passes
+        ' the exception on to the caller when every attempt fails.
         Do
             Try
                 Extractos = From x In bd.extractosbancarios.Include(Function(f) f.idCajaNavigation)
@@ -139,8 +139,7 @@ Public Class ucExtractosBancarios
             Catch ex As Exception
                 Contador += 1
                 If Contador > 3 Then
-                    Extractos = Nothing
-                    Exit Do
+                    Throw
                 End If
             End Try
         Loop
