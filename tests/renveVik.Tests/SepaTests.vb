@@ -48,6 +48,11 @@ Public Class SepaTests
         Assert.Equal({"ES1700491500051234567890", "ES7921000813610123456789", "ES9121000418450200051332"},
                      doc.Descendants(Pain008 + "DbtrAcct").Select(Function(x) x.Value))
         Assert.Equal({"Cuota R1", "Cuota R2", "Cuota R3"}, Valores(doc, Pain008 + "Ustrd"))
+        Assert.Equal(2, Valores(doc, Pain008 + "PmtInfId").Distinct.Count)
+        ' A second half cent: the group total adds the amounts as written, 10.13 + 20 + 0.13.
+        datos.Acreedores(0).DatosRecibo.Add(Recibo("R4", 0.125D, "ES9121000418450200051332"))
+        renveVik.SEPA1914xml.Utilidades.GeneraFichero19_14xml(datos, fichero)
+        Assert.Equal("30.26", XDocument.Load(fichero).Root.Descendants(Pain008 + "PmtInf").First.Element(Pain008 + "CtrlSum").Value)
         File.Delete(fichero)
     End Sub
 
