@@ -19,6 +19,10 @@ Public Class BbddTests
                           "1".PadRight(20) & "Peña".PadRight(10) & "2.5".PadRight(20) & "2026-01-02 03:04:05".PadRight(20),
                           "2".PadRight(20) & "".PadRight(10) & "null".PadRight(20) & "null".PadRight(20), ""}, texto.Split(Environment.NewLine))
             Assert.Equal(texto, Text.Encoding.UTF8.GetString(renveVik.bbdd.LeeMysqlByteArray(con, Hex("SELECT * FROM prueba_bbdd ORDER BY id"))))
+            ' Long text and binary columns are left out of the header and of every row alike.
+            renveVik.bbdd.EjeMySqlHex(con, Hex("ALTER TABLE prueba_bbdd ADD notas LONGTEXT, ADD foto BLOB"))
+            Assert.Equal(texto, renveVik.bbdd.LeeMysql(con, Hex("SELECT * FROM prueba_bbdd ORDER BY id")))
+            Assert.Equal(texto, Text.Encoding.UTF8.GetString(renveVik.bbdd.LeeMysqlByteArray(con, Hex("SELECT * FROM prueba_bbdd ORDER BY id"))))
             renveVik.bbdd.EjeMySqlHex(con, Hex("DROP TABLE prueba_bbdd"))
         End Using
     End Sub
