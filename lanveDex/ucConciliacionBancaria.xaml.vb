@@ -436,8 +436,8 @@ Public Class ucConciliacionBancaria
             Case "tvapuntes"
                 'Obtenemos la fila en la que está el foco
                 Dim mov As bdFactu.db.movimientoscaja = Me.gcApuntes.CurrentItem
-                ' The row must be linked to a reconciliation, otherwise the navigation is Nothing.
-                ' That reconciliation opens in a new panel.
+                ' A row linked to a reconciliation opens it in a new panel; any other row opens
+                ' nothing.
                 If mov IsNot Nothing AndAlso mov.idConciliacionNavigation IsNot Nothing Then
                     Dim idConciliacion As Integer = mov.idConciliacionNavigation.idConciliacion
                     FuncionesDinamicas.AbrirAP(New ucConciliacionBancaria(idConciliacion), Me.OtrosParametros)
@@ -445,8 +445,7 @@ Public Class ucConciliacionBancaria
             Case Else
                 'Hemos pulsado el botón de editar en los extractos de movimientos
                 Dim mov As bdFactu.db.movimientosbancarios = Me.gcMovimientos.CurrentItem
-                ' Same requirement as the cash grid: the bank line must already belong to a
-                ' reconciliation.
+                ' As in the cash grid, only a bank line that belongs to a reconciliation opens it.
                 If mov IsNot Nothing AndAlso mov.idConciliacionNavigation IsNot Nothing Then
                     Dim idConciliacion As Integer = mov.idConciliacionNavigation.idConciliacion
                     FuncionesDinamicas.AbrirAP(New ucConciliacionBancaria(idConciliacion), Me.OtrosParametros)

@@ -355,8 +355,8 @@ Partial Public MustInherit Class quataLio
             ErroresValidacion.EliminaError("TSGC-" + tsgc.PropiedadesTS.NumeroObjeto.ToString() + ":" + e.RowHandle.ToString() + ":VR")
             If ErroresValidacion.Count > 0 Then ErroresValidacion.RellenaErrores()
         Catch ex As Exception
-            ' Any exception above ends here, including a missing property or a Nothing value. It
-            ' is stored as a Critical row error under the same ":VR" key that success removes.
+            ' Any exception above ends here, including a missing property. It is stored as a
+            ' Critical row error under the same ":VR" key that success removes.
             e.IsValid = False
             e.SetError(ex.Message, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical)
             ErroresValidacion.AgregaError(New ErrorValidacion("TSGC-" + tsgc.PropiedadesTS.NumeroObjeto.ToString() + ":" + e.RowHandle.ToString() + ":VR", sender, ex.Message, Nothing, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical), Nothing)

@@ -76,9 +76,9 @@ Namespace SEPA1914xml
                     ' one entry per receipt.
                     PmtInf.BtchBookg = True
                     PmtInf.NbOfTxs = Acreedor.DatosRecibo.Count
-                    ' Each amount is rounded away from zero to 2 decimals as in InstdAmt, e.g. 10.125 becomes 10.13. The header
-                    ' totals below add up these group values, so the header equals the sum of the
-                    ' group CtrlSums.
+                    ' Each amount is rounded away from zero to 2 decimals, as InstdAmt is, e.g. 10.125
+                    ' becomes 10.13. The header totals below add up these group values, so the header
+                    ' equals the sum of the group CtrlSums.
                     PmtInf.CtrlSum = Acreedor.DatosRecibo.Sum(Function(x) Math.Round(x.Importe, 2, MidpointRounding.AwayFromZero))
                     TotalRecibos += Acreedor.DatosRecibo.Count
                     TotalFichero += PmtInf.CtrlSum
