@@ -113,8 +113,7 @@ Public Class ucConciliacionesBancarias
 
         Loop
 
-        If lr IsNot Nothing Then Return lr.ToList
-        Return Nothing
+        Return lr.ToList
     End Function
 
 

@@ -144,11 +144,7 @@ Public Class ucExtractosBancarios
             End Try
         Loop
 
-        If Extractos IsNot Nothing Then
-            Return Extractos.ToList
-        Else
-            Return Nothing
-        End If
+        Return Extractos.ToList
 
     End Function
 
