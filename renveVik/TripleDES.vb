@@ -39,7 +39,7 @@ Public Class TripleDES
     encStream.FlushFinalBlock()
 
     ' Convert the encrypted stream to a printable string.
-    Return System.Text.Encoding.UTF8.GetString(ms.ToArray)
+    Return crypt.ArrayToHex(ms.ToArray)
   End Function
   Function EncryptDataHex(ByVal plaintext As String) As String
 
@@ -61,7 +61,7 @@ Public Class TripleDES
   Function DecryptData(ByVal encryptedtext As String) As String
 
     ' Convert the encrypted text string to a byte array.
-    Dim encryptedBytes() As Byte = System.Text.Encoding.ASCII.GetBytes(encryptedtext)
+    Dim encryptedBytes() As Byte = Convert.FromHexString(encryptedtext)
 
     '' Create the stream.
     Dim ms As New System.IO.MemoryStream
@@ -73,7 +73,7 @@ Public Class TripleDES
     decStream.FlushFinalBlock()
 
     ' Convert the plaintext stream to a string.
-    Return System.Convert.ToBase64String(ms.ToArray)
+    Return System.Text.Encoding.ASCII.GetString(ms.ToArray)
 
 
   End Function
