@@ -94,41 +94,46 @@ Public Module DbContextExtensions
     <System.Runtime.CompilerServices.Extension()>
     Public Function ExecSQL(Of T)(dbc As DbContext, query As String) As List(Of T)
         '' Create command on the context connection.
-        Dim command = dbc.Database.GetDbConnection().CreateCommand()
-        '' Assign SQL text to the command.
-        command.CommandText = query
-        ' The text runs exactly as given, with no parameters attached.
-        command.CommandType = Data.CommandType.Text
-        '' Open the context connection
-        dbc.Database.OpenConnection()
-        Dim myreturn As New List(Of T)
-        '' Define internal data reader and assign command result to it.
-        Dim rdr As Data.Common.DbDataReader = command.ExecuteReader()
-        '' While there are any records to read, get these records and assign to
-        '' internal typed collection.
-        Dim o As T = Nothing
-        ' With no rows the result is an empty list.
-        While rdr.Read()
-            '' Use invoked T to get declared type of variable below.
-            o = Activator.CreateInstance(Of T)()
-            Dim props = o.GetType.GetProperties()
+        Using command = dbc.Database.GetDbConnection().CreateCommand()
+            '' Assign SQL text to the command.
+            command.CommandText = query
+            ' The text runs exactly as given, with no parameters attached.
+            command.CommandType = Data.CommandType.Text
+            '' Open the context connection
+            dbc.Database.OpenConnection()
+            Dim myreturn As New List(Of T)
+            Try
+                '' Define internal data reader and assign command result to it.
+                Using rdr As Data.Common.DbDataReader = command.ExecuteReader()
+                    '' While there are any records to read, get these records and assign to
+                    '' internal typed collection.
+                    Dim o As T = Nothing
+                    ' With no rows the result is an empty list.
+                    While rdr.Read()
+                        '' Use invoked T to get declared type of variable below.
+                        o = Activator.CreateInstance(Of T)()
+                        Dim props = o.GetType.GetProperties()
 
-            ' Every public property of T needs a result column with the same name, because the
-            ' reader throws IndexOutOfRangeException for an unknown column.
-            For Each pr In props
-                '' Test that the record value in this column isn't DBNull.
-                If Equals(rdr(pr.Name), DBNull.Value) = False Then
-                    ' The value is assigned without conversion, so the column type must match the
-                    ' property type or SetValue throws. A DBNull column leaves the property at its
-                    ' default.
-                    pr.SetValue(o, rdr(pr.Name))
-                End If
-            Next
-            myreturn.Add(o)
-        End While
-        '' Close open connection after each use!
-        dbc.Database.CloseConnection()
-        Return myreturn
+                        ' Every public property of T needs a result column with the same name, because the
+                        ' reader throws IndexOutOfRangeException for an unknown column.
+                        For Each pr In props
+                            '' Test that the record value in this column isn't DBNull.
+                            If Equals(rdr(pr.Name), DBNull.Value) = False Then
+                                ' The value is assigned without conversion, so the column type must match the
+                                ' property type or SetValue throws. A DBNull column leaves the property at its
+                                ' default.
+                                pr.SetValue(o, rdr(pr.Name))
+                            End If
+                        Next
+                        myreturn.Add(o)
+                    End While
+                End Using
+            Finally
+                '' Close open connection after each use, also when reading throws!
+                dbc.Database.CloseConnection()
+            End Try
+            Return myreturn
+        End Using
     End Function
 
 
@@ -184,11 +189,12 @@ Public Module DbContextExtensions
         Dim comando = connection.CreateCommand
 
         comando.CommandText = "select now() as Ahora"
-        connection.Open()
+        ' The context opens the connection only when it is closed, and then closes it again.
+        context.Database.OpenConnection()
         ' The time comes from the database server clock, not the local machine. ExecuteScalar
         ' returns Object, which is converted implicitly.
         Dim Ahora As DateTime = comando.ExecuteScalar
-        connection.Close()
+        context.Database.CloseConnection()
         Return Ahora
 
     End Function

@@ -17,6 +17,11 @@ Public Class TscFactuTests
     Public Sub AhoraMySql_e_IP_del_servidor()
         Using bd = tscFactu.NuevoContexto()
             Assert.InRange(bd.AhoraMySql(), Now.AddMinutes(-1), Now.AddMinutes(1))
+            ' Inside a connection the caller opened, the time is read and the connection stays open.
+            bd.Database.OpenConnection()
+            Assert.InRange(bd.AhoraMySql(), Now.AddMinutes(-1), Now.AddMinutes(1))
+            Assert.Equal(Data.ConnectionState.Open, bd.Database.GetDbConnection().State)
+            bd.Database.CloseConnection()
             Dim ip = rennoNo8.DatabaseHelper.ObtieneIPMysql(bd)
             Assert.NotEqual("** desconocida **", ip)
             Assert.DoesNotContain(":", ip)
@@ -44,6 +49,9 @@ Public Class TscFactuTests
             Dim filas = bd.ExecSQL(Of CodigoDescripcion)("select Codigo, Descripcion from enumeraciones where Codigo like 'PAIS.%' order by Codigo")
             Assert.Contains(filas, Function(x) x.Codigo = "PAIS.ES" AndAlso x.Descripcion = "ESPAÑA")
             Assert.Empty(bd.ExecSQL(Of CodigoDescripcion)("select Codigo, Descripcion from enumeraciones where 1 = 0"))
+            ' A property without its column makes the read throw, and the connection is closed again.
+            Assert.ThrowsAny(Of Exception)(Function() bd.ExecSQL(Of CodigoDescripcion)("select Codigo from enumeraciones"))
+            Assert.Equal(Data.ConnectionState.Closed, bd.Database.GetDbConnection().State)
         End Using
     End Sub
 
