@@ -250,6 +250,14 @@ Public Class ucExtractosBancarios
 
                                             Dim xCaja As Integer = Caja.idCaja
 
+                                            ' A new header closes the previous extract: its
+                                            ' balance is checked against its own movements, and
+                                            ' the sum starts again for this one.
+                                            If Extracto IsNot Nothing AndAlso Math.Round(Extracto.SaldoFinal, 2) <> Math.Round(Extracto.SaldoAnterior + ImporteMovimientos, 2) Then
+                                                Throw New Exception("El saldo final no corresponde con las suma de los apuntes en el fichero y el saldo anterior")
+                                            End If
+                                            ImporteMovimientos = 0
+
                                             Extracto = New db.extractosbancarios
                                             bdNuevo.extractosbancarios.Add(Extracto)
                                             With Extracto
@@ -333,6 +341,7 @@ Public Class ucExtractosBancarios
                                             End Select
 
                                         Case "23"
+                                            linea = linea.PadRight(80, " ")
                                             Select Case CodigoEntidad
                                                 Case "0182"
                                                     Dim CodigoInterno As String = linea.Substring(2, 2)
@@ -374,10 +383,10 @@ Public Class ucExtractosBancarios
                                 Lineas += 1
                             End While
 
-                            ' The import is accepted only if the final balance equals the opening
-                            ' balance plus every movement amount, both rounded to 2 decimals. For
-                            ' example, opening 1000.00 with movements +250.50 and -100.25 needs a
-                            ' final balance of 1150.25.
+                            ' The import is accepted only if each extract's final balance equals its
+                            ' opening balance plus its movement amounts, both rounded to 2 decimals;
+                            ' this checks the last one. For example, opening 1000.00 with movements
+                            ' +250.50 and -100.25 needs a final balance of 1150.25.
                             If Math.Round(Extracto.SaldoFinal, 2) <> Math.Round(Extracto.SaldoAnterior + ImporteMovimientos, 2) Then
                                 Throw New Exception("El saldo final no corresponde con las suma de los apuntes en el fichero y el saldo anterior")
                             End If
