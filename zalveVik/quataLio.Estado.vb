@@ -132,7 +132,7 @@ Partial Public MustInherit Class quataLio
 
                                 For Each tsgcbd As tsGridControl In Me.Lineas
 
-                                    Dim Bloquea As Boolean = ModoSuperUsuario OrElse (Not tsgcbd.PropiedadesTS.Modificable = TiposModificacion.Modificable AndAlso Not tsgcbd.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes)
+                                    Dim Bloquea As Boolean = Not ModoSuperUsuario AndAlso Not tsgcbd.PropiedadesTS.Modificable = TiposModificacion.Modificable AndAlso Not tsgcbd.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes
                                     If Bloquea Then
                                         tsgcbd.EstableceSoloLectura(True)
                                     Else
@@ -168,7 +168,7 @@ Partial Public MustInherit Class quataLio
                                 For Each tsc As tsLayoutItem In Me.ControlesTS
                                     Try
                                         Dim Control As Object = tsc.Content
-                                        Me.EstableceSoloLectura(Control, Not (Not ModoSuperUsuario AndAlso Not tsc.PropiedadesTS.Modificable = TiposModificacion.NoModificable) OrElse tsc.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes)
+                                        Me.EstableceSoloLectura(Control, Not ModoSuperUsuario AndAlso (tsc.PropiedadesTS.Modificable = TiposModificacion.NoModificable OrElse tsc.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes))
 
                                     Catch ex As Exception
 
