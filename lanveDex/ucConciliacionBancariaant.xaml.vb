@@ -137,8 +137,8 @@ Public Class ucConciliacionBancariaant
                 EstableceSupervision(rwh, ahora)
             Else
 
-                ' Only direct children are walked; group handles among them are skipped by
-                ' EstableceSupervision.
+                ' EstableceSupervision walks a nested group's children in turn, so rows in
+                ' collapsed groups at any level are reached.
                 For tg = 0 To gc.GetChildRowCount(rwh) - 1
                     Dim rw = gc.GetChildRowHandle(rwh, tg)
                     EstableceSupervision(rw, ahora)
@@ -167,6 +167,10 @@ Public Class ucConciliacionBancariaant
 
             End If
 
+        Else
+            For tg = 0 To gc.GetChildRowCount(rw) - 1
+                EstableceSupervision(gc.GetChildRowHandle(rw, tg), ahora)
+            Next
 
         End If
 

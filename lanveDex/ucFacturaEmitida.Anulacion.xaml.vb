@@ -86,6 +86,7 @@ Partial Public Class ucFacturaEmitida
 						AbrirAP(New ucFacturaEmitida(Rectificativa.idFactura, Nothing), OtrosParametros)
 					Catch ex As Exception
 						Dim mError As Exception = ex
+						DevExpress.Xpf.Core.DXMessageBox.Show(mError.Message, "Error")
 					End Try
 				End If
 		End Select
