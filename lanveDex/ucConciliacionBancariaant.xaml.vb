@@ -131,20 +131,9 @@ Public Class ucConciliacionBancariaant
 
         For t = 0 To gc.VisibleRowCount - 1
 
-            Dim rwh = gc.GetRowHandleByVisibleIndex(t)
-            If gc.IsGroupRowHandle(rwh) = False Then
-
-                EstableceSupervision(rwh, ahora)
-            Else
-
-                ' EstableceSupervision walks a nested group's children in turn, so rows in
-                ' collapsed groups at any level are reached.
-                For tg = 0 To gc.GetChildRowCount(rwh) - 1
-                    Dim rw = gc.GetChildRowHandle(rwh, tg)
-                    EstableceSupervision(rw, ahora)
-                Next
-
-            End If
+            ' EstableceSupervision walks a group row's children in turn, so rows in
+            ' collapsed groups at any level are reached.
+            EstableceSupervision(gc.GetRowHandleByVisibleIndex(t), ahora)
 
         Next
 

@@ -187,6 +187,15 @@ Public Class ucExtractosBancarios
                             Lineas = 1
                             Dim ImporteMovimientos As Double = 0
                             Dim CodigoEntidad As String = ""
+                            ' The import is accepted only if each extract's final balance equals its
+                            ' opening balance plus its movement amounts, both rounded to 2 decimals.
+                            ' For example, opening 1000.00 with movements +250.50 and -100.25 needs
+                            ' a final balance of 1150.25.
+                            Dim CompruebaSaldo = Sub()
+                                                     If Math.Round(Extracto.SaldoFinal, 2) <> Math.Round(Extracto.SaldoAnterior + ImporteMovimientos, 2) Then
+                                                         Throw New Exception("El saldo final no corresponde con las suma de los apuntes en el fichero y el saldo anterior")
+                                                     End If
+                                                 End Sub
                             While linea IsNot Nothing
                                 If linea.Trim <> "" Then
                                     ' The first two characters give the record type: 11 is the
@@ -253,9 +262,7 @@ Public Class ucExtractosBancarios
                                             ' A new header closes the previous extract: its
                                             ' balance is checked against its own movements, and
                                             ' the sum starts again for this one.
-                                            If Extracto IsNot Nothing AndAlso Math.Round(Extracto.SaldoFinal, 2) <> Math.Round(Extracto.SaldoAnterior + ImporteMovimientos, 2) Then
-                                                Throw New Exception("El saldo final no corresponde con las suma de los apuntes en el fichero y el saldo anterior")
-                                            End If
+                                            If Extracto IsNot Nothing Then CompruebaSaldo()
                                             ImporteMovimientos = 0
 
                                             Extracto = New db.extractosbancarios
@@ -383,13 +390,7 @@ Public Class ucExtractosBancarios
                                 Lineas += 1
                             End While
 
-                            ' The import is accepted only if each extract's final balance equals its
-                            ' opening balance plus its movement amounts, both rounded to 2 decimals;
-                            ' this checks the last one. For example, opening 1000.00 with movements
-                            ' +250.50 and -100.25 needs a final balance of 1150.25.
-                            If Math.Round(Extracto.SaldoFinal, 2) <> Math.Round(Extracto.SaldoAnterior + ImporteMovimientos, 2) Then
-                                Throw New Exception("El saldo final no corresponde con las suma de los apuntes en el fichero y el saldo anterior")
-                            End If
+                            CompruebaSaldo()
                             ' Saving happens only here, after the balance check. Any exception
                             ' earlier in the file leaves bdNuevo unsaved, so a rejected file
                             ' stores nothing.

@@ -26,20 +26,8 @@ Public Class TripleDES
   End Sub
   Function EncryptData(ByVal plaintext As String) As String
 
-    ' Convert the plaintext string to a byte array.
-    Dim plaintextBytes() As Byte = System.Text.Encoding.ASCII.GetBytes(plaintext)
-
-    ' Create the stream.
-    Dim ms As New System.IO.MemoryStream
-    ' Create the encoder to write to the stream.
-    Dim encStream As New CryptoStream(ms, proveedorTripleDes.CreateEncryptor(), CryptoStreamMode.Write)
-
-    ' Use the crypto stream to write the byte array to the stream.
-    encStream.Write(plaintextBytes, 0, plaintextBytes.Length)
-    encStream.FlushFinalBlock()
-
-    ' Convert the encrypted stream to a printable string.
-    Return crypt.ArrayToHex(ms.ToArray)
+    ' The same printable hex as EncryptDataHex, which DecryptData(String) reads back.
+    Return EncryptDataHex(plaintext)
   End Function
   Function EncryptDataHex(ByVal plaintext As String) As String
 
